@@ -1,0 +1,26 @@
+Imports System.IO
+Imports TELVILIOConnect
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>A fresh SQLite database from db/schema.sql, in a temp folder, for one test.</summary>
+Public Class TestDb
+    Public ReadOnly File As String
+
+    Public Sub New()
+        File = Path.Combine(Path.GetTempPath(), "telvilio-" & Guid.NewGuid().ToString("N") & ".db")
+        TELVILIO.Bussines.My.MySettings.Default.TELVILIO_ConnectionString = "Data Source=" & File
+        Connect.ExecuteScript(IO.File.ReadAllText(Path.Combine(Connect.DbFolder, "schema.sql")))
+    End Sub
+
+    ''' <summary>Puts rows in with plain SQL.</summary>
+    Public Shared Sub Run(ByVal ParamArray sql() As String)
+        For Each s As String In sql
+            Connect.Execute(s)
+        Next
+    End Sub
+
+    Public Shared Function Rows(ByVal sql As String) As DataTable
+        Return Connect.SelectTable(sql)
+    End Function
+End Class
