@@ -33,18 +33,6 @@ Partial Public Class Diem_Bussines
 
     End Sub
 
-#Region " Declaration "
-
-    Private _Ghi_chu_khong_tinh_diem As String = ""
-    ''' <summary>
-    ''' Nhập điểm thành phần theo lần thi(thêm ID lần thi để nhập và hiển thi danh sách điểm không lấy mã lần tpcon trong bảng điểm)
-    ''' </summary>
-    ''' <remarks> YDDN thì thêm cái Check trong cấu hình điểm: "NHẬP ĐIỂM THÀNH PHẦN THEO LẦN THI"</remarks>
-    Private misNhap_diem_tp_theo_lan_thi As Boolean = False
-    Private mKien_thuc As Int32 = 0
-
-#End Region
-
 #Region " Count, Index, Add, Remove "
 
     Public ReadOnly Property Count() As Integer

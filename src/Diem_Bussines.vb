@@ -39,37 +39,38 @@ Partial Public Class Diem_Bussines
     ''' numbers here are only the values held until something else assigns them, so keep each
     ''' trio together when adding a rule.
     ''' </summary>
-    Dim mID_dv As String = "", MucXuLy_KyLuat_HaLoaiTotNghiep As Integer = 0, MucXuLy_KyLuat_HaLoaiTotNghiep_Active As Boolean = False, MucXuLy_KyLuat_HaLoaiTotNghiep_QuyChe As String = "", PtramTCithilai_hatotnghiep As Integer = 5, PtramTCithilai_hatotnghiep_Active As Boolean = False, PtramTCithilai_hatotnghiep_QuyChe As String = "", Nghi_qua_so_tiet As Double = 25, Nghi_qua_so_tiet_Active As Boolean = False, Nghi_qua_so_tiet_QuyChe As String = ""
-    Dim Nghi_qua_so_tiet_thi_lai As Double = 25, Nghi_qua_so_tiet_thi_lai_Active As Boolean = False, Nghi_qua_so_tiet_thi_lai_QuyChe As String = "", NamXet_TBCHT As Double = 1.1, NamXet_TBCHT_Active As Boolean = False, NamXet_TBCHT_QuyChe As String = "", KyDau_TBCTL As Double = 0.8, KyDau_TBCTL_Active As Boolean = False, KyDau_TBCTL_QuyChe As String = "", KyBatKy_TBCTL As Double = 1, KyBatKy_TBCTL_Active As Boolean = False, KyBatKy_TBCTL_QuyChe As String = ""
-    Dim HaiKyLienTiep_TBCTL As Double = 1.1, HaiKyLienTiep_TBCTL_Active As Boolean = False, HaiKyLienTiep_TBCTL_QuyChe As String = "", KyBatKy_TBCHT As Double = 0, KyBatKy_TBCHT_Active As Boolean = False, KyBatKy_TBCHT_QuyChe As String = "", KyBatKy_TBCHT10 As Double = 0, KyBatKy_TBCHT10_Active As Boolean = False, KyBatKy_TBCHT10_QuyChe As String = "", NamDau_TBCTL As Double = 1.2, NamDau_TBCTL_Active As Boolean = False, NamDau_TBCTL_QuyChe As String = ""
-    Dim NamThu2_TBCTL As Double = 1.4, NamThu2_TBCTL_Active As Boolean = False, NamThu2_TBCTL_QuyChe As String = "", NamThu3_TBCTL As Double = 1.6, NamThu3_TBCTL_Active As Boolean = False, NamThu3_TBCTL_QuyChe As String = "", TuNamThu4_TBCTL As Double = 1.8, TuNamThu4_TBCTL_Active As Boolean = False, TuNamThu4_TBCTL_QuyChe As String = "", Lam_tron_diem_thanh_phan As Int32 = 1, Lam_tron_diem_thanh_phan_QuyChe As String = ""
-    Dim Lam_tron_diem_thi As Int32 = 0, Lam_tron_diem_thi_QuyChe As String = "", Lam_tron_TBC_thanh_phan_thi As Int32 = 1, Lam_tron_TBCMH_Chung_chi As Double = 1, Lam_tron_TBCMH_Chung_chi_QuyChe As String = "", Lam_tron_TBCMH_TotNghiep As Double = 2, Lam_tron_TBCMH_TotNghiep_QuyChe As String = "", Lam_tron_TBCMH As Double = 0, Lam_tron_TBCMH_QuyChe As String = ""
-    Dim So_tin_chi_DiemF As Integer = 24, So_tin_chi_DiemF_Active As Boolean = False, So_tin_chi_DiemF_QuyChe As String = "", Phan_tram_so_tin_chi_DiemF As Double = 50, Phan_tram_so_tin_chi_DiemF_Active As Boolean = False, Phan_tram_so_tin_chi_DiemF_QuyChe As String = "", Ky_xet_chua_dang_ky As Integer = 0, Ky_xet_chua_dang_ky_Active As Boolean = False, Ky_xet_chua_dang_ky_QuyChe As String = ""
+    Dim mID_dv As String = ""
+    Public MucXuLy_KyLuat_HaLoaiTotNghiep As Integer = 0, MucXuLy_KyLuat_HaLoaiTotNghiep_Active As Boolean = False, MucXuLy_KyLuat_HaLoaiTotNghiep_QuyChe As String = "", PtramTCithilai_hatotnghiep As Integer = 5, PtramTCithilai_hatotnghiep_Active As Boolean = False, PtramTCithilai_hatotnghiep_QuyChe As String = "", Nghi_qua_so_tiet As Double = 25, Nghi_qua_so_tiet_Active As Boolean = False, Nghi_qua_so_tiet_QuyChe As String = ""
+    Public Nghi_qua_so_tiet_thi_lai As Double = 25, Nghi_qua_so_tiet_thi_lai_Active As Boolean = False, Nghi_qua_so_tiet_thi_lai_QuyChe As String = "", NamXet_TBCHT As Double = 1.1, NamXet_TBCHT_Active As Boolean = False, NamXet_TBCHT_QuyChe As String = "", KyDau_TBCTL As Double = 0.8, KyDau_TBCTL_Active As Boolean = False, KyDau_TBCTL_QuyChe As String = "", KyBatKy_TBCTL As Double = 1, KyBatKy_TBCTL_Active As Boolean = False, KyBatKy_TBCTL_QuyChe As String = ""
+    Public HaiKyLienTiep_TBCTL As Double = 1.1, HaiKyLienTiep_TBCTL_Active As Boolean = False, HaiKyLienTiep_TBCTL_QuyChe As String = "", KyBatKy_TBCHT As Double = 0, KyBatKy_TBCHT_Active As Boolean = False, KyBatKy_TBCHT_QuyChe As String = "", KyBatKy_TBCHT10 As Double = 0, KyBatKy_TBCHT10_Active As Boolean = False, KyBatKy_TBCHT10_QuyChe As String = "", NamDau_TBCTL As Double = 1.2, NamDau_TBCTL_Active As Boolean = False, NamDau_TBCTL_QuyChe As String = ""
+    Public NamThu2_TBCTL As Double = 1.4, NamThu2_TBCTL_Active As Boolean = False, NamThu2_TBCTL_QuyChe As String = "", NamThu3_TBCTL As Double = 1.6, NamThu3_TBCTL_Active As Boolean = False, NamThu3_TBCTL_QuyChe As String = "", TuNamThu4_TBCTL As Double = 1.8, TuNamThu4_TBCTL_Active As Boolean = False, TuNamThu4_TBCTL_QuyChe As String = "", Lam_tron_diem_thanh_phan As Int32 = 1, Lam_tron_diem_thanh_phan_QuyChe As String = ""
+    Public Lam_tron_diem_thi As Int32 = 0, Lam_tron_diem_thi_QuyChe As String = "", Lam_tron_TBC_thanh_phan_thi As Int32 = 1, Lam_tron_TBCMH_Chung_chi As Double = 1, Lam_tron_TBCMH_Chung_chi_QuyChe As String = "", Lam_tron_TBCMH_TotNghiep As Double = 2, Lam_tron_TBCMH_TotNghiep_QuyChe As String = "", Lam_tron_TBCMH As Double = 0, Lam_tron_TBCMH_QuyChe As String = ""
+    Public So_tin_chi_DiemF As Integer = 24, So_tin_chi_DiemF_Active As Boolean = False, So_tin_chi_DiemF_QuyChe As String = "", Phan_tram_so_tin_chi_DiemF As Double = 50, Phan_tram_so_tin_chi_DiemF_Active As Boolean = False, Phan_tram_so_tin_chi_DiemF_QuyChe As String = "", Ky_xet_chua_dang_ky As Integer = 0, Ky_xet_chua_dang_ky_Active As Boolean = False, Ky_xet_chua_dang_ky_QuyChe As String = ""
     ''' <summary>
-    ''' This is the only Public field in this part of the class, so callers outside it can
-    ''' change this rounding setting directly. Every other field here is private.
+    ''' The rule fields are Public, so callers outside the class can read or change a setting
+    ''' directly. The loaded tables and collections stay private.
     ''' </summary>
     Public LamTron_Diem_TongHop As Integer = 2
-    Dim LamTron_Diem_TongHop_QuyChe As String = "", So_lan_thi_lai As Double = 1, So_lan_thi_lai_QuyChe As String = "", Diem_TBCKiemTra_ThanhPhan_Dat As Double = 5, Diem_TBCKiemTra_ThanhPhan_Dat_Active As Boolean = False, Diem_TBCKiemTra_ThanhPhan_Dat_QuyChe As String = ""
-    Dim Diem_chuyen_can_dat As Double = 5, Diem_chuyen_can_dat_Active As Boolean = False, Diem_chuyen_can_dat_QuyChe As String = "", Diem_chuyen_can_phai_thi_lai As Double = 5, Diem_chuyen_can_phai_thi_lai_Active As Boolean = False, Diem_chuyen_can_phai_thi_lai_QuyChe As String = "", Diem_kiem_tra_bo_phan_dat As Double = 3, Diem_kiem_tra_bo_phan_dat_Active As Boolean = False, Diem_kiem_tra_bo_phan_dat_QuyChe As String = "", So_diem_qua_trinh_khong_dat As Integer = 2, So_diem_qua_trinh_khong_dat_Active As Boolean = False, So_diem_qua_trinh_khong_dat_QuyChe As String = "", So_diem_kiem_tra_khong_dat As Integer = 2, So_diem_kiem_tra_khong_dat_Active As Boolean = False, So_diem_kiem_tra_khong_dat_QuyChe As String = "", So_diem_kiem_tra_khong_dat_thi_lai As Integer = 2, So_diem_kiem_tra_khong_dat_thi_lai_Active As Boolean = False, So_diem_kiem_tra_khong_dat_thi_lai_QuyChe As String = ""
+    Public LamTron_Diem_TongHop_QuyChe As String = "", So_lan_thi_lai As Double = 1, So_lan_thi_lai_QuyChe As String = "", Diem_TBCKiemTra_ThanhPhan_Dat As Double = 5, Diem_TBCKiemTra_ThanhPhan_Dat_Active As Boolean = False, Diem_TBCKiemTra_ThanhPhan_Dat_QuyChe As String = ""
+    Public Diem_chuyen_can_dat As Double = 5, Diem_chuyen_can_dat_Active As Boolean = False, Diem_chuyen_can_dat_QuyChe As String = "", Diem_chuyen_can_phai_thi_lai As Double = 5, Diem_chuyen_can_phai_thi_lai_Active As Boolean = False, Diem_chuyen_can_phai_thi_lai_QuyChe As String = "", Diem_kiem_tra_bo_phan_dat As Double = 3, Diem_kiem_tra_bo_phan_dat_Active As Boolean = False, Diem_kiem_tra_bo_phan_dat_QuyChe As String = "", So_diem_qua_trinh_khong_dat As Integer = 2, So_diem_qua_trinh_khong_dat_Active As Boolean = False, So_diem_qua_trinh_khong_dat_QuyChe As String = "", So_diem_kiem_tra_khong_dat As Integer = 2, So_diem_kiem_tra_khong_dat_Active As Boolean = False, So_diem_kiem_tra_khong_dat_QuyChe As String = "", So_diem_kiem_tra_khong_dat_thi_lai As Integer = 2, So_diem_kiem_tra_khong_dat_thi_lai_Active As Boolean = False, So_diem_kiem_tra_khong_dat_thi_lai_QuyChe As String = ""
     ''' <summary>
     ''' Diem_kiem_tra_bo_phan_dat_Active_LienKet is the only rule flag in the class that starts
     ''' True. Every other _Active flag starts False or 0.
     ''' </summary>
-    Dim Diem_kiem_tra_bo_phan_dat_LienKet As Double = 60, Diem_kiem_tra_bo_phan_dat_Active_LienKet As Boolean = True _
+    Public Diem_kiem_tra_bo_phan_dat_LienKet As Double = 60, Diem_kiem_tra_bo_phan_dat_Active_LienKet As Boolean = True _
 , Diem_kiem_tra_bo_phan_dat_LienKet_QuyChe As String = "", Diem_chuyen_can_dat_LienKet As Double = 60 _
 , Diem_chuyen_can_dat_Active_LienKet As Boolean = False _
 , Diem_chuyen_can_dat_LienKet_QuyChe As String = "", So_lan_canh_bao_chuong_trinh_2_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_2_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_2_nam_QuyChe As String = ""
-    Dim So_lan_canh_bao_chuong_trinh_3_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_3_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_3_nam_QuyChe As String = ""
-    Dim So_lan_canh_bao_chuong_trinh_4_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_4_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_4_nam_QuyChe As String = ""
-    Dim So_lan_canh_bao_chuong_trinh_5_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_5_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_5_nam_QuyChe As String = ""
-    Dim So_lan_canh_bao_chuong_trinh_6_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_6_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_6_nam_QuyChe As String = ""
-    Dim So_lan_canh_bao As Integer = 0, So_lan_canh_bao_Active As Boolean = 0
-    Dim So_lan_bi_ky_luat As Integer = 0, So_lan_bi_ky_luat_Active As Boolean = 0, So_lan_bi_ky_luat_QuyChe As String = ""
-    Dim Diem_thi_lai As Double = 0, Diem_thi_lai_Active As Boolean = 0, Diem_thi_lai_QuyChe As String = ""
-    Dim Diem_thi_khong_dat_hoc_lai As Double = 0, Diem_thi_khong_dat_hoc_lai_Active As Boolean = 0, Diem_thi_khong_dat_hoc_lai_QuyChe As String = "", TongSo_DVHT_coDiem_duoi5 As Double = 25, TongSo_DVHT_coDiem_duoi5_QuyChe As String = ""
-    Dim Lam_tron_diem_thi_lienket As Int32 = 0, Lam_tron_diem_thi_lienket_QuyChe As String = "", Lam_tron_TBCMH_lienket As Double = 0, Lam_tron_TBCMH_lienket_QuyChe As String = "", LamTron_Diem_TongHop_lienket As Int32 = 1, LamTron_Diem_TongHop_lienket_QuyChe As String = ""
-    Dim Phan_tram_thanh_phan_thi_khong_dat As Double = 0, Phan_tram_thanh_phan_thi_khong_dat_Active As Boolean = 0, Diem_thanh_phan_thi_dat As Double = 0, Diem_thanh_phan_thi_dat_Active As Boolean = 0, LamTron_TBCMH_0_5_Active As Boolean = 0
+    Public So_lan_canh_bao_chuong_trinh_3_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_3_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_3_nam_QuyChe As String = ""
+    Public So_lan_canh_bao_chuong_trinh_4_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_4_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_4_nam_QuyChe As String = ""
+    Public So_lan_canh_bao_chuong_trinh_5_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_5_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_5_nam_QuyChe As String = ""
+    Public So_lan_canh_bao_chuong_trinh_6_nam As Integer = 0, So_lan_canh_bao_chuong_trinh_6_nam_Active As Boolean = 0, So_lan_canh_bao_chuong_trinh_6_nam_QuyChe As String = ""
+    Public So_lan_canh_bao As Integer = 0, So_lan_canh_bao_Active As Boolean = 0
+    Public So_lan_bi_ky_luat As Integer = 0, So_lan_bi_ky_luat_Active As Boolean = 0, So_lan_bi_ky_luat_QuyChe As String = ""
+    Public Diem_thi_lai As Double = 0, Diem_thi_lai_Active As Boolean = 0, Diem_thi_lai_QuyChe As String = ""
+    Public Diem_thi_khong_dat_hoc_lai As Double = 0, Diem_thi_khong_dat_hoc_lai_Active As Boolean = 0, Diem_thi_khong_dat_hoc_lai_QuyChe As String = "", TongSo_DVHT_coDiem_duoi5 As Double = 25, TongSo_DVHT_coDiem_duoi5_QuyChe As String = ""
+    Public Lam_tron_diem_thi_lienket As Int32 = 0, Lam_tron_diem_thi_lienket_QuyChe As String = "", Lam_tron_TBCMH_lienket As Double = 0, Lam_tron_TBCMH_lienket_QuyChe As String = "", LamTron_Diem_TongHop_lienket As Int32 = 1, LamTron_Diem_TongHop_lienket_QuyChe As String = ""
+    Public Phan_tram_thanh_phan_thi_khong_dat As Double = 0, Phan_tram_thanh_phan_thi_khong_dat_Active As Boolean = 0, Diem_thanh_phan_thi_dat As Double = 0, Diem_thanh_phan_thi_dat_Active As Boolean = 0, LamTron_TBCMH_0_5_Active As Boolean = 0
     ''' <summary>
     ''' This starts at -1, while every other rounding field here starts at 0 or above.
     ''' </summary>
@@ -78,7 +79,7 @@ Partial Public Class Diem_Bussines
     ''' <summary>
     ''' ThongTu_QuyChe holds "1323" as a String, so compare it as text rather than as a number.
     ''' </summary>
-    Dim ThongTu_QuyChe As String = "1323", Ma_truong As String = ""
+    Public ThongTu_QuyChe As String = "1323", Ma_truong As String = ""
 #End Region
 #Region "Ghi chú mới"
     Dim _Ghi_chu_khong_tinh_diem As String = "", _Ghi_chu_mien_hoc As String = ""
