@@ -1,0 +1,2 @@
+UPDATE MARK_DiemDanh SET So_tiet_nghi_co_phep = @So_tiet_nghi_co_phep, So_tiet_nghi_khong_phep = @So_tiet_nghi_khong_phep, So_tiet_nghi = @So_tiet_nghi,
+    Kien_tap = @Kien_tap, So_lan_vi_pham = @So_lan_vi_pham, Thieu_bai_thuc_hanh = @Thieu_bai_thuc_hanh, Ghi_chu = @Ghi_chu, Locked = @Locked_dd WHERE ID_diem = @ID_diem AND Hoc_ky = @Hoc_ky_DD AND Nam_hoc = @Nam_hoc_DD AND IFNULL(Ky_phu, 0) = @Ky_phu_DD;

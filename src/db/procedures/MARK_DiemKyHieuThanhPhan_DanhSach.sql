@@ -1,0 +1,1 @@
+SELECT Id, GhiChu FROM MARK_DiemKyHieuThanhPhan ORDER BY Id;

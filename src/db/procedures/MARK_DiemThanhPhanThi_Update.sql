@@ -1,0 +1,1 @@
+UPDATE MARK_DiemThanhPhanThi SET Diem = @Diem, Ly_do = @Ly_do, Locked = @Locked, Locked_kt = @Locked_kt WHERE ID_diem_thi = @ID_diem_thi AND ID_thanh_phan_thi = @ID_thanh_phan_thi AND IFNULL(Lan_thi, 0) = @Lan_thi_tp;

@@ -1,0 +1,1 @@
+DELETE FROM MARK_DiemThanhPhan WHERE ID_diem = @ID_diem AND ID_thanh_phan = @ID_thanh_phan AND Hoc_ky = @Hoc_ky_TP AND Nam_hoc = @Nam_hoc_TP AND IFNULL(Ky_phu, 0) = @Ky_dang_ky AND IFNULL(Lan_thi, 0) = @Lan_thi_TP;

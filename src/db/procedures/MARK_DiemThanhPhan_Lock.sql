@@ -1,0 +1,1 @@
+UPDATE MARK_DiemThanhPhan SET Locked = @Locked WHERE ID_diem = @ID_diem;

@@ -1,0 +1,1 @@
+SELECT COUNT(*) FROM MARK_DiemThanhPhan tp JOIN MARK_Diem d ON d.ID_diem = tp.ID_diem WHERE d.ID_sv = @ID_sv;

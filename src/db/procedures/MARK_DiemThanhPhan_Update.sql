@@ -1,0 +1,1 @@
+UPDATE MARK_DiemThanhPhan SET Diem = @Diem, Ly_do = @Ly_do, Locked = @Locked, Locked_kt = @Locked_kt, Ghi_chu = @Ghi_chu, GhiChuNhapDiemId = @GhiChuNhapDiemId WHERE ID_diem = @ID_diem AND ID_thanh_phan = @ID_thanh_phan AND Hoc_ky = @Hoc_ky_TP AND Nam_hoc = @Nam_hoc_TP AND IFNULL(Ky_phu, 0) = @Ky_phu AND IFNULL(Lan_thi, 0) = @Lan_thi_TP;

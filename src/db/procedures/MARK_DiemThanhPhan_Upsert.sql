@@ -1,0 +1,4 @@
+UPDATE MARK_DiemThanhPhan SET Diem = @Diem, Ly_do = @Ly_do, Locked = @Locked, Locked_kt = @Locked_kt, Ghi_chu = @Ghi_chu, GhiChuNhapDiemId = @GhiChuNhapDiemId WHERE ID_diem = @ID_diem AND ID_thanh_phan = @ID_thanh_phan AND Hoc_ky = @Hoc_ky_TP AND Nam_hoc = @Nam_hoc_TP AND IFNULL(Ky_phu, 0) = @Ky_phu AND IFNULL(Lan_thi, 0) = @Lan_thi_TP;
+INSERT INTO MARK_DiemThanhPhan (ID_diem, ID_thanh_phan, Hoc_ky, Nam_hoc, Ky_phu, Lan_thi, Diem, Ly_do, Locked, Locked_kt, Ghi_chu, GhiChuNhapDiemId)
+SELECT @ID_diem, @ID_thanh_phan, @Hoc_ky_TP, @Nam_hoc_TP, @Ky_phu, @Lan_thi_TP, @Diem, @Ly_do, @Locked, @Locked_kt, @Ghi_chu, @GhiChuNhapDiemId
+WHERE NOT EXISTS (SELECT 1 FROM MARK_DiemThanhPhan WHERE ID_diem = @ID_diem AND ID_thanh_phan = @ID_thanh_phan AND Hoc_ky = @Hoc_ky_TP AND Nam_hoc = @Nam_hoc_TP AND IFNULL(Ky_phu, 0) = @Ky_phu AND IFNULL(Lan_thi, 0) = @Lan_thi_TP);

@@ -1,0 +1,1 @@
+UPDATE MARK_DiemThi SET Locked_kt = @Locked WHERE ID_diem = @ID_diem AND Hoc_ky_thi = @Hoc_ky_thi AND Nam_hoc_thi = @Nam_hoc_thi AND IFNULL(Ky_phu_thi, 0) = @Ky_dang_ky AND (@Lan_thi = 0 OR Lan_thi = @Lan_thi);

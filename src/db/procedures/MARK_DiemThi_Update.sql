@@ -1,0 +1,1 @@
+UPDATE MARK_DiemThi SET Diem_thi = @Diem_thi, TBCMH = @TBCMH, Diem_chu = @Diem_chu, Diem_so = @Diem_so, Ghi_chu = @Ghi_chu, Ghi_chu_thi = @Ghi_chu_thi, Locked = @Locked, Locked_kt = @Locked_kt WHERE ID_diem = @ID_diem AND Lan_thi = @Lan_thi AND Hoc_ky_thi = @Hoc_ky_thi AND Nam_hoc_thi = @Nam_hoc_thi AND IFNULL(Ky_phu_thi, 0) = @Ky_phu_thi;

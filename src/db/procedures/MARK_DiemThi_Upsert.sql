@@ -1,0 +1,5 @@
+UPDATE MARK_DiemThi SET Diem_thi = @Diem_thi, TBCMH = @TBCMH, Diem_chu = @Diem_chu, Diem_so = @Diem_so, Ghi_chu = @Ghi_chu, Ghi_chu_thi = @Ghi_chu_thi, Locked = @Locked, Locked_kt = @Locked_kt WHERE ID_diem = @ID_diem AND Lan_thi = @Lan_thi AND Hoc_ky_thi = @Hoc_ky_thi AND Nam_hoc_thi = @Nam_hoc_thi AND IFNULL(Ky_phu_thi, 0) = @Ky_phu_thi;
+INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Ghi_chu, Ghi_chu_thi, Locked, Locked_kt)
+SELECT @ID_diem, @Lan_thi, @Hoc_ky_thi, @Nam_hoc_thi, @Ky_phu_thi, @Diem_thi, @TBCMH, @Diem_chu, @Diem_so, @Ghi_chu, @Ghi_chu_thi, @Locked, @Locked_kt
+WHERE NOT EXISTS (SELECT 1 FROM MARK_DiemThi WHERE ID_diem = @ID_diem AND Lan_thi = @Lan_thi AND Hoc_ky_thi = @Hoc_ky_thi AND Nam_hoc_thi = @Nam_hoc_thi AND IFNULL(Ky_phu_thi, 0) = @Ky_phu_thi);
+SELECT ID_diem_thi FROM MARK_DiemThi WHERE ID_diem = @ID_diem AND Lan_thi = @Lan_thi AND Hoc_ky_thi = @Hoc_ky_thi AND Nam_hoc_thi = @Nam_hoc_thi AND IFNULL(Ky_phu_thi, 0) = @Ky_phu_thi;

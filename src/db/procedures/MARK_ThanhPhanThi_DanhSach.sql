@@ -1,0 +1,1 @@
+SELECT ID_thanh_phan_thi, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Chon_mac_dinh, Chuyen_can, Nhom, Ten_nhom, Ty_le_nhom, IFNULL(Diem_toi_da, 10) AS Diem_toi_da, IFNULL(DiemDatTu, 0) AS DiemDatTu, IFNULL(ThiLai_KeThuaDiemDat, 0) AS ThiLai_KeThuaDiemDat FROM MARK_ThanhPhanThi WHERE IFNULL(ID_cong_thuc, 0) = 0 ORDER BY STT;

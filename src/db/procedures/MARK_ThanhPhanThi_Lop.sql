@@ -1,0 +1,1 @@
+SELECT DISTINCT x.ID_thanh_phan_thi, x.Ty_le, x.Nhom, x.Ty_le_nhom FROM MARK_ThanhPhanThi_Lop x WHERE (@ID_dv = '' OR x.ID_dv = @ID_dv) AND x.Hoc_ky = @Hoc_ky AND x.Nam_hoc = @Nam_hoc AND x.ID_mon = @ID_mon AND (@Ky_dang_ky = 0 OR x.Ky_dang_ky = @Ky_dang_ky) AND ',' || REPLACE(@dsID_lop, ' ', '') || ',' LIKE '%,' || x.ID_lop || ',%';

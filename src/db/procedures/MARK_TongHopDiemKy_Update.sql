@@ -1,0 +1,1 @@
+UPDATE MARK_TongHopDiemKy SET ID_xep_loai = @ID_xep_loai, TBCHT_KY1 = @TBCHT_KY1, TBCHT_KY_Max = @TBCHT_KY_Max, So_hoc_trinh_tl = @So_hoc_trinh_tl WHERE ID_sv = @ID_sv AND Hoc_ky = @Hoc_ky AND Nam_hoc = @Nam_hoc AND IFNULL(Ky_dang_ky, 0) = @Ky_dang_ky;
