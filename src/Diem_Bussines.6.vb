@@ -214,7 +214,7 @@ Partial Public Class Diem_Bussines
 
                     If Not index_diem < 0 Then
 
-                        diem = Item(index_diem)
+                        diem = TELVILIODiem(index_diem)
                         ' Only the first of consecutive rows for the same student and subject adds
                         ' an exam. Later rows only add components, so the rows must be grouped by
                         ' student and subject.

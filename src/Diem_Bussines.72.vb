@@ -129,7 +129,7 @@ Partial Public Class Diem_Bussines
                 ' 2 only when Hoc_ky = 2. Example: Nien_khoa "2021-2025", Nam_hoc "2022-2023",
                 ' Hoc_ky 1 gives 2021-2022/1, 2021-2022/2, 2022-2023/1. Later code reads row N-1
                 ' as the previous term, so this order must be kept.
-                For year = Nam_Hoc1 To Nam_Hoc2 - 1
+                For year As Integer = Nam_Hoc1 To Nam_Hoc2 - 1
 
                     r1 = tb_Nam.NewRow
                     ' Nam_hoc must match "YYYY-YYYY" exactly. If no year matches, every year of
