@@ -236,7 +236,7 @@ Partial Public Class Diem_Bussines
             SHT_d4_tich_luy_tl = 0
             SHT_d4_lan1_tl = 0
             'Check xếp loại
-            If dvRL.Count > 0 Then
+            If dvRL IsNot Nothing AndAlso dvRL.Count > 0 Then
                 ' Only the first row matching the student is read. An empty ID_xep_loai leaves the
                 ' defaults of 0 and "", and an empty view skips the lookup entirely.
                 dvRL.RowFilter = "ID_sv='" & dt_result.Rows(sv)("ID_sv").ToString & "'"
@@ -252,7 +252,7 @@ Partial Public Class Diem_Bussines
                 dvRL.RowFilter = "1=1"
             End If
             'Check điểm thưởng
-            If dvDiemThuong.Count > 0 Then
+            If dvDiemThuong IsNot Nothing AndAlso dvDiemThuong.Count > 0 Then
                 ' The same first-match rule as for dvRL applies. A missing or empty Diem_thuong
                 ' leaves the bonus at 0, and the filter is cleared afterwards for the same reason.
                 dvDiemThuong.RowFilter = "ID_sv='" & dt_result.Rows(sv)("ID_sv").ToString & "'"

@@ -402,7 +402,7 @@ Partial Public Class Diem_Bussines
         Dim mRow As DataRow
         mRow = dtReturn.NewRow
         For i As Integer = 0 To dsMonHoc.Count - 1
-            If dsMonHoc(i).Khong_tinh_TBCHT = False And dsMonHoc.Ky_thu <= Ky_thu Then
+            If dsMonHoc(i).Khong_tinh_TBCHT = False And dsMonHoc(i).Ky_thu <= Ky_thu Then
                 ID_mon = dsMonHoc(i).ID_mon
                 idx = Tim_idx(ID_sv, ID_mon)
                 If idx >= 0 Then

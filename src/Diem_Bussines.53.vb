@@ -46,7 +46,7 @@ Partial Public Class Diem_Bussines
             If idx >= 0 AndAlso dt.DefaultView.Find(Id_mon) < 0 Then
                 Dim Diem As TELVILIODiem = CType(arrDiem(idx), TELVILIODiem)
 
-                diemchu = Diem.dsDiemThi.Diem_so_max_TongHop()
+                diemchu = Diem.dsDiemThi.Diem_chu_max_TongHop()
 
                 Dim dr As DataRow = dt.NewRow
                 dr("ID_mon") = dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(k).ID_mon

@@ -497,5 +497,9 @@ Namespace Global.TELVILIO.DataAccess
             Return Connect.SelectTableSP("MARK_PhanLoaiKetQuaHocTap_TheoKy", P("@ID_he", ID_he, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
         End Function
 
+        Public Function HienThi_TELVILIOPhanLoaiKetQuaHocTap(ByVal ID_lops As String) As DataTable
+            Return Connect.SelectTableSP("MARK_PhanLoaiKetQuaHocTap_Lop", P("@ID_lops", ID_lops))
+        End Function
+
     End Class
 End Namespace

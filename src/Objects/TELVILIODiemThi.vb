@@ -121,8 +121,8 @@ Namespace Global.TELVILIO.Objects
 
         Private Function Notes(ByVal d As TELVILIODiemThi, ByRef Ghi_chu As String, ByRef Diem_chu As String, ByRef Thanh_phan As String) As Double
             If d Is Nothing Then Return -1
-            Ghi_chu = d.Ghi_chu : Diem_chu = d.Diem_chu
-            Thanh_phan = String.Join("; ", d.dsDiemThanhPhanThi.Cast(Of TELVILIODiemThanhPhanThi).Select(Function(t) t.Ten_thanh_phan & ": " & t.Diem))
+            Dim f = d.dsDiemThanhPhanThi.Cast(Of TELVILIODiemThanhPhanThi).Where(Function(t) t.Diem >= 0 AndAlso t.Diem < t.DiemDatTu).Select(Function(t) t.Ten_thanh_phan)
+            Ghi_chu = If(f.Any(), "f(" & String.Join(",", f) & ")", "") : Diem_chu = "" : Thanh_phan = ""
             Return d.TBCMH
         End Function
 

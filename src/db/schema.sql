@@ -76,7 +76,9 @@ CREATE TABLE MARK_DiemQuyDoi (
     ID_xep_loai INT, Xep_loai NVARCHAR(50), Diem_chu NVARCHAR(5), Tu_diem FLOAT, Den_diem FLOAT,
     Tich_luy BIT, Diem_so FLOAT, ThongTu_QuyChe NVARCHAR(20)
 );
-CREATE TABLE MARK_XepLoaiHocTap (ID_xep_loai INT, Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Thang_diem INT);
+CREATE TABLE MARK_XepLoaiHocTap (ID_xep_loai INT, Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Thang_diem INT,
+    ThongTu_QuyChe NVARCHAR(20)
+);
 CREATE TABLE MARK_XepLoaiChungChi (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_XepHangHocLuc (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT);
 CREATE TABLE MARK_XepHangNamDaoTao (ID_xep_hang INT, Nam_thu INT, Tu_tin_chi FLOAT, Den_tin_chi FLOAT);
@@ -91,6 +93,7 @@ CREATE TABLE PLAN_MonTuongDuong (ID_dt INT, ID_mon INT, ID_mon_tuong_duong1 INT,
 CREATE TABLE PLAN_ChuongTrinhDaoTao (ID_dt INT PRIMARY KEY, Ten_chuong_trinh NVARCHAR(200), So_hoc_trinh INT, So_ky_hoc INT, So_ky_toi_da INT);
 CREATE TABLE PLAN_ChuongTrinhDaoTaoChiTiet (
     ID_dt INT, ID_mon INT, STT_mon INT, Ky_thu INT, So_hoc_trinh FLOAT, He_so_diem FLOAT, Kien_thuc INT,
+    Nhom_tu_chon_chung INT,
     Nhom_tu_chon INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
 );
 CREATE TABLE HT_ThamSoHeThong (ID_nhom NVARCHAR(10), ID_tham_so NVARCHAR(100), Gia_tri NVARCHAR(100), Active INT, ThongTu_QuyChe NVARCHAR(20));
@@ -103,3 +106,9 @@ CREATE TABLE MARK_DiemRenLuyen (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ton
 CREATE TABLE MARK_XepLoaiRenLuyen (Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Diem_thuong FLOAT);
 CREATE TABLE STU_KyLuat (ID_sv INT, Hoc_vu BIT, Muc_xu_ly INT, Ngay_ky_luat DATETIME);
 CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ky_dang_ky INT, So_tin_chi FLOAT);
+
+-- Diem_Bussines summaries (issue 11): elective-group quotas read by Kiem_tra_diem_mon_nhom_tu_chon.
+CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChon (ID_dt INT, Nhom_tu_chon INT, So_mon_tu_chon INT, So_mon_dang_ky INT, So_tin_chi_tu_chon FLOAT);
+CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChonChung (ID_dt INT, Nhom_tu_chon_chung INT, So_nhom_tu_chon INT, So_nhom_tu_chon_dang_ky INT, So_tin_chi_nhom FLOAT);
+CREATE TABLE MARK_DiemThuong_ToanKhoa (ID_sv INT, Diem_thuong FLOAT);
+CREATE TABLE STU_DanhSach (ID_sv INT, ID_lop INT);

@@ -1,0 +1,2 @@
+SELECT d.ID_mon, m.Ky_hieu, m.Ten_mon, ct.So_hoc_trinh, t.Hoc_ky_thi AS Hoc_ky, t.Nam_hoc_thi AS Nam_hoc, t.Lan_thi, t.Diem_thi, t.TBCMH, t.Diem_chu, t.Diem_so, t.Ghi_chu FROM MARK_Diem d JOIN MARK_MonHoc m ON m.ID_mon = d.ID_mon LEFT JOIN PLAN_ChuongTrinhDaoTaoChiTiet ct ON ct.ID_dt = d.ID_dt AND ct.ID_mon = d.ID_mon JOIN MARK_DiemThi t ON t.ID_diem_thi = (SELECT b.ID_diem_thi FROM MARK_DiemThi b WHERE b.ID_diem = d.ID_diem ORDER BY b.TBCMH DESC, b.Lan_thi LIMIT 1)
+WHERE d.ID_sv = @ID_sv AND (@ID_dv = '' OR d.ID_dv = @ID_dv) ORDER BY d.Nam_hoc, d.Hoc_ky, ct.STT_mon;

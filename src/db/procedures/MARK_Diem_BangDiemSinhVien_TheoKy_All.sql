@@ -1,0 +1,2 @@
+SELECT d.ID_mon, m.Ky_hieu, m.Ten_mon, ct.So_hoc_trinh, t.Hoc_ky_thi AS Hoc_ky, t.Nam_hoc_thi AS Nam_hoc, t.Lan_thi, t.Diem_thi, t.TBCMH, t.Diem_chu, t.Diem_so, t.Ghi_chu FROM MARK_Diem d JOIN MARK_MonHoc m ON m.ID_mon = d.ID_mon LEFT JOIN PLAN_ChuongTrinhDaoTaoChiTiet ct ON ct.ID_dt = d.ID_dt AND ct.ID_mon = d.ID_mon JOIN MARK_DiemThi t ON t.ID_diem = d.ID_diem
+WHERE d.ID_sv = @ID_sv ORDER BY t.Nam_hoc_thi, t.Hoc_ky_thi, ct.STT_mon, t.Lan_thi;

@@ -1,0 +1,4 @@
+SELECT ct.ID_mon, m.Ky_hieu, m.Ten_mon, ct.So_hoc_trinh, ct.Ky_thu FROM PLAN_ChuongTrinhDaoTaoChiTiet ct JOIN MARK_MonHoc m ON m.ID_mon = ct.ID_mon
+WHERE ct.ID_dt = @ID_dt AND IFNULL(ct.Tu_chon, 0) = 0 AND IFNULL(ct.Nhom_tu_chon, 0) = 0 AND (@Ky_thu = 0 OR ct.Ky_thu <= @Ky_thu)
+  AND NOT EXISTS (SELECT 1 FROM MARK_Diem d JOIN MARK_DiemThi t ON t.ID_diem = d.ID_diem WHERE d.ID_sv = @ID_sv AND d.ID_mon = ct.ID_mon)
+ORDER BY ct.Ky_thu, ct.STT_mon;
