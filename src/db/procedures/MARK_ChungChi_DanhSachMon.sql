@@ -1,0 +1,1 @@
+SELECT cc.ID_chung_chi, cc.ID_mon, m.Ky_hieu, m.Ten_mon, ct.So_hoc_trinh FROM MARK_ChungChiMon cc JOIN MARK_MonHoc m ON m.ID_mon = cc.ID_mon LEFT JOIN PLAN_ChuongTrinhDaoTaoChiTiet ct ON ct.ID_dt = @ID_dt AND ct.ID_mon = cc.ID_mon WHERE cc.ID_chung_chi = @ID_chung_chi AND (@ID_dt = 0 OR ct.ID_dt IS NOT NULL);

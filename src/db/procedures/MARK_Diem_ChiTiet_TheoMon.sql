@@ -1,0 +1,3 @@
+SELECT d.ID_diem, d.ID_sv, d.ID_mon, m.Ky_hieu, m.Ten_mon, d.Hoc_ky, d.Nam_hoc, t.Lan_thi, t.Hoc_ky_thi, t.Nam_hoc_thi, t.Diem_thi, t.TBCMH, t.Diem_so, t.Diem_chu, t.Ghi_chu, ct.So_hoc_trinh
+FROM MARK_Diem d JOIN MARK_MonHoc m ON m.ID_mon = d.ID_mon LEFT JOIN MARK_DiemThi t ON t.ID_diem = d.ID_diem LEFT JOIN PLAN_ChuongTrinhDaoTaoChiTiet ct ON ct.ID_dt = d.ID_dt AND ct.ID_mon = d.ID_mon
+WHERE d.ID_sv = @ID_sv AND (@ID_dv = '' OR d.ID_dv = @ID_dv) AND d.ID_mon = @ID_mon AND (@Hoc_ky = 0 OR d.Hoc_ky = @Hoc_ky) AND (@Nam_hoc = '' OR d.Nam_hoc = @Nam_hoc) AND (@Ky_phu = 0 OR IFNULL(t.Ky_phu_thi, 0) = @Ky_phu) ORDER BY d.Nam_hoc, d.Hoc_ky, m.Ky_hieu, t.Lan_thi;

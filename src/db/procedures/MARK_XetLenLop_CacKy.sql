@@ -1,0 +1,1 @@
+SELECT x.ID_sv, sv.Ma_sv, sv.Ho_ten, l.Ten_lop, x.Hoc_ky, x.Nam_hoc, x.Muc_canh_bao_ky, x.Lan_canh_bao, x.Lan_canh_bao_hd, x.Thoi_hoc, x.Ly_do FROM MARK_XetLenLop x JOIN STU_HoSoSinhVien sv ON sv.ID_sv = x.ID_sv LEFT JOIN STU_Lop l ON l.ID_lop = sv.ID_lop WHERE ',' || REPLACE(@ID_lops, ' ', '') || ',' LIKE '%,' || sv.ID_lop || ',%' ORDER BY sv.Ma_sv, x.Nam_hoc, x.Hoc_ky;

@@ -1,0 +1,1 @@
+SELECT sv.ID_sv, sv.Ma_sv, sv.Ho_ten, l.Ten_lop, COUNT(x.ID_sv) AS So_lan_xet, MAX(x.Lan_canh_bao) AS Lan_canh_bao FROM STU_HoSoSinhVien sv LEFT JOIN STU_Lop l ON l.ID_lop = sv.ID_lop LEFT JOIN MARK_XetLenLop x ON x.ID_sv = sv.ID_sv WHERE ',' || REPLACE(@ID_lops, ' ', '') || ',' LIKE '%,' || sv.ID_lop || ',%' GROUP BY sv.ID_sv ORDER BY sv.Ma_sv;

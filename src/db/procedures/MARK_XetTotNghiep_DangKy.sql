@@ -1,0 +1,1 @@
+SELECT x.ID_sv, sv.Ma_sv, sv.Ho_ten, l.Ten_lop, x.Dot_xet FROM MARK_XetTotNghiepDangKy x JOIN STU_HoSoSinhVien sv ON sv.ID_sv = x.ID_sv LEFT JOIN STU_Lop l ON l.ID_lop = sv.ID_lop WHERE ',' || REPLACE(@ID_lops, ' ', '') || ',' LIKE '%,' || sv.ID_lop || ',%' ORDER BY sv.Ma_sv;
