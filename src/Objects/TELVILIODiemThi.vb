@@ -119,10 +119,11 @@ Namespace Global.TELVILIO.Objects
             Return 0
         End Function
 
-        Private Function Notes(ByVal d As TELVILIODiemThi, ByRef Ghi_chu As String, ByRef Diem_chu As String, ByRef Thanh_phan As String) As Double
+        ''' <summary>The attempt's TBCMH; gives back what keeps it from counting: its exam parts below the pass mark ("Ten: Diem"), its exam note and its note ("" when none).</summary>
+        Private Function Notes(ByVal d As TELVILIODiemThi, ByRef Thanh_phan_truot As String, ByRef Ghi_chu_thi As String, ByRef Ghi_chu As String) As Double
             If d Is Nothing Then Return -1
-            Ghi_chu = d.Ghi_chu : Diem_chu = d.Diem_chu
-            Thanh_phan = String.Join("; ", d.dsDiemThanhPhanThi.Cast(Of TELVILIODiemThanhPhanThi).Select(Function(t) t.Ten_thanh_phan & ": " & t.Diem))
+            Thanh_phan_truot = String.Join("; ", d.dsDiemThanhPhanThi.Cast(Of TELVILIODiemThanhPhanThi).Where(Function(t) Not t.Dat).Select(Function(t) t.Ten_thanh_phan & ": " & t.Diem))
+            Ghi_chu_thi = d.Ghi_chu_thi : Ghi_chu = d.Ghi_chu
             Return d.TBCMH
         End Function
 
@@ -200,9 +201,9 @@ Namespace Global.TELVILIO.Objects
         Public Function Ghi_chu_lan_TH(ByVal Lan_thi As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, Optional ByVal Ky_dang_ky As Integer = 0, Optional ByVal Ky_phu As Boolean = False) As String
             Return GC(Max(Hoc_ky, Nam_hoc, Ky_dang_ky, Lan_thi))
         End Function
-        ''' <summary>TBCMH of the best attempt up to Lan_thi; gives back its note, letter and exam-component marks.</summary>
-        Public Function TBCMH_lan_TH_ThanhPhanThi(ByRef Ghi_chu As String, ByRef Diem_chu As String, ByRef Thanh_phan As String, ByVal Lan_thi As Integer, Optional ByVal Hoc_ky As Integer = 0, Optional ByVal Nam_hoc As String = "", Optional ByVal Ky_dang_ky As Integer = 0, Optional ByVal Ky_phu As Boolean = False, Optional ByVal Ghi_chu_khong_tinh_diem As String = "") As Double
-            Return Notes(Max(Hoc_ky, Nam_hoc, Ky_dang_ky, Lan_thi, Ghi_chu_khong_tinh_diem), Ghi_chu, Diem_chu, Thanh_phan)
+        ''' <summary>TBCMH of the best attempt up to Lan_thi, with what keeps it from counting (see Notes).</summary>
+        Public Function TBCMH_lan_TH_ThanhPhanThi(ByRef Thanh_phan_truot As String, ByRef Ghi_chu_thi As String, ByRef Ghi_chu As String, ByVal Lan_thi As Integer, Optional ByVal Hoc_ky As Integer = 0, Optional ByVal Nam_hoc As String = "", Optional ByVal Ky_dang_ky As Integer = 0, Optional ByVal Ky_phu As Boolean = False, Optional ByVal Ghi_chu_khong_tinh_diem As String = "") As Double
+            Return Notes(Max(Hoc_ky, Nam_hoc, Ky_dang_ky, Lan_thi, Ghi_chu_khong_tinh_diem), Thanh_phan_truot, Ghi_chu_thi, Ghi_chu)
         End Function
 
         Public Function Diem_so_max(Optional ByVal Hoc_ky As Integer = 0, Optional ByVal Nam_hoc As String = "", Optional ByVal Xet_hoc_bong As Boolean = False) As Double
@@ -241,8 +242,8 @@ Namespace Global.TELVILIO.Objects
             Hoc_ky_max = d.Hoc_ky_thi : Nam_hoc_max = d.Nam_hoc_thi : Ky_dang_ky_max = d.Ky_dang_ky : Diem_so_max = d.Diem_so
             Return d.TBCMH
         End Function
-        Public Function TBCMH_max_TongHop_ThanhPhanThi(ByRef Ghi_chu As String, ByRef Diem_chu As String, ByRef Thanh_phan As String, Optional ByVal Hoc_ky As Integer = 0, Optional ByVal Nam_hoc As String = "", Optional ByVal Ky_phu As Boolean = False, Optional ByVal Ghi_chu_khong_tinh_diem As String = "") As Double
-            Return Notes(Max(Hoc_ky, Nam_hoc, 0, 0, Ghi_chu_khong_tinh_diem), Ghi_chu, Diem_chu, Thanh_phan)
+        Public Function TBCMH_max_TongHop_ThanhPhanThi(ByRef Thanh_phan_truot As String, ByRef Ghi_chu_thi As String, ByRef Ghi_chu As String, Optional ByVal Hoc_ky As Integer = 0, Optional ByVal Nam_hoc As String = "", Optional ByVal Ky_phu As Boolean = False, Optional ByVal Ghi_chu_khong_tinh_diem As String = "") As Double
+            Return Notes(Max(Hoc_ky, Nam_hoc, 0, 0, Ghi_chu_khong_tinh_diem), Thanh_phan_truot, Ghi_chu_thi, Ghi_chu)
         End Function
         Public Function Diem_so_min_TongHop() As Double
             Return So(Min())
