@@ -226,7 +226,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function CheckExist_DiemThanhPhan_ImportDulieu(ByVal ID_diem As Integer, ByVal ID_thanh_phan As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, ByVal Ky_dang_ky As Integer) As Integer
-            Return CInt(Gia_tri("MARK_DiemThanhPhan_CheckExist", P("@ID_diem", ID_diem, "@ID_thanh_phan", ID_thanh_phan, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc, "@Ky_dang_ky", Ky_dang_ky)))
+            Return CInt(Gia_tri("MARK_DiemThanhPhan_CheckExist_Ky", P("@ID_diem", ID_diem, "@ID_thanh_phan", ID_thanh_phan, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc, "@Ky_dang_ky", Ky_dang_ky)))
         End Function
 
         Public Function ThemMoi_TELVILIODiemThanhPhan(ByVal ID_diem As Integer, ByVal objDiemThanhPhan As TELVILIODiemThanhPhan, ByVal ID_mon As Integer, ByVal ID_sv As String, ByVal UserName As String, ByVal Chuc_nang As Integer) As Integer

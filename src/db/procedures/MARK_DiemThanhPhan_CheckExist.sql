@@ -1,1 +1,1 @@
-SELECT COUNT(*) FROM MARK_DiemThanhPhan WHERE ID_diem = @ID_diem AND ID_thanh_phan = @ID_thanh_phan AND Hoc_ky = @Hoc_ky AND Nam_hoc = @Nam_hoc AND IFNULL(Ky_phu, 0) = @Ky_dang_ky AND (@Lan_thi_TP IS NULL OR IFNULL(Lan_thi, 0) = @Lan_thi_TP);
+SELECT COUNT(*) FROM MARK_DiemThanhPhan WHERE ID_diem = @ID_diem AND ID_thanh_phan = @ID_thanh_phan AND Hoc_ky = @Hoc_ky AND Nam_hoc = @Nam_hoc AND IFNULL(Ky_phu, 0) = @Ky_dang_ky AND IFNULL(Lan_thi, 0) = @Lan_thi_TP;
