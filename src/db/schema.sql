@@ -70,7 +70,7 @@ CREATE TABLE MARK_ThanhPhanThi (
 );
 CREATE TABLE MARK_ThanhPhanThi_Lop (
     ID_dv NVARCHAR(10), Hoc_ky INT, Nam_hoc NVARCHAR(20), ID_lop INT, ID_lop_tc INT, ID_mon INT, Ky_dang_ky INT,
-    ID_thanh_phan_thi INT, Ty_le FLOAT, Nhom INT, Ty_le_nhom FLOAT
+    ID_thanh_phan_thi INT, Ty_le FLOAT, Nhom INT, Ty_le_nhom FLOAT, Diem_toi_da FLOAT, DiemDatTu FLOAT, ThiLai_KeThuaDiemDat BIT
 );
 CREATE TABLE MARK_DiemQuyDoi (
     ID_xep_loai INT, Xep_loai NVARCHAR(50), Diem_chu NVARCHAR(5), Tu_diem FLOAT, Den_diem FLOAT,
