@@ -224,8 +224,12 @@ Namespace Global.TELVILIO.Objects
         Public Function Diem_chu_max_KyNam(ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As String
             Return Chu(Max_KyNam(Hoc_ky, Nam_hoc))
         End Function
-        Public Function Diem_TBCMH_max_KyNam(ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As Double
-            Return TB(Max_KyNam(Hoc_ky, Nam_hoc))
+        ''' <summary>Term and year of the best attempt, into Hoc_ky and Nam_hoc: 0 when there is one, else -1.</summary>
+        Public Function Diem_TBCMH_max_KyNam(ByRef Hoc_ky As Integer, ByRef Nam_hoc As String) As Integer
+            Dim d As TELVILIODiemThi = Max(0, "")
+            If d Is Nothing Then Return -1
+            Hoc_ky = d.Hoc_ky_thi : Nam_hoc = d.Nam_hoc_thi
+            Return 0
         End Function
 
         Public Function Diem_so_max_TongHop(Optional ByVal Hoc_ky As Integer = 0, Optional ByVal Nam_hoc As String = "", Optional ByVal Ky_dang_ky As Integer = 0, Optional ByVal Ky_phu As Boolean = False) As Double

@@ -265,12 +265,17 @@ Public Class DiemTests
         Assert.Equal(0, s.Tim_idx(100))
         Assert.Equal(1, s.Tim_idx_hoc_ky("11", 100))
         Assert.Equal(1, s.Tim_idx_Diem_Max("11", 100))
+        Assert.Equal(1, s.Tim_idx_Diem_Max_Old("11", 100))
         Assert.Equal(2, s.Tim_idx_ky("10", 101, 2, NH))
         Assert.Equal(2, s.Tim_idx_hocky("10", 101, 2, NH))
         Assert.Equal(-1, s.Tim_idx_hocky("10", 101, 1, NH))
         Assert.Equal(2, s.Tim_idx_hoc_ky_XetLenLop("10", 101, 2, NH))
         Assert.Equal(0, s.Tim_idx_nam_hoc("10", 100, NH))
         Assert.Equal(-1, s.Tim_idx_nam_hoc("10", 100, "2023-2024"))
+        ' position of a subject in a certificate's subject list
+        TestDb.Run("INSERT INTO MARK_ChungChiMon (ID_chung_chi, ID_mon) VALUES (3, 100), (3, 101)")
+        Assert.Equal(1, s.Tim_idx_MonChungChi(101, 5, 3))
+        Assert.Equal(-1, s.Tim_idx_MonChungChi(101, 5, 4))
     End Sub
 
     Private Shared Function Bang(ByVal ParamArray rows()() As String) As DataTable
