@@ -185,7 +185,7 @@ Partial Public Class Diem_Bussines
                     ' by a comma; after indexes 0 and 3 it reads "0,3,". A row is applied only
                     ' while its index text is not found in that string, so a component named
                     ' again by a later row is not overwritten or counted again.
-                    If dsID_TP_chon.IndexOf(i_thanh_phan.ToString + ",") < 0 Then
+                    If ("," & dsID_TP_chon).IndexOf("," & i_thanh_phan.ToString + ",") < 0 Then
                         dsID_TP_chon += i_thanh_phan.ToString + ","
                         ' Ten_nhom and Chuyen_can stay as in the catalogue; only weights,
                         ' groups and coefficients come from the class row.
@@ -304,7 +304,7 @@ Partial Public Class Diem_Bussines
                     ' skipped.
                     c_thanh_phan_cha = dsThanhPhanThi.Tim_idx(dsBang.Rows(i)("ID_thanh_phan_thi"))
                     If c_thanh_phan_cha >= 0 Then
-                        If dsID_TP_chon.IndexOf(c_thanh_phan_cha.ToString + ",") < 0 Then
+                        If ("," & dsID_TP_chon).IndexOf("," & c_thanh_phan_cha.ToString + ",") < 0 Then
                             dsID_TP_chon += c_thanh_phan_cha.ToString + ","
                             dsThanhPhanThi.TELVILIOThanhPhanThi(c_thanh_phan_cha).Ty_le = dsBang.Rows(i)("Ty_le")
                             dsThanhPhanThi.TELVILIOThanhPhanThi(c_thanh_phan_cha).Nhom = dsBang.Rows(i)("Nhom")

@@ -108,6 +108,17 @@ Public Class DiemTests
     End Sub
 
     <Fact>
+    Public Sub AppliesEveryComponentTheClassChoseAmongTwelve()
+        For k As Integer = 4 To 12
+            TestDb.Run(String.Format("INSERT INTO MARK_ThanhPhanMon (ID_thanh_phan, STT, Ky_hieu, Ty_le, Chon_mac_dinh, Chuyen_can, Nhom, Ty_le_nhom) VALUES ({0}, {0}, 'T{0}', 5, 0, 0, 1, 30)", k))
+        Next
+        TestDb.Run("INSERT INTO MARK_ThanhPhanMon_Lop (ID_dv, Hoc_ky, Nam_hoc, ID_lop, ID_mon, ID_thanh_phan, Ty_le, Nhom, Ty_le_nhom) VALUES ('DV', 1, '2024-2025', 1, 101, 12, 30, 1, 30), ('DV', 1, '2024-2025', 1, 101, 2, 20, 1, 30)")
+        Dim d As New Diem_Bussines("DV", HK, NH, 101, "1", SinhVien(10))
+        Assert.Equal(2, d.So_thanh_phan_chon)
+        Assert.Equal("QT,T12", String.Join(",", d.DanhSachThanhPhanChon().Rows.Cast(Of DataRow).Select(Function(x) x("Ky_hieu"))))
+    End Sub
+
+    <Fact>
     Public Sub AddsAndRemovesLoadedRecords()
         Dim d As New Diem_Bussines("DV", HK, NH, 100, "1", SinhVien(10, 11))
         d.Add(New TELVILIODiem With {.ID_sv = "12", .ID_mon = 100})
