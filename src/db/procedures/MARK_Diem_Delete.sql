@@ -1,0 +1,1 @@
+DELETE FROM MARK_Diem WHERE ID_diem = @ID_diem;

@@ -1,0 +1,1 @@
+DELETE FROM PLAN_ThongTinChuongTrinhChiTiet WHERE ID_chuong_trinh = @ID_chuong_trinh;

@@ -1,0 +1,1 @@
+DELETE FROM STU_DanhSachCuuSinhVien WHERE ID_ds = @ID_ds;

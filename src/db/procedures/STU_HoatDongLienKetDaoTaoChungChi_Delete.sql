@@ -1,0 +1,1 @@
+DELETE FROM STU_HoatDongLienKetDaoTaoChungChi WHERE ID_hoat_dong = @ID_hoat_dong;

@@ -1,0 +1,1 @@
+DELETE FROM STU_QuanLyCCCD WHERE Id_Cccd = @Id_Cccd;

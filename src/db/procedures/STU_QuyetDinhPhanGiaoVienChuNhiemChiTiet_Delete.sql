@@ -1,0 +1,1 @@
+DELETE FROM STU_QuyetDinhPhanGiaoVienChuNhiemChiTiet WHERE ID_qd = @ID_qd;

@@ -1,0 +1,1 @@
+DELETE FROM STU_QuyetDinhPhanGiaoVienChuNhiem WHERE ID_qd = @ID_qd;

@@ -1,0 +1,1 @@
+DELETE FROM STU_QuyetDinhThanhLapLop WHERE ID_qd = @ID_qd;

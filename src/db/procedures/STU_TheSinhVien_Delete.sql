@@ -1,0 +1,1 @@
+DELETE FROM STU_TheSinhVien WHERE ID_sv = @ID_sv;

@@ -1,0 +1,1 @@
+DELETE FROM STU_ThongKeSinhVienIelts WHERE ID = @ID;

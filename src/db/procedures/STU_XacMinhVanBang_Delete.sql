@@ -1,0 +1,1 @@
+DELETE FROM STU_XacMinhVanBang WHERE ID_van_bang = @ID_van_bang;
