@@ -11,7 +11,15 @@ CREATE TABLE STU_HoSoSinhVien (
     Ma_sv NVARCHAR(20),
     Ho_ten NVARCHAR(100),
     Ngay_sinh DATETIME,
-    ID_lop INT
+    ID_lop INT,
+    Nam_nhap_hoc INT,
+    ID_doi_tuong_TS INT,
+    ID_he INT,
+    Noi_tinh BIT,
+    Dien_thoai NVARCHAR(20),
+    Email NVARCHAR(100),
+    Facebook NVARCHAR(100),
+    Ngay_nhap_hoc DATETIME
 );
 
 CREATE TABLE STU_BaoHiem (
@@ -24,3 +32,50 @@ CREATE TABLE STU_BaoHiem (
     Ma_sv_doi_tac NVARCHAR(20),
     UNIQUE (ID_sv, Nam_hoc)
 );
+
+-- ChotTienDienNuoc, ChotTienPhong, DanhMucThietBiPhong, ThietBiPhong_YeuCauSua, DanhSachDangKyVeSinh,
+-- BienLaiThuKhac, TongHopKhoanThuNhapTruong, ChiTieuNganh, XacDinhChiTieuTuyenSinh(ThacSi), GiayTo,
+-- GiayToNhapHoc, DanhSachGiayToIn, GiayToNop, GoiNhapHoc_New
+CREATE TABLE KTX_Phong (ID_phong_ktx INT PRIMARY KEY, Ten_phong NVARCHAR(50), Don_gia_thang FLOAT);
+CREATE TABLE KTX_DienNuoc (ID_phong_ktx INT, Ngay_ghi DATETIME, Tien_dien FLOAT, Tien_nuoc FLOAT);
+CREATE TABLE KTX_ChotTienDienNuoc (
+    ID_phong_ktx INT, Thang INT, Nam INT, Ngay_chot DATETIME, Tien_dien FLOAT, Tien_nuoc FLOAT, Khoa BIT DEFAULT 0,
+    UNIQUE (ID_phong_ktx, Thang, Nam)
+);
+CREATE TABLE KTX_SinhVienPhong (ID_sv INT, ID_phong_ktx INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ngay_vao DATETIME);
+CREATE TABLE KTX_ChotTienPhong (
+    ID_sv INT, ID_phong_ktx INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Tu_ngay_thu DATETIME, Ngay_chot DATETIME,
+    So_thang INT, So_tien FLOAT, Khoa BIT DEFAULT 0,
+    UNIQUE (ID_sv, Hoc_ky, Nam_hoc)
+);
+CREATE TABLE KTX_ThietBi (ID_thiet_bi INT PRIMARY KEY, Ten_thiet_bi NVARCHAR(100));
+CREATE TABLE KTX_ThietBiPhong (ID_phong_ktx INT, ID_thiet_bi INT, So_luong INT);
+CREATE TABLE KTX_ThietBiPhong_YeuCauSua (
+    ID_yeu_cau INTEGER PRIMARY KEY, ID_phong_ktx INT, ID_thiet_bi INT, Ngay_yeu_cau DATETIME,
+    Noi_dung NVARCHAR(500), Da_sua BIT
+);
+CREATE TABLE KTX_DangKyVeSinh (ID_dot_ve_sinh INT, ID_sv INT, Hoan_thanh BIT DEFAULT 0);
+CREATE TABLE dmThuChi (ID_thu_chi INT PRIMARY KEY, Ten_thu_chi NVARCHAR(100), Nhap_hoc BIT);
+CREATE TABLE STU_BienLaiThu (
+    ID_bien_lai INTEGER PRIMARY KEY, So_bien_lai NVARCHAR(20), ID_sv INT, Ngay_thu DATETIME,
+    Hoc_ky INT, Nam_hoc NVARCHAR(20), Nguoi_thu NVARCHAR(100)
+);
+CREATE TABLE STU_BienLaiThuChiTiet (ID_bien_lai INT, ID_thu_chi INT, So_tien FLOAT);
+CREATE TABLE TS_ChiTieuNganh (ID_chi_tieu INTEGER PRIMARY KEY, ID_nganh INT, Nam_tuyen_sinh INT, Chi_tieu INT);
+CREATE TABLE TS_ChiTieuTuyenSinh (
+    Id_chi_tieu INTEGER PRIMARY KEY, Thac_si BIT, Nam_tuyen_sinh INT, ID_nganh INT, Chi_tieu INT, Ghi_chu NVARCHAR(200)
+);
+CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100));
+CREATE TABLE STU_DanhSach (ID_sv INT, ID_lop INT);
+CREATE TABLE STU_GiayTo (ID_giay_to INTEGER PRIMARY KEY, Ma_giay_to NVARCHAR(20), Ten_giay_to NVARCHAR(200), Phai_nop BIT);
+CREATE TABLE STU_GiayToNamHe (
+    ID_giay_to INT, Nam_nhap_hoc INT, ID_he INT, ID_doi_tuong_ts INT,
+    UNIQUE (ID_giay_to, Nam_nhap_hoc, ID_he, ID_doi_tuong_ts)
+);
+CREATE TABLE STU_HoSoNop (
+    ID_sv INT, ID_giay_to INT, Ban_chinh BIT, Ban_sao BIT, Ghi_chu_nop NVARCHAR(200),
+    UNIQUE (ID_sv, ID_giay_to)
+);
+CREATE TABLE STU_GiayToIn (ID_sv INT, Ten_giay_in NVARCHAR(200), So_luong INT);
+CREATE TABLE STU_KhoanNopGiayBao (Nam_nhap_hoc INT, ID_he INT, ID_thu_chi INT, So_tien FLOAT);
+CREATE TABLE STU_DangKyHoc (ID_sv INT PRIMARY KEY, ID_nganh INT, Ngay_dang_ky DATETIME);

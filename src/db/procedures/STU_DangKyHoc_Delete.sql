@@ -1,0 +1,1 @@
+DELETE FROM STU_DangKyHoc WHERE ID_sv = @ID_sv;

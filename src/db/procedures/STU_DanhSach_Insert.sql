@@ -1,0 +1,1 @@
+INSERT INTO STU_DanhSach (ID_sv, ID_lop) VALUES (@ID_sv, @ID_lop);

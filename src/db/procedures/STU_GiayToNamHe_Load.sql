@@ -1,0 +1,4 @@
+SELECT g.ID_giay_to, g.Ma_giay_to, g.Ten_giay_to, g.Phai_nop
+FROM STU_GiayToNamHe n JOIN STU_GiayTo g ON g.ID_giay_to = n.ID_giay_to
+WHERE n.Nam_nhap_hoc = @Nam_nhap_hoc AND n.ID_he = @He_ts AND n.ID_doi_tuong_ts = @ID_doi_tuong_ts
+ORDER BY g.Ma_giay_to;

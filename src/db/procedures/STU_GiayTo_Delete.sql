@@ -1,0 +1,1 @@
+DELETE FROM STU_GiayTo WHERE ID_giay_to = @ID_giay_to;

@@ -1,0 +1,1 @@
+DELETE FROM TS_ChiTieuNganh WHERE ID_chi_tieu = @ID_chi_tieu;
