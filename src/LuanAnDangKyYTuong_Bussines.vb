@@ -54,8 +54,8 @@ Public Class LuanAnDangKyYTuong_Bussines
                 R("ID_luan_an_y_tuong") = KTB.ID_Luan_An_Y_Tuong
                 R("Ma_luan_an_VN") = KTB.Ma_Luan_An_VN
                 R("Ten_luan_an_VN") = KTB.Ten_Luan_An_VN
-                R("Ho_ten_cb1") = KTB.Ho_ten_cb2
-                R("Ho_ten_cb2") = KTB.Ho_ten_cb1
+                R("Ho_ten_cb1") = KTB.Ho_ten_cb1
+                R("Ho_ten_cb2") = KTB.Ho_ten_cb2
                 R("Noi_dung_tom_tat") = KTB.Noi_Dung_Tom_Tat
                 R("Nhan_xet_y_tuong") = KTB.Nhan_xet_y_tuong
                 R("Duyet") = KTB.Duyet

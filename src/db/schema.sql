@@ -24,3 +24,195 @@ CREATE TABLE STU_BaoHiem (
     Ma_sv_doi_tac NVARCHAR(20),
     UNIQUE (ID_sv, Nam_hoc)
 );
+
+-- DanhSachHoiDong, DanhSachHoiDongDeCuong, DanhSachHoiDongPhanBien, DanhSachHoiThaoCapKhoa, DanhSachHoiThaoCapTruong,
+-- HoiDongThayDoiTenDeTai, LuanAnDangKyYTuong, ThongTinLuanAn, NopThuVien, KetQuaRaSoat, DeTai_Business, DanhSachDeTaiTotNghiep
+
+CREATE TABLE STU_DanhSachHoiDongDeCuong (
+    ID_hoi_dong INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    ID_lop INT,
+    Lan INT
+);
+
+CREATE TABLE STU_DanhSachHoiDongDeCuongChiTiet (
+    ID_hoi_dong_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_danh NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiDongPhanBien (
+    ID_hoi_dong INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    ID_lop INT,
+    Lan INT
+);
+
+CREATE TABLE STU_DanhSachHoiDongPhanBienChiTiet (
+    ID_hoi_dong_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_danh NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiThaoCapKhoa (
+    ID_hoi_thao INTEGER PRIMARY KEY,
+    Ten_hoi_thao NVARCHAR(200),
+    ID_lop INT,
+    Lan INT
+);
+
+CREATE TABLE STU_DanhSachHoiThaoCapKhoaChiTiet (
+    ID_hoi_thao_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_thao INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Vai_tro NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiThaoCapTruong (
+    ID_hoi_thao INTEGER PRIMARY KEY,
+    Ten_hoi_thao NVARCHAR(200),
+    ID_lop INT,
+    Lan INT
+);
+
+CREATE TABLE STU_DanhSachHoiThaoCapTruongChiTiet (
+    ID_hoi_thao_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_thao INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Vai_tro NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiDong (
+    ID_hoi_dong INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    ID_lop INT,
+    Nam INT,
+    Lan INT,
+    isThacSy BIT
+);
+
+CREATE TABLE STU_DanhSachHoiDongChiTiet (
+    ID_hoi_dong_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_danh NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiDongDeTai (
+    ID_hoi_dong_de_tai INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    ID_de_tai INT,
+    Danh_gia FLOAT
+);
+
+CREATE TABLE STU_DanhSachHoiDongDeTaiChiTiet (
+    ID_hoi_dong_de_tai_ct INTEGER PRIMARY KEY,
+    ID_hoi_dong_de_tai INT,
+    Ma_cb NVARCHAR(20),
+    Danh_gia FLOAT
+);
+
+CREATE TABLE STU_HoiDongThayDoiTenDeTai (
+    ID_hoi_dong INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    ID_de_tai INT,
+    Ten_de_tai_moi NVARCHAR(500)
+);
+
+CREATE TABLE STU_HoiDongThayDoiTenDeTaiChiTiet (
+    ID_hoi_dong_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_danh NVARCHAR(50)
+);
+
+CREATE TABLE STU_LuanAnYTuong (
+    ID_luan_an_y_tuong INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ma_luan_an_VN NVARCHAR(50), Ten_luan_an_VN NVARCHAR(500),
+    Ma_luan_an_EN NVARCHAR(50), Ten_luan_an_EN NVARCHAR(500),
+    Noi_dung_tom_tat NVARCHAR(4000),
+    Ma_cb1 NVARCHAR(20), Ho_ten_cb1 NVARCHAR(100), Don_vi_cb1 NVARCHAR(200), Email_cb1 NVARCHAR(100), SDT_cb1 NVARCHAR(20),
+    Ma_cb2 NVARCHAR(20), Ho_ten_cb2 NVARCHAR(100), Don_vi_cb2 NVARCHAR(200), Email_cb2 NVARCHAR(100), SDT_cb2 NVARCHAR(20),
+    Nhan_xet_y_tuong NVARCHAR(4000),
+    Duyet BIT
+);
+
+CREATE TABLE STU_ThongTinLuanAn (
+    ID_luan_an INTEGER PRIMARY KEY,
+    ID_sv INT,
+    ID_luan_an_y_tuong INT,
+    Ten_luan_an_VN NVARCHAR(500),
+    Ten_luan_an_EN NVARCHAR(500),
+    Ma_cb1 NVARCHAR(20),
+    Ma_cb2 NVARCHAR(20)
+);
+
+CREATE TABLE STU_ThongTinLuanAnSua (
+    ID_sua INTEGER PRIMARY KEY,
+    ID_luan_an INT,
+    Loai INT,
+    Ten_luan_an_VN NVARCHAR(500),
+    Ten_luan_an_EN NVARCHAR(500),
+    Ma_cb1 NVARCHAR(20),
+    Ma_cb2 NVARCHAR(20),
+    Ly_do NVARCHAR(1000),
+    Ngay_de_nghi DATETIME
+);
+
+CREATE TABLE STU_NopThuVien (
+    ID INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ngay_nop DATETIME,
+    Ghi_chu NVARCHAR(500)
+);
+
+CREATE TABLE STU_KetQuaRaSoat (
+    ID INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ket_qua NVARCHAR(1000),
+    Ngay_ra_soat DATETIME
+);
+
+CREATE TABLE STU_DeTai (
+    ID_de_tai INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ten_de_tai NVARCHAR(500),
+    Ma_cb NVARCHAR(20),
+    Dot_bao_ve INT,
+    Nam_bao_ve INT
+);
+
+CREATE TABLE STU_HoiDongBaoVe (
+    ID_hd INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    Dot_bao_ve INT,
+    Nam_bao_ve INT
+);
+
+CREATE TABLE STU_HoiDongBaoVeChiTiet (
+    ID_hd_chi_tiet INTEGER PRIMARY KEY,
+    ID_hd INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_vu NVARCHAR(50)
+);
+
+CREATE TABLE STU_DeTaiTotNghiep (
+    ID_de_tai INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ten_de_tai NVARCHAR(500),
+    Ma_cb NVARCHAR(20),
+    Nam_hoc NVARCHAR(20),
+    Lan_xet INT,
+    Duyet BIT,
+    Yeu_cau_doi_ten BIT
+);

@@ -48,7 +48,7 @@ Public Class DeTai_Business : Inherits TELVILIOGiangVien
     Public Function CheckExist_IDSV(ByVal ID_sv As Integer) As Boolean
         Try
             Dim obj_deTai_DA As New DeTai_DataAccess
-            obj_deTai_DA.CheckExist_IDSV(ID_sv)
+            Return obj_deTai_DA.CheckExist_IDSV(ID_sv)
 
         Catch ex As Exception
             Throw ex

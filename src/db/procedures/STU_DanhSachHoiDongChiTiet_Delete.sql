@@ -1,0 +1,1 @@
+DELETE FROM STU_DanhSachHoiDongChiTiet WHERE ID_hoi_dong = @ID_hoi_dong;

@@ -1,0 +1,1 @@
+DELETE FROM STU_DanhSachHoiDong WHERE ID_hoi_dong = @ID_hoi_dong;

@@ -1,0 +1,3 @@
+SELECT h.*, l.Ten_lop FROM STU_DanhSachHoiThaoCapTruong h LEFT JOIN STU_Lop l ON l.ID_lop = h.ID_lop
+WHERE h.Lan = @Lan AND ',' || REPLACE(@ID_lops, ' ', '') || ',' LIKE '%,' || h.ID_lop || ',%'
+ORDER BY l.Ten_lop, h.ID_hoi_thao;

@@ -1,0 +1,7 @@
+SELECT dt.*, sv.Ma_sv, sv.Ho_ten, l.Ten_lop
+FROM STU_DeTaiTotNghiep dt
+JOIN STU_HoSoSinhVien sv ON sv.ID_sv = dt.ID_sv
+JOIN STU_Lop l ON l.ID_lop = sv.ID_lop
+WHERE dt.Nam_hoc = @Nam_hoc AND dt.Lan_xet = @Lan_xet AND (@Da_duyet = 0 OR dt.Duyet = 1)
+  AND ',' || REPLACE(@ID_lops, ' ', '') || ',' LIKE '%,' || sv.ID_lop || ',%'
+ORDER BY l.Ten_lop, sv.Ma_sv;

@@ -1,0 +1,1 @@
+DELETE FROM STU_HoiDongBaoVeChiTiet WHERE ID_hd_chi_tiet = @ID_hd_chi_tiet;

@@ -1,0 +1,1 @@
+DELETE FROM STU_HoiDongBaoVe WHERE ID_hd = @ID_hd;

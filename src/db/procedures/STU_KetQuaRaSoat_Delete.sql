@@ -1,0 +1,1 @@
+DELETE FROM STU_KetQuaRaSoat WHERE ID = @ID;

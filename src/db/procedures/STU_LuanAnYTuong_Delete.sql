@@ -1,0 +1,1 @@
+DELETE FROM STU_LuanAnYTuong WHERE ID_luan_an_y_tuong = @ID_luan_an_y_tuong;

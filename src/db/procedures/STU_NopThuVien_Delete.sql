@@ -1,0 +1,1 @@
+DELETE FROM STU_NopThuVien WHERE ID = @ID;

@@ -1,0 +1,1 @@
+DELETE FROM STU_ThongTinLuanAn WHERE ID_luan_an = @ID_luan_an;
