@@ -1,0 +1,39 @@
+Imports TELVILIO.Bussines
+
+Public Class KiemTraDaoVanTests
+    Private Const Mo As String = "<a style='background-color: yellow'>"
+
+    Private Shared Function DeTai(ByVal ParamArray ten() As String) As DataTable
+        Dim dt As New DataTable
+        dt.Columns.Add("Ten_de_tai", GetType(String))
+        For Each t As String In ten
+            dt.Rows.Add(t)
+        Next
+        Return dt
+    End Function
+
+    Private Shared Function Dong(ByVal r As DataRow) As String
+        Return r("Ten_de_tai") & "|" & r("So_tu") & "|" & r("Phan_tram") & "|" & r("Length")
+    End Function
+
+    <Fact>
+    Public Sub HighlightsRunsOfTitleWordsFoundInTheTextAndScoresEachTitle()
+        Dim dt = New KiemTraDaoVan_Bussines().KiemTraDaoVan("He thong quan ly ky tuc xa.", 2, DeTai("Xay dung he thong quan ly", "Quan ly thu vien", "Ung dung di dong"), "", "")
+        Assert.Equal("Xay dung " & Mo & "he thong quan ly</a>|4|57|7", Dong(dt.Rows(0)))
+        Assert.Equal(Mo & "Quan ly</a> thu vien|2|29|7", Dong(dt.Rows(1)))
+        Assert.Equal("Ung dung di dong|0|0|7", Dong(dt.Rows(2)))
+    End Sub
+
+    <Fact>
+    Public Sub WithRelatedWordsOnlyTitlesHoldingOneAreChecked()
+        Dim dt = New KiemTraDaoVan_Bussines().KiemTraDaoVan("He thong quan ly ky tuc xa", 2, DeTai("Xay dung he thong quan ly", "Quan ly thu vien"), "thong", "")
+        Assert.Equal("4", dt.Rows(0)("So_tu"))
+        Assert.Equal("Quan ly thu vien|0|0|7", Dong(dt.Rows(1)))
+    End Sub
+
+    <Fact>
+    Public Sub AdjacentRunsShareOneHighlightAndThePercentStopsAt100()
+        Dim dt = New KiemTraDaoVan_Bussines().KiemTraDaoVan("he thong", 2, DeTai("He thong he thong"), "", "")
+        Assert.Equal(Mo & "He thong he thong</a>|4|100|2", Dong(dt.Rows(0)))
+    End Sub
+End Class
