@@ -20,8 +20,7 @@ Public Class DanhSachTraBangTotNghiep_Bussines
         Try
             arrTraBang = New ArrayList
             Dim objTraBang As New TraBangTotNghiep_DataAccess
-            ' CInt throws when the id text is not numeric, before any rows are read.
-            Dim dt As DataTable = objTraBang.HienThi_TELVILIOTraBangTotNghiep(CInt(ID_lops))
+            Dim dt As DataTable = objTraBang.HienThi_TELVILIOTraBangTotNghiep_Lop(ID_lops)
             Dim objSV As New TELVILIOTraBangTotNghiep
             For Each dr As DataRow In dt.Rows
                 objSV = Mapping(dr)
@@ -37,7 +36,7 @@ Public Class DanhSachTraBangTotNghiep_Bussines
         Try
             arrTraBang = New ArrayList
             Dim objTraBang As New TraBangTotNghiep_DataAccess
-            Dim dt As DataTable = objTraBang.HienThi_TELVILIOTraBangTotNghiep(CInt(ID_sv))
+            Dim dt As DataTable = objTraBang.HienThi_TELVILIOTraBangTotNghiep_SinhVien(CInt(ID_sv))
             Dim objSV As New TELVILIOTraBangTotNghiep
             For Each dr As DataRow In dt.Rows
                 objSV = Mapping(dr)
@@ -154,7 +153,7 @@ Public Class DanhSachTraBangTotNghiep_Bussines
     Public Function CheckExist_TraBangTotNghiep(ByVal Id_tra As Integer) As Boolean
         Try
             Dim objTraBang As New TraBangTotNghiep_DataAccess
-            objTraBang.CheckExist_TraBangTotNghiepSinhVien(Id_tra)
+            Return objTraBang.CheckExist_TraBangTotNghiepSinhVien(Id_tra)
 
         Catch ex As Exception
             Throw ex

@@ -1,0 +1,1 @@
+DELETE FROM STU_PhanLoaiHocBong WHERE ID_he = @ID_he AND Hoc_ky = @Hoc_ky AND Nam_hoc = @Nam_hoc AND ID_xep_loai_hb = @ID_xep_loai_hb;

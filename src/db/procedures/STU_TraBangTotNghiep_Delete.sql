@@ -1,0 +1,1 @@
+DELETE FROM STU_TraBangTotNghiep WHERE ID_tra = @ID_tra;

@@ -1,0 +1,1 @@
+SELECT IFNULL(MAX(ID_tra), 0) FROM STU_TraBangTotNghiep;

@@ -1,0 +1,1 @@
+SELECT ID_tra, ID_sv, Is_ktx, Is_tai_chinh, Is_thu_vien, Mo_ta, Thoi_gian_check_tai_chinh, Thoi_gian_check_thu_vien, Thoi_gian_import_ktx FROM STU_TraBangTotNghiep t WHERE ID_tra = @ID_tra;

@@ -1,0 +1,1 @@
+SELECT ID_tra, ID_sv, Is_ktx, Is_tai_chinh, Is_thu_vien, Mo_ta, Thoi_gian_check_tai_chinh, Thoi_gian_check_thu_vien, Thoi_gian_import_ktx FROM STU_TraBangTotNghiep t WHERE EXISTS (SELECT 1 FROM STU_HoSoSinhVien sv WHERE sv.ID_sv = t.ID_sv AND ',' || REPLACE(@ID_lops, ' ', '') || ',' LIKE '%,' || sv.ID_lop || ',%') ORDER BY ID_sv, ID_tra;

@@ -1,0 +1,1 @@
+UPDATE STU_TraBangTotNghiep SET ID_sv = @ID_sv, Is_ktx = @Is_ktx, Is_tai_chinh = @Is_tai_chinh, Is_thu_vien = @Is_thu_vien, Mo_ta = @Mo_ta, Thoi_gian_check_tai_chinh = @Thoi_gian_check_tai_chinh, Thoi_gian_check_thu_vien = @Thoi_gian_check_thu_vien, Thoi_gian_import_ktx = @Thoi_gian_import_ktx WHERE ID_tra = @ID_tra;
