@@ -34,11 +34,6 @@ CREATE TABLE STU_BaoHiem (
 );
 
 -- PhanLoaiHocBong_Bussines, XetTotNghiep_LanXet_Bussines, DanhSachTraBangTotNghiep_Bussines
-CREATE TABLE STU_He (
-    ID_he INT PRIMARY KEY,
-    Ten_he NVARCHAR(100)
-);
-
 CREATE TABLE STU_XepLoaiHocBong (
     ID_xep_loai_hb INT PRIMARY KEY,
     Xep_loai NVARCHAR(50)
