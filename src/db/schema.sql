@@ -24,3 +24,16 @@ CREATE TABLE STU_BaoHiem (
     Ma_sv_doi_tac NVARCHAR(20),
     UNIQUE (ID_sv, Nam_hoc)
 );
+
+-- BaoVeCoSo_*, XetDuyetCoSo_*, BaoVeDeCuong_*, BaoVeLuanAn_CapTruong_*, XetDuyetLuanAn_CapTruong_*, ChuyenDe1_*, ChuyenDe2_*,
+-- ChuyenDeTongQuan_* (stages sharing a table are told apart by Loai), ThamDinhLuanAn_Bussines, HoiThao_Bussines, XetDuyetBaoVeDeTai_Bussines
+CREATE TABLE STU_HoiDongBaoVeCoSo (Id_hoi_dong_bao_ve_co_so INTEGER PRIMARY KEY, Loai NVARCHAR(10), ID_sv INT, So_quyet_dinh NVARCHAR(50), Ngay_bao_ve DATETIME);
+CREATE TABLE STU_DanhGiaBaoVeCoSo (Id_danh_gia_bao_ve_co_so INTEGER PRIMARY KEY, Id_hoi_dong_bao_ve_co_so INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_HoiDongDeCuong (ID_y_tuong_hoi_dong_de_cuong INTEGER PRIMARY KEY, Loai NVARCHAR(10), ID_sv INT, So_quyet_dinh NVARCHAR(50), Ngay_bao_ve DATETIME);
+CREATE TABLE STU_DanhGiaDeCuong (ID_hoi_dong_danh_gia_de_cuong INTEGER PRIMARY KEY, ID_y_tuong_hoi_dong_de_cuong INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_HoiDongBaoVeTruong (ID_hoi_dong_bao_ve_truong INTEGER PRIMARY KEY, Loai NVARCHAR(10), ID_sv INT, So_quyet_dinh NVARCHAR(50), Ngay_bao_ve DATETIME);
+CREATE TABLE STU_DanhGiaBaoVeTruong (ID_hoi_dong_danh_gia_truong INTEGER PRIMARY KEY, ID_hoi_dong_bao_ve_truong INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_ChuyenDeHoiDong (ID_chuyen_de_hoi_dong INTEGER PRIMARY KEY, Loai NVARCHAR(10), ID_sv INT, So_quyet_dinh NVARCHAR(50), Ngay_bao_ve DATETIME);
+CREATE TABLE STU_ChuyenDeDanhGia (ID_chuyen_de_danh_gia INTEGER PRIMARY KEY, ID_chuyen_de_hoi_dong INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_ThamDinhLuanAn (ID_tham_dinh INTEGER PRIMARY KEY, ID_sv INT, Nguoi_tham_dinh NVARCHAR(100), Ket_luan NVARCHAR(50), Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_HoiThao (ID_hoi_thao INTEGER PRIMARY KEY, ID_sv INT, Ten_hoi_thao NVARCHAR(200), Ngay_to_chuc DATETIME);

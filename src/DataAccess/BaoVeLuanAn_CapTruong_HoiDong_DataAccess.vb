@@ -1,0 +1,45 @@
+Imports System.Data.SqlClient
+Imports TELVILIO.Objects
+Imports TELVILIOConnect
+
+Namespace Global.TELVILIO.DataAccess
+    Public Class BaoVeLuanAn_CapTruong_HoiDong_DataAccess
+        Private Function Luu(ByVal sp As String, ByVal obj As TELVILIOBaoVeLuanAn_CapTruong_HoiDong, ByVal Loai As String) As Integer
+            Dim prms(4) As SqlParameter
+            prms(0) = New SqlParameter("@ID_hoi_dong_bao_ve_truong", obj.ID_hoi_dong_bao_ve_truong)
+            prms(1) = New SqlParameter("@ID_sv", obj.ID_sv)
+            prms(2) = New SqlParameter("@So_quyet_dinh", If(obj.So_quyet_dinh, ""))
+            prms(3) = New SqlParameter("@Ngay_bao_ve", obj.Ngay_bao_ve)
+            prms(4) = New SqlParameter("@Loai", Loai)
+            Return Connect.ExecuteSP(sp, prms)
+        End Function
+
+        Private Function Thamso(ByVal Ten As String, ByVal GiaTri As Object, ByVal Loai As String) As SqlParameter()
+            Return {New SqlParameter("@" & Ten, GiaTri), New SqlParameter("@Loai", Loai)}
+        End Function
+
+        Public Function BaoVeLuanAn_CapTruong_HoiDong_Insert(ByVal obj As TELVILIOBaoVeLuanAn_CapTruong_HoiDong) As Integer
+            Return Luu("STU_HoiDongBaoVeTruong_Insert", obj, "BaoVe")
+        End Function
+
+        Public Function BaoVeLuanAn_CapTruong_HoiDong_Update(ByVal obj As TELVILIOBaoVeLuanAn_CapTruong_HoiDong) As Integer
+            Return Luu("STU_HoiDongBaoVeTruong_Update", obj, "BaoVe")
+        End Function
+
+        Public Function BaoVeLuanAn_CapTruong_HoiDong_Delete(ByVal ID_hoi_dong_bao_ve_truong As Integer) As Integer
+            Return Connect.ExecuteSP("STU_HoiDongBaoVeTruong_Delete", Thamso("ID_hoi_dong_bao_ve_truong", ID_hoi_dong_bao_ve_truong, "BaoVe"))
+        End Function
+
+        Public Function BaoVeLuanAn_CapTruong_HoiDong_Load_TheoSinhVien(ByVal ID_sv As String) As DataTable
+            Return Connect.SelectTableSP("STU_HoiDongBaoVeTruong_Load_TheoSinhVien", Thamso("ID_sv", ID_sv, "BaoVe"))
+        End Function
+
+        Public Function BaoVeLuanAn_CapTruong_Load(ByVal ID_sv As String) As DataTable
+            Return Connect.SelectTableSP("STU_HoiDongBaoVeTruong_LoadKetQua", Thamso("ID_sv", ID_sv, "BaoVe"))
+        End Function
+
+        Public Function BaoVeLuanAn_CapTruong_CheckDanhGia(ByVal ID_sv As String) As Boolean
+            Return CBool(Connect.SelectTableSP("STU_DanhGiaBaoVeTruong_CheckDanhGia", Thamso("ID_sv", ID_sv, "BaoVe")).Rows(0)(0))
+        End Function
+    End Class
+End Namespace

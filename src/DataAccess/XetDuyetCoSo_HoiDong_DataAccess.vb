@@ -1,0 +1,45 @@
+Imports System.Data.SqlClient
+Imports TELVILIO.Objects
+Imports TELVILIOConnect
+
+Namespace Global.TELVILIO.DataAccess
+    Public Class XetDuyetCoSo_HoiDong_DataAccess
+        Private Function Luu(ByVal sp As String, ByVal obj As TELVILIOXetDuyetCoSo_HoiDong, ByVal Loai As String) As Integer
+            Dim prms(4) As SqlParameter
+            prms(0) = New SqlParameter("@Id_hoi_dong_bao_ve_co_so", obj.Id_hoi_dong_bao_ve_co_so)
+            prms(1) = New SqlParameter("@ID_sv", obj.ID_sv)
+            prms(2) = New SqlParameter("@So_quyet_dinh", If(obj.So_quyet_dinh, ""))
+            prms(3) = New SqlParameter("@Ngay_bao_ve", obj.Ngay_bao_ve)
+            prms(4) = New SqlParameter("@Loai", Loai)
+            Return Connect.ExecuteSP(sp, prms)
+        End Function
+
+        Private Function Thamso(ByVal Ten As String, ByVal GiaTri As Object, ByVal Loai As String) As SqlParameter()
+            Return {New SqlParameter("@" & Ten, GiaTri), New SqlParameter("@Loai", Loai)}
+        End Function
+
+        Public Function XetDuyetCoSo_HoiDong_Insert(ByVal obj As TELVILIOXetDuyetCoSo_HoiDong) As Integer
+            Return Luu("STU_HoiDongBaoVeCoSo_Insert", obj, "XetDuyet")
+        End Function
+
+        Public Function XetDuyetCoSo_HoiDong_Update(ByVal obj As TELVILIOXetDuyetCoSo_HoiDong) As Integer
+            Return Luu("STU_HoiDongBaoVeCoSo_Update", obj, "XetDuyet")
+        End Function
+
+        Public Function XetDuyetCoSo_HoiDong_Delete(ByVal Id_hoi_dong_bao_ve_co_so As Integer) As Integer
+            Return Connect.ExecuteSP("STU_HoiDongBaoVeCoSo_Delete", Thamso("Id_hoi_dong_bao_ve_co_so", Id_hoi_dong_bao_ve_co_so, "XetDuyet"))
+        End Function
+
+        Public Function XetDuyetCoSo_HoiDong_Load(ByVal ID_sv As String) As DataTable
+            Return Connect.SelectTableSP("STU_HoiDongBaoVeCoSo_LoadBy_ID_sv", Thamso("ID_sv", ID_sv, "XetDuyet"))
+        End Function
+
+        Public Function XetDuyetCoSo_HoiDong_Load_TheoSinhVien(ByVal ID_sv As String) As DataTable
+            Return Connect.SelectTableSP("STU_HoiDongBaoVeCoSo_Load_TheoSinhVien", Thamso("ID_sv", ID_sv, "XetDuyet"))
+        End Function
+
+        Public Function XetDuyetCoSo_HoiDong_CheckDanhGia(ByVal ID_sv As String) As Boolean
+            Return CBool(Connect.SelectTableSP("STU_DanhGiaBaoVeCoSo_CheckDanhGia", Thamso("ID_sv", ID_sv, "XetDuyet")).Rows(0)(0))
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,2 @@
+SELECT dg.*, hd.ID_sv FROM STU_ChuyenDeDanhGia dg JOIN STU_ChuyenDeHoiDong hd ON hd.ID_chuyen_de_hoi_dong = dg.ID_chuyen_de_hoi_dong
+WHERE hd.ID_sv = @ID_sv AND hd.Loai = @Loai ORDER BY dg.ID_chuyen_de_danh_gia;

@@ -1,0 +1,1 @@
+SELECT EXISTS (SELECT 1 FROM STU_DanhGiaBaoVeCoSo dg JOIN STU_HoiDongBaoVeCoSo hd ON hd.Id_hoi_dong_bao_ve_co_so = dg.Id_hoi_dong_bao_ve_co_so WHERE hd.ID_sv = @ID_sv AND hd.Loai = @Loai) AS Da_danh_gia;

@@ -1,0 +1,1 @@
+DELETE FROM STU_DanhGiaBaoVeCoSo WHERE Id_danh_gia_bao_ve_co_so = @Id_danh_gia_bao_ve_co_so AND Id_hoi_dong_bao_ve_co_so IN (SELECT Id_hoi_dong_bao_ve_co_so FROM STU_HoiDongBaoVeCoSo WHERE Loai = @Loai);

@@ -1,0 +1,1 @@
+SELECT EXISTS (SELECT 1 FROM STU_DanhGiaBaoVeTruong dg JOIN STU_HoiDongBaoVeTruong hd ON hd.ID_hoi_dong_bao_ve_truong = dg.ID_hoi_dong_bao_ve_truong WHERE hd.ID_sv = @ID_sv AND hd.Loai = @Loai) AS Da_danh_gia;

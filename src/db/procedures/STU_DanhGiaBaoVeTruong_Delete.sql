@@ -1,0 +1,1 @@
+DELETE FROM STU_DanhGiaBaoVeTruong WHERE ID_hoi_dong_danh_gia_truong = @ID_hoi_dong_danh_gia_truong AND ID_hoi_dong_bao_ve_truong IN (SELECT ID_hoi_dong_bao_ve_truong FROM STU_HoiDongBaoVeTruong WHERE Loai = @Loai);

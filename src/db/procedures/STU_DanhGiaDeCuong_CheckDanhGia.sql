@@ -1,0 +1,1 @@
+SELECT EXISTS (SELECT 1 FROM STU_DanhGiaDeCuong dg JOIN STU_HoiDongDeCuong hd ON hd.ID_y_tuong_hoi_dong_de_cuong = dg.ID_y_tuong_hoi_dong_de_cuong WHERE hd.ID_sv = @ID_sv AND hd.Loai = @Loai) AS Da_danh_gia;

@@ -1,0 +1,1 @@
+DELETE FROM STU_DanhGiaDeCuong WHERE ID_hoi_dong_danh_gia_de_cuong = @ID_hoi_dong_danh_gia_de_cuong AND ID_y_tuong_hoi_dong_de_cuong IN (SELECT ID_y_tuong_hoi_dong_de_cuong FROM STU_HoiDongDeCuong WHERE Loai = @Loai);

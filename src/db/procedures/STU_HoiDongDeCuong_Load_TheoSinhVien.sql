@@ -1,0 +1,2 @@
+SELECT hd.*, sv.Ma_sv, sv.Ho_ten FROM STU_HoiDongDeCuong hd JOIN STU_HoSoSinhVien sv ON sv.ID_sv = hd.ID_sv
+WHERE hd.ID_sv = @ID_sv AND hd.Loai = @Loai ORDER BY hd.ID_y_tuong_hoi_dong_de_cuong;

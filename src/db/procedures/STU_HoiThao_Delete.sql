@@ -1,0 +1,1 @@
+DELETE FROM STU_HoiThao WHERE ID_hoi_thao = @ID_hoi_thao;

@@ -1,0 +1,1 @@
+DELETE FROM STU_ThamDinhLuanAn WHERE ID_tham_dinh = @ID_tham_dinh;

@@ -1,0 +1,139 @@
+Imports TELVILIO.Bussines
+Imports TELVILIO.Objects
+
+Public Class BaoVeLuanAnTests
+    Public Sub New()
+        Dim db As New TestDb()
+        TestDb.Run("INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'NCS10', 'An', 1), (11, 'NCS11', 'Binh', 1)")
+    End Sub
+
+    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
+        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
+    End Function
+
+    <Fact>
+    Public Sub UnitLevelDefence_CommitteeEvaluationsAndCheck()
+        Dim hd As New BaoVeCoSo_HoiDong_Bussines, dg As New BaoVeCoSo_DanhGia_Bussines
+        Assert.Equal(1, hd.BaoVeCoSo_HoiDong_Insert(New TELVILIOBaoVeCoSo_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "QD1", .Ngay_bao_ve = #5/4/2026#}))
+        Dim id As Integer = hd.BaoVeCoSo_HoiDong_Load("10").Rows(0)("Id_hoi_dong_bao_ve_co_so")
+        Assert.Equal(1, hd.BaoVeCoSo_HoiDong_Update(New TELVILIOBaoVeCoSo_HoiDong With {.Id_hoi_dong_bao_ve_co_so = id, .ID_sv = 10, .So_quyet_dinh = "QD2", .Ngay_bao_ve = #5/6/2026#}))
+        Dim r As DataRow = hd.BaoVeCoSo_HoiDong_Load_TheoSinhVien("10").Rows(0)
+        Assert.Equal({"QD2", "An"}, {r("So_quyet_dinh"), r("Ho_ten")})
+        Assert.Equal(#5/6/2026#, r("Ngay_bao_ve"))
+        Assert.False(hd.BaoVeCoSo_HoiDong_CheckDanhGia("10"))
+
+        dg.BaoVeCoSo_DanhGia_Insert(New TELVILIOBaoVeCoSo_DanhGia With {.Id_hoi_dong_bao_ve_co_so = id, .Nguoi_danh_gia = "GS A", .Diem = 8})
+        dg.BaoVeCoSo_DanhGia_Insert(New TELVILIOBaoVeCoSo_DanhGia With {.Id_hoi_dong_bao_ve_co_so = id, .Nguoi_danh_gia = "GS B", .Diem = 7})
+        Assert.True(hd.BaoVeCoSo_HoiDong_CheckDanhGia("10"))
+        Assert.False(hd.BaoVeCoSo_HoiDong_CheckDanhGia("11"))
+        Dim ids() As Integer = dg.BaoVeCoSo_DanhGia_Load("10").Rows.Cast(Of DataRow)().Select(Function(x) CInt(x("Id_danh_gia_bao_ve_co_so"))).ToArray()
+        Assert.Equal(1, dg.BaoVeCoSo_DanhGia_Update(New TELVILIOBaoVeCoSo_DanhGia With {.Id_danh_gia_bao_ve_co_so = ids(1), .Id_hoi_dong_bao_ve_co_so = id, .Nguoi_danh_gia = "GS B", .Diem = 9.5, .Nhan_xet = "Tot"}))
+        Assert.Equal(1, dg.BaoVeCoSo_DanhGia_Delete(ids(0)))
+        Dim dt As DataTable = dg.BaoVeCoSo_DanhGia_Load("10")
+        Assert.Equal("GS B|9.5|Tot", dt.Rows(0)("Nguoi_danh_gia") & "|" & dt.Rows(0)("Diem") & "|" & dt.Rows(0)("Nhan_xet"))
+        Assert.Equal(0, dg.BaoVeCoSo_DanhGia_Load("11").Rows.Count)
+
+        Assert.Equal(2, hd.BaoVeCoSo_HoiDong_Delete(id)) ' the committee and its one evaluation
+        Assert.Equal(0, hd.BaoVeCoSo_HoiDong_Load("10").Rows.Count)
+        Assert.False(hd.BaoVeCoSo_HoiDong_CheckDanhGia("10"))
+    End Sub
+
+    <Fact>
+    Public Sub UnitLevelReview_IsKeptApartFromTheDefence()
+        Dim hd As New XetDuyetCoSo_HoiDong_Bussines, dg As New XetDuyetCoSo_DanhGia_Bussines, bv As New BaoVeCoSo_HoiDong_Bussines
+        hd.XetDuyetCoSo_HoiDong_Insert(New TELVILIOXetDuyetCoSo_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "XD1"})
+        bv.BaoVeCoSo_HoiDong_Insert(New TELVILIOBaoVeCoSo_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "BV1"})
+        Dim id As Integer = hd.XetDuyetCoSo_HoiDong_Load("10").Rows(0)("Id_hoi_dong_bao_ve_co_so")
+        Dim idBv As Integer = bv.BaoVeCoSo_HoiDong_Load("10").Rows(0)("Id_hoi_dong_bao_ve_co_so")
+        Assert.Equal(1, hd.XetDuyetCoSo_HoiDong_Update(New TELVILIOXetDuyetCoSo_HoiDong With {.Id_hoi_dong_bao_ve_co_so = id, .ID_sv = 10, .So_quyet_dinh = "XD2"}))
+        Assert.Equal("XD2", Col(hd.XetDuyetCoSo_HoiDong_Load_TheoSinhVien("10"), "So_quyet_dinh"))
+        ' an evaluation goes only to a committee of its own stage
+        Assert.Equal(0, dg.XetDuyetCoSo_DanhGia_Insert(New TELVILIOXetDuyetCoSo_DanhGia With {.Id_hoi_dong_bao_ve_co_so = idBv, .Diem = 6}))
+        Assert.Equal(1, dg.XetDuyetCoSo_DanhGia_Insert(New TELVILIOXetDuyetCoSo_DanhGia With {.Id_hoi_dong_bao_ve_co_so = id, .Diem = 6}))
+        Assert.True(hd.XetDuyetCoSo_HoiDong_CheckDanhGia("10"))
+        Assert.False(bv.BaoVeCoSo_HoiDong_CheckDanhGia("10"))
+        Dim idDg As Integer = dg.XetDuyetCoSo_DanhGia_Load("10").Rows(0)("Id_danh_gia_bao_ve_co_so")
+        Assert.Equal(0, New BaoVeCoSo_DanhGia_Bussines().BaoVeCoSo_DanhGia_Delete(idDg))
+        Assert.Equal(0, bv.BaoVeCoSo_HoiDong_Delete(id))
+        Assert.Equal(1, dg.XetDuyetCoSo_DanhGia_Update(New TELVILIOXetDuyetCoSo_DanhGia With {.Id_danh_gia_bao_ve_co_so = idDg, .Id_hoi_dong_bao_ve_co_so = id, .Diem = 7}))
+        Assert.Equal("7", Col(dg.XetDuyetCoSo_DanhGia_Load("10"), "Diem"))
+        Assert.Equal(1, dg.XetDuyetCoSo_DanhGia_Delete(idDg))
+        Assert.False(hd.XetDuyetCoSo_HoiDong_CheckDanhGia("10"))
+        Assert.Equal(1, hd.XetDuyetCoSo_HoiDong_Delete(id))
+        Assert.Equal("BV1", Col(bv.BaoVeCoSo_HoiDong_Load("10"), "So_quyet_dinh"))
+    End Sub
+
+    <Fact>
+    Public Sub ProposalDefence_OpenAndClosedCommitteesAreSeparateSets()
+        Dim hd As New BaoVeDeCuong_HoiDong_Bussines, dg As New BaoVeDeCuong_DanhGia_Bussines
+        hd.BaoVeDeCuong_HoiDong_Insert(New TELVILIOBaoVeDeCuong_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "MO"})
+        hd.BaoVeDeCuong_HoiDongKin_Insert(New TELVILIOBaoVeDeCuong_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "KIN"})
+        Dim idMo As Integer = hd.BaoVeDeCuong_HoiDong_Load_TheoSinhVien("10").Rows(0)("ID_y_tuong_hoi_dong_de_cuong")
+        Dim idKin As Integer = hd.BaoVeDeCuong_HoiDongKin_Load_TheoSinhVien("10").Rows(0)("ID_y_tuong_hoi_dong_de_cuong")
+        Assert.Equal(1, hd.BaoVeDeCuong_HoiDong_Update(New TELVILIOBaoVeDeCuong_HoiDong With {.ID_y_tuong_hoi_dong_de_cuong = idMo, .ID_sv = 10, .So_quyet_dinh = "MO2"}))
+        Assert.Equal(1, hd.BaoVeDeCuong_HoiDongKin_Update(New TELVILIOBaoVeDeCuong_HoiDong With {.ID_y_tuong_hoi_dong_de_cuong = idKin, .ID_sv = 10, .So_quyet_dinh = "KIN2"}))
+        Assert.Equal("MO2", Col(hd.BaoVeDeCuong_HoiDong_Load(idMo), "So_quyet_dinh"))
+        Assert.Equal(0, hd.BaoVeDeCuong_HoiDong_Load(idKin).Rows.Count)
+        Assert.Equal("KIN2", Col(hd.BaoVeDeCuong_HoiDongKin_Load_TheoSinhVien("10"), "So_quyet_dinh"))
+
+        dg.BaoVeDeCuong_DanhGia_HoiDongKin_Insert(New TELVILIOBaoVeDeCuong_DanhGia With {.ID_y_tuong_hoi_dong_de_cuong = idKin, .Diem = 8})
+        Assert.True(dg.BaoVeDeCuong_DanhGia_HoiDongKin_CheckDanhGia("10"))
+        Assert.False(dg.BaoVeDeCuong_DanhGia_HoiDong_CheckDanhGia("10"))
+        dg.BaoVeDeCuong_DanhGia_Insert(New TELVILIOBaoVeDeCuong_DanhGia With {.ID_y_tuong_hoi_dong_de_cuong = idMo, .Diem = 6})
+        Assert.True(dg.BaoVeDeCuong_DanhGia_HoiDong_CheckDanhGia("10"))
+        Dim idDgMo As Integer = dg.BaoVeDeCuong_DanhGia_Load("10").Rows(0)("ID_hoi_dong_danh_gia_de_cuong")
+        Dim idDgKin As Integer = dg.BaoVeDeCuong_DanhGia_HoiDongKin_Load("10").Rows(0)("ID_hoi_dong_danh_gia_de_cuong")
+        Assert.Equal(1, dg.BaoVeDeCuong_DanhGia_Update(New TELVILIOBaoVeDeCuong_DanhGia With {.ID_hoi_dong_danh_gia_de_cuong = idDgMo, .Diem = 6.5}))
+        Assert.Equal(1, dg.BaoVeDeCuong_DanhGia_HoiDongKin_Update(New TELVILIOBaoVeDeCuong_DanhGia With {.ID_hoi_dong_danh_gia_de_cuong = idDgKin, .Diem = 8.5}))
+        Assert.Equal("6.5", Col(dg.BaoVeDeCuong_DanhGia_Load("10"), "Diem"))
+        Assert.Equal("8.5", Col(dg.BaoVeDeCuong_DanhGia_HoiDongKin_Load("10"), "Diem"))
+        Assert.Equal(0, dg.BaoVeDeCuong_DanhGia_Delete(idDgKin))
+        Assert.Equal(1, dg.BaoVeDeCuong_DanhGia_HoiDongKin_Delete(idDgKin))
+        Assert.Equal(1, dg.BaoVeDeCuong_DanhGia_Delete(idDgMo))
+        Assert.False(dg.BaoVeDeCuong_DanhGia_HoiDongKin_CheckDanhGia("10"))
+        Assert.Equal(1, hd.BaoVeDeCuong_HoiDongKin_Delete(idKin))
+        Assert.Equal(1, hd.BaoVeDeCuong_HoiDong_Delete(idMo))
+        Assert.Equal(0, hd.BaoVeDeCuong_HoiDong_Load_TheoSinhVien("10").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub UniversityLevelDefenceAndReview_CommitteeMarksAndCheck()
+        Dim hd As New BaoVeLuanAn_CapTruong_HoiDong_Bussines, dg As New BaoVeLuanAn_CapTruong_DanhGia_Bussines
+        hd.BaoVeLuanAn_CapTruong_HoiDong_Insert(New TELVILIOBaoVeLuanAn_CapTruong_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "T1"})
+        Dim id As Integer = hd.BaoVeLuanAn_CapTruong_HoiDong_Load_TheoSinhVien("10").Rows(0)("ID_hoi_dong_bao_ve_truong")
+        Assert.Equal(1, hd.BaoVeLuanAn_CapTruong_HoiDong_Update(New TELVILIOBaoVeLuanAn_CapTruong_HoiDong With {.ID_hoi_dong_bao_ve_truong = id, .ID_sv = 10, .So_quyet_dinh = "T2"}))
+        Assert.Equal("0|", Col(hd.BaoVeLuanAn_CapTruong_Load("10"), "So_danh_gia") & "|" & Col(hd.BaoVeLuanAn_CapTruong_Load("10"), "Diem_trung_binh"))
+        Assert.False(hd.BaoVeLuanAn_CapTruong_CheckDanhGia("10"))
+        For Each d As Double In {8, 9, 7.5}
+            dg.BaoVeLuanAn_CapTruong_DanhGia_Insert(New TELVILIOBaoVeLuanAn_CapTruong_DanhGia With {.ID_hoi_dong_bao_ve_truong = id, .Diem = d})
+        Next
+        Dim first As Integer = dg.BaoVeLuanAn_CapTruong_DanhGia_Load("10").Rows(0)("ID_hoi_dong_danh_gia_truong")
+        Assert.Equal(1, dg.BaoVeLuanAn_CapTruong_DanhGia_Update(New TELVILIOBaoVeLuanAn_CapTruong_DanhGia With {.ID_hoi_dong_danh_gia_truong = first, .Diem = 9}))
+        ' (9 + 9 + 7.5) / 3
+        Dim r As DataRow = hd.BaoVeLuanAn_CapTruong_Load("10").Rows(0)
+        Assert.Equal({"T2", "3", "8.5"}, {r("So_quyet_dinh").ToString(), r("So_danh_gia").ToString(), r("Diem_trung_binh").ToString()})
+        Assert.True(hd.BaoVeLuanAn_CapTruong_CheckDanhGia("10"))
+        Assert.Equal(1, dg.BaoVeLuanAn_CapTruong_DanhGia_Delete(first))
+        Assert.Equal("9,7.5", Col(dg.BaoVeLuanAn_CapTruong_DanhGia_Load("10"), "Diem"))
+        ' removing the committee removes its two remaining evaluations with it
+        Assert.Equal(3, hd.BaoVeLuanAn_CapTruong_HoiDong_Delete(id))
+        Assert.Equal(0, hd.BaoVeLuanAn_CapTruong_Load("10").Rows.Count + dg.BaoVeLuanAn_CapTruong_DanhGia_Load("10").Rows.Count)
+
+        ' the review stage takes the student as an Integer and keeps its own committees
+        Dim xd As New XetDuyetLuanAn_CapTruong_HoiDong_Bussines, xdg As New XetDuyetLuanAn_CapTruong_DanhGia_Bussines
+        xd.XetDuyetLuanAn_CapTruong_HoiDong_Insert(New TELVILIOXetDuyetLuanAn_CapTruong_HoiDong With {.ID_sv = 11, .So_quyet_dinh = "X1"})
+        Dim idX As Integer = xd.XetDuyetLuanAn_CapTruong_HoiDong_Load_TheoSinhVien(11).Rows(0)("ID_hoi_dong_bao_ve_truong")
+        Assert.Equal(1, xd.XetDuyetLuanAn_CapTruong_HoiDong_Update(New TELVILIOXetDuyetLuanAn_CapTruong_HoiDong With {.ID_hoi_dong_bao_ve_truong = idX, .ID_sv = 11, .So_quyet_dinh = "X2"}))
+        Assert.Equal(0, hd.BaoVeLuanAn_CapTruong_Load("11").Rows.Count)
+        xdg.XetDuyetLuanAn_CapTruong_DanhGia_Insert(New TELVILIOXetDuyetLuanAn_CapTruong_DanhGia With {.ID_hoi_dong_bao_ve_truong = idX, .Diem = 6})
+        Assert.True(xd.XetDuyetLuanAn_CapTruong_CheckDanhGia(11))
+        Assert.False(hd.BaoVeLuanAn_CapTruong_CheckDanhGia("11"))
+        Assert.Equal("X2|6", Col(xd.XetDuyetLuanAn_CapTruong_Load(11), "So_quyet_dinh") & "|" & Col(xd.XetDuyetLuanAn_CapTruong_Load(11), "Diem_trung_binh"))
+        Dim idXd As Integer = xdg.XetDuyetLuanAn_CapTruong_DanhGia_Load(11).Rows(0)("ID_hoi_dong_danh_gia_truong")
+        Assert.Equal(1, xdg.XetDuyetLuanAn_CapTruong_DanhGia_Update(New TELVILIOXetDuyetLuanAn_CapTruong_DanhGia With {.ID_hoi_dong_danh_gia_truong = idXd, .Diem = 7}))
+        Assert.Equal("7", Col(xdg.XetDuyetLuanAn_CapTruong_DanhGia_Load(11), "Diem"))
+        Assert.Equal(1, xdg.XetDuyetLuanAn_CapTruong_DanhGia_Delete(idXd))
+        Assert.Equal(1, xd.XetDuyetLuanAn_CapTruong_HoiDong_Delete(idX))
+        Assert.Equal(0, xd.XetDuyetLuanAn_CapTruong_HoiDong_Load_TheoSinhVien(11).Rows.Count)
+    End Sub
+End Class
