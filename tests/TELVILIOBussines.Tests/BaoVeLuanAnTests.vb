@@ -136,4 +136,104 @@ Public Class BaoVeLuanAnTests
         Assert.Equal(1, xd.XetDuyetLuanAn_CapTruong_HoiDong_Delete(idX))
         Assert.Equal(0, xd.XetDuyetLuanAn_CapTruong_HoiDong_Load_TheoSinhVien(11).Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub TopicReports1And3_CommitteesEvaluationsAndChecksPerReport()
+        Dim hd As New ChuyenDe1_HoiDong_Bussines, dg As New ChuyenDe1_DanhGia_Bussines
+        hd.ChuyenDe1_HoiDong_Insert(New TELVILIOChuyenDe1_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "C1"})
+        hd.ChuyenDe3_HoiDong_Insert(New TELVILIOChuyenDe1_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "C3"})
+        Dim id1 As Integer = hd.ChuyenDe1_HoiDong_Load_TheoSinhVien("10").Rows(0)("ID_chuyen_de_hoi_dong")
+        Dim id3 As Integer = hd.ChuyenDe3_HoiDong_Load_TheoSinhVien("10").Rows(0)("ID_chuyen_de_hoi_dong")
+        Assert.Equal(1, hd.ChuyenDe1_HoiDong_Update(New TELVILIOChuyenDe1_HoiDong With {.ID_chuyen_de_hoi_dong = id1, .ID_sv = 10, .So_quyet_dinh = "C1b"}))
+        Assert.Equal(1, hd.ChuyenDe3_HoiDong_Update(New TELVILIOChuyenDe1_HoiDong With {.ID_chuyen_de_hoi_dong = id3, .ID_sv = 10, .So_quyet_dinh = "C3b"}))
+        Assert.Equal("C1b|NCS10", Col(hd.ChuyenDe1_HoiDong_Load_TheoSinhVien("10"), "So_quyet_dinh") & "|" & Col(hd.ChuyenDe1_HoiDong_Load_TheoSinhVien("10"), "Ma_sv"))
+        Assert.Equal("C3b", Col(hd.ChuyenDe3_HoiDong_Load_TheoSinhVien("10"), "So_quyet_dinh"))
+
+        dg.ChuyenDe3_DanhGia_Insert(New TELVILIOChuyenDe1_DanhGia With {.ID_chuyen_de_hoi_dong = id3, .Nguoi_danh_gia = "TS C", .Diem = 7})
+        Assert.True(hd.ChuyenDe3_HoiDong_CheckDanhGia("10"))
+        Assert.False(hd.ChuyenDe1_HoiDong_CheckDanhGia("10"))
+        dg.ChuyenDe1_DanhGia_Insert(New TELVILIOChuyenDe1_DanhGia With {.ID_chuyen_de_hoi_dong = id1, .Nguoi_danh_gia = "TS A", .Diem = 8})
+        Assert.True(hd.ChuyenDe1_HoiDong_CheckDanhGia("10"))
+        Dim e3 As Integer = TestDb.Rows("SELECT ID_chuyen_de_danh_gia FROM STU_ChuyenDeDanhGia WHERE Nguoi_danh_gia = 'TS C'").Rows(0)(0)
+        Dim e1 As Integer = TestDb.Rows("SELECT ID_chuyen_de_danh_gia FROM STU_ChuyenDeDanhGia WHERE Nguoi_danh_gia = 'TS A'").Rows(0)(0)
+        Assert.Equal(0, dg.ChuyenDe1_DanhGia_Load(e3).Rows.Count)
+        Assert.Equal(1, dg.ChuyenDe1_DanhGia_Update(New TELVILIOChuyenDe1_DanhGia With {.ID_chuyen_de_danh_gia = e1, .Nguoi_danh_gia = "TS A", .Diem = 8.5}))
+        Assert.Equal(1, dg.ChuyenDe3_DanhGia_Update(New TELVILIOChuyenDe1_DanhGia With {.ID_chuyen_de_danh_gia = e3, .Nguoi_danh_gia = "TS C", .Diem = 6}))
+        Assert.Equal("8.5|10", Col(dg.ChuyenDe1_DanhGia_Load(e1), "Diem") & "|" & Col(dg.ChuyenDe1_DanhGia_Load(e1), "ID_sv"))
+        Assert.Equal("6", Col(dg.ChuyenDe3_DanhGia_Load(e3), "Diem"))
+        Assert.Equal(1, dg.ChuyenDe3_DanhGia_Delete(e3))
+        Assert.False(hd.ChuyenDe3_HoiDong_CheckDanhGia("10"))
+        Assert.Equal(0, dg.ChuyenDe3_DanhGia_Delete(e1))
+        Assert.Equal(1, dg.ChuyenDe1_DanhGia_Delete(e1))
+        Assert.Equal(1, hd.ChuyenDe3_HoiDong_Delete(id3))
+        Assert.Equal(1, hd.ChuyenDe1_HoiDong_Delete(id1))
+        Assert.Equal(0, hd.ChuyenDe1_HoiDong_Load_TheoSinhVien("10").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TopicReport2AndOverviewEssay_CommitteesEvaluationsAndChecks()
+        Dim hd2 As New ChuyenDe2_HoiDong_Bussines, dg2 As New ChuyenDe2_DanhGia_Bussines
+        hd2.ChuyenDe2_HoiDong_Insert(New TELVILIOChuyenDe2_HoiDong With {.ID_sv = 11, .So_quyet_dinh = "C2"})
+        Dim id2 As Integer = hd2.ChuyenDe2_HoiDong_Load_TheoSinhVien("11").Rows(0)("ID_chuyen_de_hoi_dong")
+        Assert.Equal(1, hd2.ChuyenDe2_HoiDong_Update(New TELVILIOChuyenDe2_HoiDong With {.ID_chuyen_de_hoi_dong = id2, .ID_sv = 11, .So_quyet_dinh = "C2b"}))
+        Assert.False(hd2.ChuyenDe2_HoiDong_CheckDanhGia("11"))
+        dg2.ChuyenDe2_DanhGia_Insert(New TELVILIOChuyenDe2_DanhGia With {.ID_chuyen_de_hoi_dong = id2, .Diem = 5})
+        Assert.True(hd2.ChuyenDe2_HoiDong_CheckDanhGia("11"))
+        Dim e2 As Integer = dg2.ChuyenDe2_DanhGia_Load("11").Rows(0)("ID_chuyen_de_danh_gia")
+        Assert.Equal(1, dg2.ChuyenDe2_DanhGia_Update(New TELVILIOChuyenDe2_DanhGia With {.ID_chuyen_de_danh_gia = e2, .Diem = 6}))
+        Assert.Equal("6", Col(dg2.ChuyenDe2_DanhGia_Load("11"), "Diem"))
+        Assert.Equal(1, dg2.ChuyenDe2_DanhGia_Delete(e2))
+        Assert.Equal(1, hd2.ChuyenDe2_HoiDong_Delete(id2))
+        Assert.Equal(0, hd2.ChuyenDe2_HoiDong_Load_TheoSinhVien("11").Rows.Count)
+
+        Dim hd As New ChuyenDeTongQuan_HoiDong_Bussines, dg As New ChuyenDeTongQuan_DanhGia_Bussines
+        hd.ChuyenDeTongQuan_HoiDong_Insert(New TELVILIOChuyenDeTongQuan_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "TQ"})
+        hd2.ChuyenDe2_HoiDong_Insert(New TELVILIOChuyenDe2_HoiDong With {.ID_sv = 10, .So_quyet_dinh = "C2"})
+        Dim id As Integer = hd.ChuyenDeTongQuan_HoiDong_Load_TheoSinhVien("10").Rows(0)("ID_chuyen_de_hoi_dong")
+        Dim idC2 As Integer = hd2.ChuyenDe2_HoiDong_Load_TheoSinhVien("10").Rows(0)("ID_chuyen_de_hoi_dong")
+        Assert.Equal(1, hd.ChuyenDeTongQuan_HoiDong_Update(New TELVILIOChuyenDeTongQuan_HoiDong With {.ID_chuyen_de_hoi_dong = id, .ID_sv = 10, .So_quyet_dinh = "TQb"}))
+        Assert.Equal("TQb", Col(hd.ChuyenDeTongQuan_HoiDong_Load(id), "So_quyet_dinh"))
+        Assert.Equal(0, hd.ChuyenDeTongQuan_HoiDong_Load(idC2).Rows.Count)
+        dg.ChuyenDeTongQuan_DanhGia_Insert(New TELVILIOChuyenDeTongQuan_DanhGia With {.ID_chuyen_de_hoi_dong = id, .Diem = 9})
+        dg.ChuyenDeTongQuan_DanhGia_Insert(New TELVILIOChuyenDeTongQuan_DanhGia With {.ID_chuyen_de_hoi_dong = id, .Diem = 8})
+        Assert.Equal(0, dg.ChuyenDeTongQuan_DanhGia_Insert(New TELVILIOChuyenDeTongQuan_DanhGia With {.ID_chuyen_de_hoi_dong = idC2, .Diem = 1}))
+        Assert.True(hd.ChuyenDeTongQuan_HoiDong_CheckDanhGia("10"))
+        Assert.False(hd2.ChuyenDe2_HoiDong_CheckDanhGia("10"))
+        Dim e As Integer = dg.ChuyenDeTongQuan_DanhGia_Load(id).Rows(0)("ID_chuyen_de_danh_gia")
+        Assert.Equal(1, dg.ChuyenDeTongQuan_DanhGia_Update(New TELVILIOChuyenDeTongQuan_DanhGia With {.ID_chuyen_de_danh_gia = e, .Diem = 7}))
+        Assert.Equal(1, dg.ChuyenDeTongQuan_DanhGia_Delete(e))
+        Assert.Equal("8", Col(dg.ChuyenDeTongQuan_DanhGia_Load_TheoSinhVien("10"), "Diem"))
+        Assert.Equal(0, dg.ChuyenDeTongQuan_DanhGia_Load_TheoSinhVien("11").Rows.Count)
+        Assert.Equal(2, hd.ChuyenDeTongQuan_HoiDong_Delete(id))
+        Assert.False(hd.ChuyenDeTongQuan_HoiDong_CheckDanhGia("10"))
+    End Sub
+
+    <Fact>
+    Public Sub Appraisal_RecordedAndListedPerStudent()
+        Dim td As New ThamDinhLuanAn_Bussines
+        Assert.Equal(1, td.ThamDinhLuanAn_Insert(New TELVILIOThamDinhLuanAn With {.ID_sv = 10, .Nguoi_tham_dinh = "GS X", .Ket_luan = "Dat"}))
+        td.ThamDinhLuanAn_Insert(New TELVILIOThamDinhLuanAn With {.ID_sv = 10, .Nguoi_tham_dinh = "GS Y", .Ket_luan = "Sua chua"})
+        td.ThamDinhLuanAn_Insert(New TELVILIOThamDinhLuanAn With {.ID_sv = 11, .Nguoi_tham_dinh = "GS Z", .Ket_luan = "Dat"})
+        Dim ids() As Integer = td.ThamDinhLuanAn_Load("10").Rows.Cast(Of DataRow)().Select(Function(x) CInt(x("ID_tham_dinh"))).ToArray()
+        Assert.Equal(1, td.ThamDinhLuanAn_Update(New TELVILIOThamDinhLuanAn With {.ID_tham_dinh = ids(1), .ID_sv = 10, .Nguoi_tham_dinh = "GS Y", .Ket_luan = "Dat", .Nhan_xet = "Da sua"}))
+        Assert.Equal(1, td.ThamDinhLuanAn_Delete(ids(0)))
+        Dim dt As DataTable = td.ThamDinhLuanAn_Load("10")
+        Assert.Equal("GS Y|Dat|Da sua", Col(dt, "Nguoi_tham_dinh") & "|" & Col(dt, "Ket_luan") & "|" & Col(dt, "Nhan_xet"))
+        Assert.Equal("GS Z", Col(td.ThamDinhLuanAn_Load("11"), "Nguoi_tham_dinh"))
+    End Sub
+
+    <Fact>
+    Public Sub Seminars_RecordedAndListedInDateOrder()
+        Dim ht As New HoiThao_Bussines
+        Assert.Equal(1, ht.HoiThao_Insert(New TELVILIOHoiThao With {.ID_sv = 10, .Ten_hoi_thao = "HT2", .Ngay_to_chuc = #3/1/2026#}))
+        ht.HoiThao_Insert(New TELVILIOHoiThao With {.ID_sv = 10, .Ten_hoi_thao = "HT1", .Ngay_to_chuc = #1/15/2026#})
+        ht.HoiThao_Insert(New TELVILIOHoiThao With {.ID_sv = 11, .Ten_hoi_thao = "HT9", .Ngay_to_chuc = #2/1/2026#})
+        Assert.Equal("HT1,HT2", Col(ht.HoiThao_Load("10"), "Ten_hoi_thao"))
+        Dim id As Integer = ht.HoiThao_Load("10").Rows(0)("ID_hoi_thao")
+        Assert.Equal(1, ht.HoiThao_Update(New TELVILIOHoiThao With {.ID_hoi_thao = id, .ID_sv = 10, .Ten_hoi_thao = "HT3", .Ngay_to_chuc = #4/1/2026#}))
+        Assert.Equal("HT2,HT3", Col(ht.HoiThao_Load("10"), "Ten_hoi_thao"))
+        Assert.Equal(#4/1/2026#, ht.HoiThao_Load("10").Rows(1)("Ngay_to_chuc"))
+        Assert.Equal(1, ht.HoiThao_Delete(id))
+        Assert.Equal("HT2", Col(ht.HoiThao_Load("10"), "Ten_hoi_thao"))
+    End Sub
 End Class
