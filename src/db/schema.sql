@@ -37,3 +37,5 @@ CREATE TABLE STU_ChuyenDeHoiDong (ID_chuyen_de_hoi_dong INTEGER PRIMARY KEY, Loa
 CREATE TABLE STU_ChuyenDeDanhGia (ID_chuyen_de_danh_gia INTEGER PRIMARY KEY, ID_chuyen_de_hoi_dong INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
 CREATE TABLE STU_ThamDinhLuanAn (ID_tham_dinh INTEGER PRIMARY KEY, ID_sv INT, Nguoi_tham_dinh NVARCHAR(100), Ket_luan NVARCHAR(50), Nhan_xet NVARCHAR(500));
 CREATE TABLE STU_HoiThao (ID_hoi_thao INTEGER PRIMARY KEY, ID_sv INT, Ten_hoi_thao NVARCHAR(200), Ngay_to_chuc DATETIME);
+CREATE TABLE STU_TongHopDiemBaoVeDeTai (ID_sv INT, ID_dt INT, Loai NVARCHAR(10), So_danh_gia INT, Diem FLOAT);
+CREATE TABLE STU_XetBaoVeCoSo_TongHop (ID_sv INT, ID_dt INT, Loai NVARCHAR(10), Diem FLOAT, UNIQUE (ID_sv, Loai));

@@ -236,4 +236,37 @@ Public Class BaoVeLuanAnTests
         Assert.Equal(1, ht.HoiThao_Delete(id))
         Assert.Equal("HT2", Col(ht.HoiThao_Load("10"), "Ten_hoi_thao"))
     End Sub
+
+    Private Shared Sub DanhGiaChuyenDe()
+        TestDb.Run("INSERT INTO STU_ChuyenDeHoiDong (ID_chuyen_de_hoi_dong, Loai, ID_sv) VALUES (1, 'CD1', 10), (2, 'TQ', 10), (3, 'CD2', 11)",
+                   "INSERT INTO STU_ChuyenDeDanhGia (ID_chuyen_de_hoi_dong, Diem) VALUES (1, 8), (1, 7), (2, 9), (3, 6)")
+    End Sub
+
+    <Fact>
+    Public Sub TopicMarks_AggregatedPerStudentAndReport_AgainReplaces()
+        DanhGiaChuyenDe()
+        Dim xd As New XetDuyetBaoVeDeTai_Bussines
+        Assert.Equal(3, xd.TongHop_Diem_BaoVeDeTai("10,11", "5,6"))
+        Dim dt As DataTable = xd.TongHopDiem_MonHoc_TheoSinhVien("10")
+        Assert.Equal("CD1,TQ|7.5,9|2,1|5,5", Col(dt, "Loai") & "|" & Col(dt, "Diem") & "|" & Col(dt, "So_danh_gia") & "|" & Col(dt, "ID_dt"))
+        Assert.Equal("NCS10,NCS10,NCS11", Col(xd.TongHopDiem_MonHoc_TheoSinhVien("10,11"), "Ma_sv"))
+        TestDb.Run("INSERT INTO STU_ChuyenDeDanhGia (ID_chuyen_de_hoi_dong, Diem) VALUES (1, 9)")
+        Assert.Equal(2, xd.TongHop_Diem_BaoVeDeTai("10", "7"))
+        Assert.Equal("8,9|7,7", Col(xd.TongHopDiem_MonHoc_TheoSinhVien("10"), "Diem") & "|" & Col(xd.TongHopDiem_MonHoc_TheoSinhVien("10"), "ID_dt"))
+        Assert.Equal(3, TestDb.Rows("SELECT COUNT(*) FROM STU_TongHopDiemBaoVeDeTai").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub UnitLevelReview_SavesAnAggregatedRow_AgainReplaces()
+        DanhGiaChuyenDe()
+        Dim xd As New XetDuyetBaoVeDeTai_Bussines
+        xd.TongHop_Diem_BaoVeDeTai("10", "5")
+        Dim dt As DataTable = xd.TongHopDiem_MonHoc_TheoSinhVien("10")
+        Assert.Equal(1, xd.XetBaoVeCoSo_TongHop_ThemMoi(dt.Rows(0)))
+        dt.Rows(0)("Diem") = 8
+        Assert.Equal(1, xd.XetBaoVeCoSo_TongHop_ThemMoi(dt.Rows(0)))
+        Dim r As DataRow = TestDb.Rows("SELECT * FROM STU_XetBaoVeCoSo_TongHop").Rows(0)
+        Assert.Equal({"10", "5", "CD1", "8"}, {r("ID_sv").ToString(), r("ID_dt").ToString(), r("Loai").ToString(), r("Diem").ToString()})
+        Assert.Equal(1, TestDb.Rows("SELECT COUNT(*) FROM STU_XetBaoVeCoSo_TongHop").Rows(0)(0))
+    End Sub
 End Class
