@@ -12,7 +12,15 @@ CREATE TABLE STU_HoSoSinhVien (
     Ho_ten NVARCHAR(100),
     Ngay_sinh DATETIME,
     Gioi_tinh NVARCHAR(10),
-    ID_lop INT
+    ID_lop INT,
+    Nam_nhap_hoc INT,
+    ID_doi_tuong_TS INT,
+    ID_he INT,
+    Noi_tinh BIT,
+    Dien_thoai NVARCHAR(20),
+    Email NVARCHAR(100),
+    Facebook NVARCHAR(100),
+    Ngay_nhap_hoc DATETIME
 );
 
 CREATE TABLE STU_BaoHiem (
@@ -25,6 +33,303 @@ CREATE TABLE STU_BaoHiem (
     Ma_sv_doi_tac NVARCHAR(20),
     UNIQUE (ID_sv, Nam_hoc)
 );
+
+-- PhanLoaiHocBong_Bussines, XetTotNghiep_LanXet_Bussines, DanhSachTraBangTotNghiep_Bussines
+CREATE TABLE STU_XepLoaiHocBong (
+    ID_xep_loai_hb INT PRIMARY KEY,
+    Xep_loai NVARCHAR(50)
+);
+
+CREATE TABLE STU_DoiTuongHocBong (
+    ID_dt_hb INT PRIMARY KEY,
+    Ma_dt NVARCHAR(20),
+    Ten_dt NVARCHAR(100)
+);
+
+CREATE TABLE STU_PhanLoaiHocBong (
+    ID_he INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), ID_xep_loai_hb INT,
+    HB_HT FLOAT, Phan_tram_HB FLOAT,
+    PRIMARY KEY (ID_he, Hoc_ky, Nam_hoc, ID_xep_loai_hb)
+);
+
+CREATE TABLE MARK_XetTotNghiep_LanXet (
+    ID_xet_tot_nghiep INTEGER PRIMARY KEY AUTOINCREMENT,
+    Nam_xet_tot_nghiep NVARCHAR(20),
+    Lan_xet INT,
+    ID_he INT,
+    Ngay_xet DATETIME
+);
+
+CREATE TABLE STU_TraBangTotNghiep (
+    ID_tra INTEGER PRIMARY KEY AUTOINCREMENT,
+    ID_sv INT,
+    Is_ktx BIT, Is_tai_chinh BIT, Is_thu_vien BIT,
+    Mo_ta NVARCHAR(500),
+    Thoi_gian_check_tai_chinh DATETIME,
+    Thoi_gian_check_thu_vien DATETIME,
+    Thoi_gian_import_ktx DATETIME
+);
+
+CREATE TABLE MARK_XetTotNghiep (
+    ID_sv INT,
+    ID_he INT,
+    Nam_hoc NVARCHAR(20),
+    Lan_xet INT
+);
+
+-- DanhSachHoiDong, DanhSachHoiDongDeCuong, DanhSachHoiDongPhanBien, DanhSachHoiThaoCapKhoa, DanhSachHoiThaoCapTruong,
+-- HoiDongThayDoiTenDeTai, LuanAnDangKyYTuong, ThongTinLuanAn, NopThuVien, KetQuaRaSoat, DeTai_Business, DanhSachDeTaiTotNghiep
+
+CREATE TABLE STU_DanhSachHoiDongDeCuong (
+    ID_hoi_dong INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    ID_lop INT,
+    Lan INT
+);
+
+CREATE TABLE STU_DanhSachHoiDongDeCuongChiTiet (
+    ID_hoi_dong_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_danh NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiDongPhanBien (
+    ID_hoi_dong INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    ID_lop INT,
+    Lan INT
+);
+
+CREATE TABLE STU_DanhSachHoiDongPhanBienChiTiet (
+    ID_hoi_dong_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_danh NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiThaoCapKhoa (
+    ID_hoi_thao INTEGER PRIMARY KEY,
+    Ten_hoi_thao NVARCHAR(200),
+    ID_lop INT,
+    Lan INT
+);
+
+CREATE TABLE STU_DanhSachHoiThaoCapKhoaChiTiet (
+    ID_hoi_thao_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_thao INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Vai_tro NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiThaoCapTruong (
+    ID_hoi_thao INTEGER PRIMARY KEY,
+    Ten_hoi_thao NVARCHAR(200),
+    ID_lop INT,
+    Lan INT
+);
+
+CREATE TABLE STU_DanhSachHoiThaoCapTruongChiTiet (
+    ID_hoi_thao_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_thao INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Vai_tro NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiDong (
+    ID_hoi_dong INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    ID_lop INT,
+    Nam INT,
+    Lan INT,
+    isThacSy BIT
+);
+
+CREATE TABLE STU_DanhSachHoiDongChiTiet (
+    ID_hoi_dong_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_danh NVARCHAR(50)
+);
+
+CREATE TABLE STU_DanhSachHoiDongDeTai (
+    ID_hoi_dong_de_tai INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    ID_de_tai INT,
+    Danh_gia FLOAT
+);
+
+CREATE TABLE STU_DanhSachHoiDongDeTaiChiTiet (
+    ID_hoi_dong_de_tai_ct INTEGER PRIMARY KEY,
+    ID_hoi_dong_de_tai INT,
+    Ma_cb NVARCHAR(20),
+    Danh_gia FLOAT
+);
+
+CREATE TABLE STU_HoiDongThayDoiTenDeTai (
+    ID_hoi_dong INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    ID_de_tai INT,
+    Ten_de_tai_moi NVARCHAR(500)
+);
+
+CREATE TABLE STU_HoiDongThayDoiTenDeTaiChiTiet (
+    ID_hoi_dong_chi_tiet INTEGER PRIMARY KEY,
+    ID_hoi_dong INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_danh NVARCHAR(50)
+);
+
+CREATE TABLE STU_LuanAnYTuong (
+    ID_luan_an_y_tuong INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ma_luan_an_VN NVARCHAR(50), Ten_luan_an_VN NVARCHAR(500),
+    Ma_luan_an_EN NVARCHAR(50), Ten_luan_an_EN NVARCHAR(500),
+    Noi_dung_tom_tat NVARCHAR(4000),
+    Ma_cb1 NVARCHAR(20), Ho_ten_cb1 NVARCHAR(100), Don_vi_cb1 NVARCHAR(200), Email_cb1 NVARCHAR(100), SDT_cb1 NVARCHAR(20),
+    Ma_cb2 NVARCHAR(20), Ho_ten_cb2 NVARCHAR(100), Don_vi_cb2 NVARCHAR(200), Email_cb2 NVARCHAR(100), SDT_cb2 NVARCHAR(20),
+    Nhan_xet_y_tuong NVARCHAR(4000),
+    Duyet BIT
+);
+
+CREATE TABLE STU_ThongTinLuanAn (
+    ID_luan_an INTEGER PRIMARY KEY,
+    ID_sv INT,
+    ID_luan_an_y_tuong INT,
+    Ten_luan_an_VN NVARCHAR(500),
+    Ten_luan_an_EN NVARCHAR(500),
+    Ma_cb1 NVARCHAR(20),
+    Ma_cb2 NVARCHAR(20)
+);
+
+CREATE TABLE STU_ThongTinLuanAnSua (
+    ID_sua INTEGER PRIMARY KEY,
+    ID_luan_an INT,
+    Loai INT,
+    Ten_luan_an_VN NVARCHAR(500),
+    Ten_luan_an_EN NVARCHAR(500),
+    Ma_cb1 NVARCHAR(20),
+    Ma_cb2 NVARCHAR(20),
+    Ly_do NVARCHAR(1000),
+    Ngay_de_nghi DATETIME
+);
+
+CREATE TABLE STU_NopThuVien (
+    ID INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ngay_nop DATETIME,
+    Ghi_chu NVARCHAR(500)
+);
+
+CREATE TABLE STU_KetQuaRaSoat (
+    ID INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ket_qua NVARCHAR(1000),
+    Ngay_ra_soat DATETIME
+);
+
+CREATE TABLE STU_DeTai (
+    ID_de_tai INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ten_de_tai NVARCHAR(500),
+    Ma_cb NVARCHAR(20),
+    Dot_bao_ve INT,
+    Nam_bao_ve INT
+);
+
+CREATE TABLE STU_HoiDongBaoVe (
+    ID_hd INTEGER PRIMARY KEY,
+    Ten_hoi_dong NVARCHAR(200),
+    Dot_bao_ve INT,
+    Nam_bao_ve INT
+);
+
+CREATE TABLE STU_HoiDongBaoVeChiTiet (
+    ID_hd_chi_tiet INTEGER PRIMARY KEY,
+    ID_hd INT,
+    Ma_cb NVARCHAR(20),
+    Ho_ten NVARCHAR(100),
+    Chuc_vu NVARCHAR(50)
+);
+
+CREATE TABLE STU_DeTaiTotNghiep (
+    ID_de_tai INTEGER PRIMARY KEY,
+    ID_sv INT,
+    Ten_de_tai NVARCHAR(500),
+    Ma_cb NVARCHAR(20),
+    Nam_hoc NVARCHAR(20),
+    Lan_xet INT,
+    Duyet BIT,
+    Yeu_cau_doi_ten BIT
+);
+
+-- ChotTienDienNuoc, ChotTienPhong, DanhMucThietBiPhong, ThietBiPhong_YeuCauSua, DanhSachDangKyVeSinh,
+-- BienLaiThuKhac, TongHopKhoanThuNhapTruong, ChiTieuNganh, XacDinhChiTieuTuyenSinh(ThacSi), GiayTo,
+-- GiayToNhapHoc, DanhSachGiayToIn, GiayToNop, GoiNhapHoc_New
+CREATE TABLE KTX_Phong (ID_phong_ktx INT PRIMARY KEY, Ten_phong NVARCHAR(50), Don_gia_thang FLOAT);
+CREATE TABLE KTX_DienNuoc (ID_phong_ktx INT, Ngay_ghi DATETIME, Tien_dien FLOAT, Tien_nuoc FLOAT);
+CREATE TABLE KTX_ChotTienDienNuoc (
+    ID_phong_ktx INT, Thang INT, Nam INT, Ngay_chot DATETIME, Tien_dien FLOAT, Tien_nuoc FLOAT, Khoa BIT DEFAULT 0,
+    UNIQUE (ID_phong_ktx, Thang, Nam)
+);
+CREATE TABLE KTX_SinhVienPhong (ID_sv INT, ID_phong_ktx INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ngay_vao DATETIME);
+CREATE TABLE KTX_ChotTienPhong (
+    ID_sv INT, ID_phong_ktx INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Tu_ngay_thu DATETIME, Ngay_chot DATETIME,
+    So_thang INT, So_tien FLOAT, Khoa BIT DEFAULT 0,
+    UNIQUE (ID_sv, Hoc_ky, Nam_hoc)
+);
+CREATE TABLE KTX_ThietBi (ID_thiet_bi INT PRIMARY KEY, Ten_thiet_bi NVARCHAR(100));
+CREATE TABLE KTX_ThietBiPhong (ID_phong_ktx INT, ID_thiet_bi INT, So_luong INT);
+CREATE TABLE KTX_ThietBiPhong_YeuCauSua (
+    ID_yeu_cau INTEGER PRIMARY KEY, ID_phong_ktx INT, ID_thiet_bi INT, Ngay_yeu_cau DATETIME,
+    Noi_dung NVARCHAR(500), Da_sua BIT
+);
+CREATE TABLE KTX_DangKyVeSinh (ID_dot_ve_sinh INT, ID_sv INT, Hoan_thanh BIT DEFAULT 0);
+CREATE TABLE dmThuChi (ID_thu_chi INT PRIMARY KEY, Ten_thu_chi NVARCHAR(100), Nhap_hoc BIT);
+CREATE TABLE STU_BienLaiThu (
+    ID_bien_lai INTEGER PRIMARY KEY, So_bien_lai NVARCHAR(20), ID_sv INT, Ngay_thu DATETIME,
+    Hoc_ky INT, Nam_hoc NVARCHAR(20), Nguoi_thu NVARCHAR(100)
+);
+CREATE TABLE STU_BienLaiThuChiTiet (ID_bien_lai INT, ID_thu_chi INT, So_tien FLOAT);
+CREATE TABLE TS_ChiTieuNganh (ID_chi_tieu INTEGER PRIMARY KEY, ID_nganh INT, Nam_tuyen_sinh INT, Chi_tieu INT);
+CREATE TABLE TS_ChiTieuTuyenSinh (
+    Id_chi_tieu INTEGER PRIMARY KEY, Thac_si BIT, Nam_tuyen_sinh INT, ID_nganh INT, Chi_tieu INT, Ghi_chu NVARCHAR(200)
+);
+CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100));
+CREATE TABLE STU_DanhSach (ID_sv INT, ID_lop INT);
+CREATE TABLE STU_GiayTo (ID_giay_to INTEGER PRIMARY KEY, Ma_giay_to NVARCHAR(20), Ten_giay_to NVARCHAR(200), Phai_nop BIT);
+CREATE TABLE STU_GiayToNamHe (
+    ID_giay_to INT, Nam_nhap_hoc INT, ID_he INT, ID_doi_tuong_ts INT,
+    UNIQUE (ID_giay_to, Nam_nhap_hoc, ID_he, ID_doi_tuong_ts)
+);
+CREATE TABLE STU_HoSoNop (
+    ID_sv INT, ID_giay_to INT, Ban_chinh BIT, Ban_sao BIT, Ghi_chu_nop NVARCHAR(200),
+    UNIQUE (ID_sv, ID_giay_to)
+);
+CREATE TABLE STU_GiayToIn (ID_sv INT, Ten_giay_in NVARCHAR(200), So_luong INT);
+CREATE TABLE STU_KhoanNopGiayBao (Nam_nhap_hoc INT, ID_he INT, ID_thu_chi INT, So_tien FLOAT);
+CREATE TABLE STU_DangKyHoc (ID_sv INT PRIMARY KEY, ID_nganh INT, Ngay_dang_ky DATETIME);
+
+-- BaoVeCoSo_*, XetDuyetCoSo_*, BaoVeDeCuong_*, BaoVeLuanAn_CapTruong_*, XetDuyetLuanAn_CapTruong_*, ChuyenDe1_*, ChuyenDe2_*,
+-- ChuyenDeTongQuan_* (stages sharing a table are told apart by Loai), ThamDinhLuanAn_Bussines, HoiThao_Bussines, XetDuyetBaoVeDeTai_Bussines
+CREATE TABLE STU_HoiDongBaoVeCoSo (Id_hoi_dong_bao_ve_co_so INTEGER PRIMARY KEY, Loai NVARCHAR(10), ID_sv INT, So_quyet_dinh NVARCHAR(50), Ngay_bao_ve DATETIME);
+CREATE TABLE STU_DanhGiaBaoVeCoSo (Id_danh_gia_bao_ve_co_so INTEGER PRIMARY KEY, Id_hoi_dong_bao_ve_co_so INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_HoiDongDeCuong (ID_y_tuong_hoi_dong_de_cuong INTEGER PRIMARY KEY, Loai NVARCHAR(10), ID_sv INT, So_quyet_dinh NVARCHAR(50), Ngay_bao_ve DATETIME);
+CREATE TABLE STU_DanhGiaDeCuong (ID_hoi_dong_danh_gia_de_cuong INTEGER PRIMARY KEY, ID_y_tuong_hoi_dong_de_cuong INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_HoiDongBaoVeTruong (ID_hoi_dong_bao_ve_truong INTEGER PRIMARY KEY, Loai NVARCHAR(10), ID_sv INT, So_quyet_dinh NVARCHAR(50), Ngay_bao_ve DATETIME);
+CREATE TABLE STU_DanhGiaBaoVeTruong (ID_hoi_dong_danh_gia_truong INTEGER PRIMARY KEY, ID_hoi_dong_bao_ve_truong INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_ChuyenDeHoiDong (ID_chuyen_de_hoi_dong INTEGER PRIMARY KEY, Loai NVARCHAR(10), ID_sv INT, So_quyet_dinh NVARCHAR(50), Ngay_bao_ve DATETIME);
+CREATE TABLE STU_ChuyenDeDanhGia (ID_chuyen_de_danh_gia INTEGER PRIMARY KEY, ID_chuyen_de_hoi_dong INT, Nguoi_danh_gia NVARCHAR(100), Diem FLOAT, Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_ThamDinhLuanAn (ID_tham_dinh INTEGER PRIMARY KEY, ID_sv INT, Nguoi_tham_dinh NVARCHAR(100), Ket_luan NVARCHAR(50), Nhan_xet NVARCHAR(500));
+CREATE TABLE STU_HoiThao (ID_hoi_thao INTEGER PRIMARY KEY, ID_sv INT, Ten_hoi_thao NVARCHAR(200), Ngay_to_chuc DATETIME);
+CREATE TABLE STU_TongHopDiemBaoVeDeTai (ID_sv INT, ID_dt INT, Loai NVARCHAR(10), So_danh_gia INT, Diem FLOAT);
+CREATE TABLE STU_XetBaoVeCoSo_TongHop (ID_sv INT, ID_dt INT, Loai NVARCHAR(10), Diem FLOAT, UNIQUE (ID_sv, Loai));
 
 -- DanhSachCuuSinhVien, RutHoSo, QuaTrinhThucTap, XacMinhVanBang, GiaoVienChuNhiem, QuyetDinhThanhLapLop,
 -- HoatDongLienKetDaoTao, ThongTinChuongTrinh, ThongKeBaoCao, ThongKeGioGiang_HoiDong, ThongKeSinhVienIelts,
