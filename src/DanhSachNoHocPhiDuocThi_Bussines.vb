@@ -111,6 +111,7 @@ Public Class DanhSachNoHocPhiDuocThi_Bussines
         Try
             Dim objDanhMuc As New DanhMuc_Bussines
             Dim dvGiayTo As DataView = objDanhMuc.DanhMuc_Load("STU_LoaiGiayTo", "ID_giay_to", "Ten_giay_to").DefaultView
+            dtDTGT = objDanhMuc.DanhMuc_Load("STU_DoiTuongGiayTo", "Ma_dt", "ID_giay_to")
 
             Dim dtHoSo As New DataTable
             dtHoSo.Columns.Add("ID_giay_to")

@@ -1,0 +1,9 @@
+Imports TELVILIOConnect
+
+''' <summary>Reads catalogue tables.</summary>
+Public Class DanhMuc_Bussines
+    ''' <summary>The id and name columns of a catalogue table, by their names.</summary>
+    Public Function DanhMuc_Load(ByVal Table As String, ByVal ID_col As String, ByVal Name_col As String) As DataTable
+        Return Connect.SelectTable("SELECT " & ID_col & ", " & Name_col & " FROM " & Table)
+    End Function
+End Class

@@ -1,0 +1,1 @@
+DELETE FROM STU_DanhSachNoHocPhiDuocThi WHERE ID_sv = @ID_sv AND Hoc_ky = @Hoc_ky AND Nam_hoc = @Nam_hoc;
