@@ -57,7 +57,7 @@ Public Class DanhSachThiSinhTests
         Assert.Equal("103", Ids(ds.DanhSachThiSinh_KhongDuDieuKienDuThi_NhomNganhThi(1, 1)))
         Assert.Equal("101,102,103,105", Ids(ds.Load_DanhSachThiSinh_DuThi_DotThi_All(1, 1)))
         Assert.Equal("Ha Noi", ds.Load_DanhSachThiSinh_DuThi_DotThi_All(1, 1).Rows(0)("Ten_tinh"))
-        Dim t As Integer = Lich(11)
+        Lich(11)
         ds.Insert_TS_ToChucThiChiTiet(102, "TS001", "", 0)
         Assert.Equal("102", Ids(ds.Load_DanhSachThiSinh_DotThi(1, 1)))
         Assert.Equal("102", Ids(ds.Load_DanhSachThiSinh_DuThi_DotThi_TheoMon_XetTuyen(1)))
