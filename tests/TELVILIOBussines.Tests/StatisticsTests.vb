@@ -82,18 +82,18 @@ Public Class StatisticsTests
 
     <Fact>
     Public Sub ReadsTheRankingBands()
-        TestDb.Run("INSERT INTO MARK_XepLoaiHocTap (ID_xep_loai, Xep_loai, Tu_diem, Den_diem) VALUES (2, 'Gioi', 8, 9), (1, 'Xuat sac', 9, 10)")
+        TestDb.Run("INSERT INTO MARK_XepLoaiHocTap (ID_xep_loai, Xep_loai, Tu_diem, Den_diem, Thang_diem) VALUES (2, 'Gioi', 3.2, 3.6, 4), (1, 'Xuat sac', 3.6, 4, 4), (1, 'Xuat sac', 9, 10, 10)")
         Dim dt As DataTable = New PhanLoaiKetQuaHocTap_Bussines().HienThi_TELVILIOXepLoaiHocTap()
-        Assert.Equal("Xuat sac,Gioi", Col(dt, "Xep_loai"))
-        Assert.Equal(9.0, dt.Rows(0)("Tu_diem"))
+        Assert.Equal("Gioi,Xuat sac", Col(dt, "Xep_loai"))
+        Assert.Equal(3.6, dt.Rows(1)("Tu_diem"))
     End Sub
 
     <Fact>
     Public Sub ReadsTheMarkConversionTable()
         TestDb.Run("INSERT INTO MARK_DiemQuyDoi (ID_xep_loai, Xep_loai, Diem_chu, Diem_so, Tu_diem, Den_diem) VALUES (3, 'Kha', 'B', 3, 7, 8.4), (4, 'Gioi', 'A', 4, 8.5, 10), (0, '', 'F', 0, 0, 3.9)")
         Dim dt As DataTable = New PhanLoaiKetQuaHocTap_Bussines().HienThi_TELVILIOQuyDoiDiem()
-        Assert.Equal("A,B,F", Col(dt, "Diem_chu"))
-        Assert.Equal("4,3,0", Col(dt, "Diem_so"))
+        Assert.Equal("F,B,A", Col(dt, "Diem_chu"))
+        Assert.Equal("0,3,4", Col(dt, "Diem_so"))
     End Sub
 
     <Fact>

@@ -129,13 +129,14 @@ Public Class StudentRecordsTests
 
     <Fact>
     Public Sub KeepsAnIeltsResultAsACourseGrade()
-        TestDb.Run("INSERT INTO MARK_Diem (ID_diem, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc, Diem_thi) VALUES (5, 10, 3, 1, 1, '2025-2026', 5), (6, 11, 3, 1, 1, '2025-2026', 4)")
+        TestDb.Run("INSERT INTO MARK_Diem (ID_diem, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc) VALUES (5, 10, 3, 1, 1, '2025-2026'), (6, 11, 3, 1, 1, '2025-2026')",
+                   "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi) VALUES (5, 1, 5), (6, 1, 4)")
         Dim nn As New NgoaiNgu_Bussines("1", 1, "2025-2026")
         Dim id As Integer = nn.getIdDiemIelts(10, 3, 1, 1, "2025-2026")
         Assert.Equal(5, id)
         Assert.Equal(0, nn.getIdDiemIelts(10, 3, 1, 2, "2025-2026"))
         nn.CapNhatDiemIelts(6.5, 8, "B+", 1, "2025-2026", id)
-        Dim dt As DataTable = TestDb.Rows("SELECT Diem_thi, Diem_so, Diem_chu FROM MARK_Diem WHERE ID_diem = 5")
+        Dim dt As DataTable = TestDb.Rows("SELECT Diem_thi, Diem_so, Diem_chu FROM MARK_DiemThi WHERE ID_diem = 5 AND Lan_thi = 1")
         Assert.Equal("6.5|8|B+", dt.Rows(0)(0) & "|" & dt.Rows(0)(1) & "|" & dt.Rows(0)(2))
         nn.XoaDiemIelts(id)
         Assert.Equal("6", Col(TestDb.Rows("SELECT ID_diem FROM MARK_Diem"), "ID_diem"))
