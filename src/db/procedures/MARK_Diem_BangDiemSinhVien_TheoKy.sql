@@ -1,2 +1,3 @@
-SELECT d.Hoc_ky AS Hoc_ky_hoc, d.Nam_hoc AS Nam_hoc_hoc, d.ID_mon, m.Ky_hieu, m.Ten_mon, ct.So_hoc_trinh, t.Hoc_ky_thi AS Hoc_ky, t.Nam_hoc_thi AS Nam_hoc, t.Lan_thi, t.Diem_thi, t.TBCMH, t.Diem_chu, t.Diem_so, t.Ghi_chu FROM MARK_Diem d JOIN MARK_MonHoc m ON m.ID_mon = d.ID_mon LEFT JOIN PLAN_ChuongTrinhDaoTaoChiTiet ct ON ct.ID_dt = d.ID_dt AND ct.ID_mon = d.ID_mon JOIN MARK_DiemThi t ON t.ID_diem_thi = (SELECT b.ID_diem_thi FROM MARK_DiemThi b WHERE b.ID_diem = d.ID_diem ORDER BY b.TBCMH DESC, b.Lan_thi LIMIT 1)
-WHERE d.ID_sv = @ID_sv ORDER BY d.Nam_hoc, d.Hoc_ky, ct.STT_mon;
+SELECT d.ID_diem, d.ID_sv, d.ID_mon, m.Ky_hieu, m.Ten_mon, d.Hoc_ky, d.Nam_hoc, t.Lan_thi, t.Hoc_ky_thi, t.Nam_hoc_thi, t.Diem_thi, t.TBCMH, t.Diem_so, t.Diem_chu, t.Ghi_chu, ct.So_hoc_trinh
+FROM MARK_Diem d JOIN MARK_MonHoc m ON m.ID_mon = d.ID_mon LEFT JOIN MARK_DiemThi t ON t.ID_diem = d.ID_diem LEFT JOIN PLAN_ChuongTrinhDaoTaoChiTiet ct ON ct.ID_dt = d.ID_dt AND ct.ID_mon = d.ID_mon
+WHERE d.ID_sv = @ID_sv AND t.Lan_thi = 1 ORDER BY d.Nam_hoc, d.Hoc_ky, m.Ky_hieu, t.Lan_thi;
