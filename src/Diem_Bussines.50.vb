@@ -264,57 +264,6 @@ Partial Public Class Diem_Bussines
                         End If
                     End If
                 End If
-                If Hoc_ky > 0 And Nam_Hoc <> "" And Hoc_ky_den = 0 And Nam_Hoc_den = "" Then
-                    y_diem_dia_phuong = arrDiem.Item(idx_mh)
-                    If Not (y_diem_dia_phuong.Tinh_tich_luy = False And dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Nhom_tu_chon > 100) Then
-                        If y_diem_dia_phuong.dsDiemThi.Hoc_ky_xet(Hoc_ky, Nam_Hoc) = Hoc_ky AndAlso y_diem_dia_phuong.dsDiemThi.Nam_hoc_xet(Hoc_ky, Nam_Hoc) = Nam_Hoc Then
-                            dc10 = y_diem_dia_phuong.dsDiemThi.Diem_so_max(Hoc_ky, Nam_Hoc, False)
-                            tp10 = y_diem_dia_phuong.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(pp, qq, ss, Hoc_ky, Nam_Hoc, False, "")
-                            If dc10 >= 0 And tp10 >= 0 Then
-                                so_ht_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                            End If
-                            If dc10 >= 2 And tp10 >= 5 And pp = "" And qq = "" And ss = "" Then
-                                so_ht_hoc_ky += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                            End If
-                            If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = False Then
-                                If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Mon_tot_nghiep = True Then
-                                    If dc10 >= 0 Then
-                                        dc100 += (dc10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem)
-                                        tp100 += (tp10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem)
-                                        So_hoc_trinh_da_tinh_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                                        dmon10 += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem
-                                    End If
-                                    If dc10 >= 2 And tp10 >= 5 And pp = "" And qq = "" And ss = "" Then
-                                        so_hoc_trinh_da_tinh_dc += (dc10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem)
-                                        tbch10 += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                                        tbch4 += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem
-                                    End If
-                                Else
-                                    If dc10 >= 0 And tp10 >= 0 Then
-                                        dc100 += (dc10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh)
-                                        So_hoc_trinh_da_tinh_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                                        tp100 += (tp10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh)
-                                        dmon10 += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                                    End If
-                                    If dc10 >= 2 And tp10 >= 5 And pp = "" And qq = "" And ss = "" Then
-                                        so_hoc_trinh_da_tinh_dc += (dc10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh)
-                                        tbch10 += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                                        tbch4 += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                                    End If
-                                End If
-                            End If
-                            If y_diem_dia_phuong.Hoc_lai_NienChe(So_lan_thi_lai) = True Then
-                                so_mon_hoc_lai += 1
-                            End If
-                            If y_diem_dia_phuong.Thi_lai_SauLan1_Thang10(Hoc_ky, Nam_Hoc, 2, 0) = True Then
-                                so_mon_thi_lai += 1
-                            End If
-                            If y_diem_dia_phuong.dsDiemThi.TBCMH_max(0, "", False) = -1 Or y_diem_dia_phuong.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_Hoc) = "X" Or y_diem_dia_phuong.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_Hoc) = "I" Then
-                                so_mon_cho_diem += 1
-                            End If
-                        End If
-                    End If
-                End If
                 ' Range branch: only the start term is passed to the grade lookups, and there is
                 ' no Hoc_ky_xet check. Every subject with a grade record therefore enters.
                 If Hoc_ky > 0 And Nam_Hoc <> "" And Hoc_ky_den <> 0 And Nam_Hoc_den <> "" Then

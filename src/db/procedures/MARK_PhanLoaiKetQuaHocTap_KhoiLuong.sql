@@ -1,2 +1,2 @@
-SELECT r.Hoc_ky, r.Nam_hoc, COUNT(DISTINCT r.ID_lop_tc) AS So_lop, COUNT(DISTINCT r.ID_mon) AS So_hoc_phan, SUM(r.So_tin_chi) AS So_tin_chi FROM BSKT_DangKyMon r JOIN STU_HoSoSinhVien sv ON sv.ID_sv = r.ID_sv JOIN STU_Lop l ON l.ID_lop = sv.ID_lop
-WHERE l.ID_he = @ID_he AND r.Nam_hoc = @Nam_hoc GROUP BY r.Hoc_ky, r.Nam_hoc ORDER BY r.Hoc_ky;
+SELECT k.Hoc_ky, CASE WHEN IFNULL(k.Ky_dang_ky, 0) <> 0 THEN 1 ELSE 0 END AS Ky_phu, COUNT(DISTINCT k.ID_sv) AS So_SV FROM MARK_TongHopDiemKy k JOIN STU_HoSoSinhVien s ON s.ID_sv = k.ID_sv JOIN STU_Lop l ON l.ID_lop = s.ID_lop
+WHERE l.ID_he = @ID_he AND k.Nam_hoc = @Nam_hoc GROUP BY k.Hoc_ky, CASE WHEN IFNULL(k.Ky_dang_ky, 0) <> 0 THEN 1 ELSE 0 END ORDER BY k.Hoc_ky, 2;

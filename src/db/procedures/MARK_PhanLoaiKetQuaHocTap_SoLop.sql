@@ -1,2 +1,2 @@
-SELECT r.Hoc_ky, r.Nam_hoc, COUNT(DISTINCT r.ID_lop_tc) AS So_lop FROM BSKT_DangKyMon r JOIN STU_HoSoSinhVien sv ON sv.ID_sv = r.ID_sv JOIN STU_Lop l ON l.ID_lop = sv.ID_lop
-WHERE l.ID_he = @ID_he AND r.Nam_hoc = @Nam_hoc AND r.Hoc_ky = @Hoc_ky AND IFNULL(r.Ky_dang_ky, 0) = 0 GROUP BY r.Hoc_ky, r.Nam_hoc ORDER BY r.Hoc_ky;
+SELECT COUNT(DISTINCT d.ID_lop_tc) AS So_lop FROM BSKT_DangKyMon d JOIN STU_HoSoSinhVien s ON s.ID_sv = d.ID_sv JOIN STU_Lop l ON l.ID_lop = s.ID_lop
+WHERE l.ID_he = @ID_he AND d.Nam_hoc = @Nam_hoc AND d.Hoc_ky = @Hoc_ky AND IFNULL(d.Ky_dang_ky, 0) = 0;
