@@ -368,7 +368,7 @@ Partial Public Class Diem_Bussines
                             ' score, MC for the letter grade, MS for the 4-point score and MG for
                             ' the note. They are added lazily, so only courses some student has a
                             ' mark for get columns.
-                            If Not dt.Columns.IndexOf("M" & ID_mon.ToString) <> -1 Then dt.Columns.Add("M" & ID_mon.ToString, GetType(Double))
+                            If Not dt.Columns.IndexOf("M" & ID_mon.ToString) <> -1 Then dt.Columns.Add("M" & ID_mon.ToString, GetType(String))
                             If Not dt.Columns.IndexOf("MI" & ID_mon.ToString) <> -1 Then dt.Columns.Add("MI" & ID_mon.ToString, GetType(Double))
                             If Not dt.Columns.IndexOf("MI" & ID_mon.ToString) <> -1 Then dt.Columns.Add("MI" & ID_mon.ToString, GetType(Double))
                             If Not dt.Columns.IndexOf("MC" & ID_mon.ToString) <> -1 Then dt.Columns.Add("MC" & ID_mon.ToString)

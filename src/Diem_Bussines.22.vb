@@ -156,7 +156,7 @@ Partial Public Class Diem_Bussines
                                 Diem_tong_tinh_TBC = Math.Round(.dsDiemThi.Diem_so_lan_TH(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky, False) + 0.00001, Lam_tron_TBCMH)
                                 Diem_chu = .dsDiemThi.Diem_chu_lan_TH(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky, False)
 
-                                TBCMH = Math.Round(.dsDiemThi.TBCMH_lan_TH_ThanhPhanThi(GhiChuThanhPhanThi_, GhiChuThanhPhanThi, GhiChuThanhPhanThi2, 1, Hoc_ky, Nam_hoc, Ky_dang_ky, False, "") + 0.00001, Lam_tron_TBCMH)
+                                TBCMH = Math.Round(.dsDiemThi.TBCMH_lan_TH_ThanhPhanThi(GhiChuThanhPhanThi_, GhiChuThanhPhanThi, GhiChuThanhPhanThi2, Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky, False, "") + 0.00001, Lam_tron_TBCMH)
 
                                 Ghi_chu = .dsDiemThi.Ghi_chu_lan_TH(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky, False)
                             Else

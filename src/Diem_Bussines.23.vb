@@ -380,7 +380,7 @@ Partial Public Class Diem_Bussines
                         ' is reached. Rows processed earlier hold DBNull in them. MC gets no type,
                         ' so it defaults to String.
                         If dt.Columns.IndexOf("M" & mID_mon.ToString) = -1 Then
-                            dt.Columns.Add("M" & mID_mon.ToString, GetType(Double))
+                            dt.Columns.Add("M" & mID_mon.ToString, GetType(String))
                         End If
                         If dt.Columns.IndexOf("MI" & mID_mon.ToString) = -1 Then
                             dt.Columns.Add("MI" & mID_mon.ToString, GetType(Double))

@@ -307,7 +307,7 @@ Partial Public Class Diem_Bussines
                         End If
                         ' Per-course columns: M is the display value chosen by Hien_thi_diem, MI
                         ' is the 10-point average, MC the letter, and MS the recorded score.
-                        If mdtTmp.Columns.IndexOf("M" & ID_mon.ToString) = -1 Then mdtTmp.Columns.Add("M" & ID_mon.ToString, GetType(Double))
+                        If mdtTmp.Columns.IndexOf("M" & ID_mon.ToString) = -1 Then mdtTmp.Columns.Add("M" & ID_mon.ToString, GetType(String))
                         If mdtTmp.Columns.IndexOf("MI" & ID_mon.ToString) = -1 Then mdtTmp.Columns.Add("MI" & ID_mon.ToString, GetType(Double))
                         If mdtTmp.Columns.IndexOf("MC" & ID_mon.ToString) = -1 Then mdtTmp.Columns.Add("MC" & ID_mon.ToString)
                         If mdtTmp.Columns.IndexOf("MS" & ID_mon.ToString) = -1 Then mdtTmp.Columns.Add("MS" & ID_mon.ToString, GetType(Double))

@@ -164,10 +164,10 @@ Partial Public Class Diem_Bussines
         ' stored as text.
         For count_monhoc = 0 To dsMonHoc.Count - 1
             If dt_result.Columns.IndexOf("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dt_result.Columns.Add("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dt_result.Columns.Add("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dt_result.Columns.IndexOf("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dt_result.Columns.Add("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dt_result.Columns.Add("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
 
             If dt_result.Columns.IndexOf("MC" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
@@ -827,9 +827,9 @@ Partial Public Class Diem_Bussines
                         End If
                         If Hien_thi_diem = 0 Then
                             If Ghi_chu_max = "MH" Then
-                                dt_result.Rows(sv)("M" & ID_mon.ToString) = Diem_chu_max
-                            Else
                                 dt_result.Rows(sv)("M" & ID_mon.ToString) = Ghi_chu_max
+                            Else
+                                dt_result.Rows(sv)("M" & ID_mon.ToString) = Diem_chu_max
                             End If
                         ElseIf Hien_thi_diem = 1 Then
                             If Diem_so_max >= 0 Then

@@ -166,10 +166,10 @@ Partial Public Class Diem_Bussines
         ' Hien_thi_ghi_chu is set.
         For j As Integer = 0 To dsMonHoc.Count - 1
             If dt.Columns.IndexOf("M1_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dt.Columns.Add("M1_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dt.Columns.Add("M1_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dt.Columns.IndexOf("M2_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dt.Columns.Add("M2_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dt.Columns.Add("M2_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dt.Columns.IndexOf("MC" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
                 dt.Columns.Add("MC" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString) 'Chu

@@ -167,10 +167,10 @@ Partial Public Class Diem_Bussines
             ' subject 5 gives "M1_5". MC, M and MG are untyped and so hold strings. MG exists only
             ' when notes are requested.
             If dtDanhSachSinhVien_tmp.Columns.IndexOf("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dtDanhSachSinhVien_tmp.Columns.Add("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dtDanhSachSinhVien_tmp.Columns.Add("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dtDanhSachSinhVien_tmp.Columns.IndexOf("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dtDanhSachSinhVien_tmp.Columns.Add("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dtDanhSachSinhVien_tmp.Columns.Add("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dtDanhSachSinhVien_tmp.Columns.IndexOf("MC" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
                 dtDanhSachSinhVien_tmp.Columns.Add("MC" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString)
@@ -564,13 +564,12 @@ Partial Public Class Diem_Bussines
                         End If
                     End If
 
-                    ' In letter mode the M column shows the note, or the letter when the note is
-                    ' "MH". An empty note leaves an empty string.
+                    ' In letter mode the M column shows the letter, or the note when it is "MH".
                     If Hien_thi_diem = 0 Then
                         If Ghi_chu_max_lan2 = "MH" Then
-                            dtDanhSachSinhVien_tmp.Rows(i).Item("M" & Id_mon.ToString) = Diem_chu_max_TongHop
-                        Else
                             dtDanhSachSinhVien_tmp.Rows(i).Item("M" & Id_mon.ToString) = Ghi_chu_max_lan2
+                        Else
+                            dtDanhSachSinhVien_tmp.Rows(i).Item("M" & Id_mon.ToString) = Diem_chu_max_TongHop
                         End If
                     ElseIf Hien_thi_diem = 1 Then
                         If Diem_so_max_TongHop >= 0 Then

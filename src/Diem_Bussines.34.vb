@@ -1075,9 +1075,9 @@ Partial Public Class Diem_Bussines
                         Next
                         If Hien_thi_diem = 0 Then
                             If sGhi_chu = "MH" Then
-                                dt_Luu.Rows(j)("M" & id_monhoc.ToString) = sDiem_chu
-                            Else
                                 dt_Luu.Rows(j)("M" & id_monhoc.ToString) = sGhi_chu
+                            Else
+                                dt_Luu.Rows(j)("M" & id_monhoc.ToString) = sDiem_chu
                             End If
                         ElseIf Hien_thi_diem = 1 Then
                             If Diem_so >= 0 Then

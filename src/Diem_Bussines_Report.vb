@@ -608,9 +608,9 @@ Partial Public Class Diem_Bussines
                             End If
                             If Hien_thi_diem = 0 Then
                                 If GhiChuMax = "MH" Then
-                                    dt.Rows(j)("M" & rID_mon.ToString) = DiemChuMax
-                                Else
                                     dt.Rows(j)("M" & rID_mon.ToString) = GhiChuMax
+                                Else
+                                    dt.Rows(j)("M" & rID_mon.ToString) = DiemChuMax
                                 End If
                             ElseIf Hien_thi_diem = 1 Then
                                 If DiemMax >= 0 Then
