@@ -349,8 +349,8 @@ Partial Public Class Diem_Bussines
                     If TBCHT > 4 Then
                         TBCHT = 4
                     End If
-                    If TBCHT10 > 4 Then
-                        TBCHT10 = 4
+                    If TBCHT10 > 10 Then
+                        TBCHT10 = 10
                     End If
 
                 End If
