@@ -115,6 +115,7 @@ Partial Public Class Diem_Bussines
         ' Delete removes a row outright, only indices already visited shift, so no unvisited
         ' student is skipped.
         For dem = arrDanhSach.Rows.Count - 1 To 0 Step -1
+            dDiem_TBCHT = 0 : dDiem_TBCHT10 = 0
             'Default values
             iSo_mon_no = 0
             dDiem_so_TBCHT = 0

@@ -200,6 +200,7 @@ Partial Public Class Diem_Bussines
         ' row in the Added state removes it from the collection at once, and a forward loop would
         ' then skip the row that slides into its index.
         For i As Integer = dt.Rows.Count - 1 To 0 Step -1
+            TBCHT = 0 : TBCHT10 = 0
             ' Every total is reset here for each student, because a value left over from the
             ' previous row would flow into this student's averages.
             So_mon_no = 0

@@ -199,6 +199,7 @@ Partial Public Class Diem_Bussines
         Dim objDanhSachXetTotNghiep_DataAccess As New DanhSachXetTotNghiep_DataAccess
         'END - Add 06/05/2013
         For i As Integer = dtDanhSachSinhVien_tmp.Rows.Count - 1 To 0 Step -1
+            TBCHT_lan2 = 0 : TBCHT10_lan2 = 0
             Dem_mon_na = 0
             Tong_diem4 = 0
             TBCTL_lan2 = 0

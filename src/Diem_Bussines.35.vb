@@ -116,6 +116,7 @@ Partial Public Class Diem_Bussines
         ' pass. An index already passed is never read again. If Delete removes an added row at
         ' once, the lower indices still to be visited do not shift.
         For iSV As Integer = TongHopDiemTinChiTichLuy_ThangDiem4.Rows.Count - 1 To 0 Step -1
+            TBCHT = 0 : TBCHT10 = 0
 
             dem_mon_no = 0
             tong_diem4 = 0

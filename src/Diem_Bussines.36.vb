@@ -83,6 +83,7 @@ Partial Public Class Diem_Bussines
         ' index i never shifts the indices still to be visited, whether Delete removes the row at
         ' once or only marks it.
         For i As Integer = dtDiemTichLuy.Rows.Count - 1 To 0 Step -1
+            TBCHT = 0 : TBCHT10 = 0
             SoMonNo = 0 : Tong_diem4 = 0 : Tong_diem_Tl = 0 : Tong_diem_Tl10 = 0 : Tong_diem10 = 0 : So_hoc_trinh_Tl = 0 : So_hoc_trinh_Tl_hs = 0
             So_hoc_trinh = 0 : So_hoc_trinh_hs = 0 : Tong_so_hoc_trinh = 0 : Name_mon_no = "" : So_mon_dat_diem_D_xuong = 0
             So_hoc_trinh_No = 0 : So_hoc_trinh_chua_hoc = 0

@@ -112,6 +112,7 @@ Partial Public Class Diem_Bussines
         ' Delete removes the row at once or only marks it. The delete must stay the last use of
         ' dt.Rows(r) in the body, because a row marked deleted can no longer be read.
         For r = dt.Rows.Count - 1 To 0 Step -1
+            DiemTBCHT = 0 : DiemTBCHT10 = 0
             ' Per-student totals and the owed list are reset here. Variables declared outside the
             ' loops otherwise keep their values from the previous student.
             So_mon_no = 0

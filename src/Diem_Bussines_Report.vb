@@ -91,6 +91,7 @@ Partial Public Class Diem_Bussines
         ' may delete the current row. Delete removes a row from the collection at once when it
         ' is in the Added state, and going backwards keeps the remaining indexes valid.
         For j As Integer = dt.Rows.Count - 1 To 0 Step -1
+            TBCHT = 0 : TBCHT10_tich_luy = 0
             Dim nSoMonNo As Integer = 0
             Dim Tong_diem_he_so As Double = 0
             Dim Tong_diem_he_so_CHT As Double = 0
