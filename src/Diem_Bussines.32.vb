@@ -296,9 +296,7 @@ Partial Public Class Diem_Bussines
                         Continue For
                     End If
                     clngCount_So_mon_no = esDiem.dsDiemThi.Count
-                    ' The first-attempt 4-point score is rounded to a whole number, half away from
-                    ' zero. For example, 2.5 becomes 3 and 1.4 becomes 1.
-                    Diem_so_lan1 = Math.Round(esDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
+                    Diem_so_lan1 = Math.Round(esDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                     Diem_chu_lan1 = esDiem.dsDiemThi.Diem_chu_lan1()
                     Diem_so_max_TongHop = Math.Round(esDiem.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                     Diem_chu_max_TongHop = esDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
