@@ -1,0 +1,42 @@
+Namespace Global.TELVILIO.Objects
+    ''' <summary>Who may register for a subject: programme type, faculty, cohort, programme, major.</summary>
+    Public Class TELVILIOPhamViDangKy
+        Public Property ID_mon_bskt As Integer
+        Public Property ID_he As Integer
+        Public Property ID_khoa As Integer
+        Public Property Khoa_hoc As Integer
+        Public Property ID_nganh As Integer
+        Public Property ID_chuyen_nganh As Integer
+        Public Property Ten_he As String
+        Public Property Ten_khoa As String
+    End Class
+
+    ''' <summary>The registration scopes of a subject; its own ID_he..ID_chuyen_nganh are the subject's main scope.</summary>
+    Public Class TELVILIODanhSachPhamViDangKy
+        Private arr As New List(Of TELVILIOPhamViDangKy)
+        Public Property ID_he As Integer
+        Public Property ID_khoa As Integer
+        Public Property Khoa_hoc As Integer
+        Public Property ID_chuyen_nganh As Integer
+
+        Public Sub Add(ByVal obj As TELVILIOPhamViDangKy)
+            arr.Add(obj)
+        End Sub
+
+        Public ReadOnly Property Count() As Integer
+            Get
+                Return arr.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property TELVILIODanhSachPhamViDangKy(ByVal idx As Integer) As TELVILIOPhamViDangKy
+            Get
+                Return arr(idx)
+            End Get
+        End Property
+
+        Public Function Tim_idx(ByVal ID_mon_bskt As Integer) As Integer
+            Return arr.FindIndex(Function(x) x.ID_mon_bskt = ID_mon_bskt)
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,1 @@
+DELETE FROM BSKT_DanhSachLop WHERE ID_thi_sinh = @ID_thi_sinh AND ID_lop_bskt = @ID_lop_tc;

@@ -1,0 +1,1 @@
+SELECT * FROM PLAN_KeHoachKyHieu ORDER BY Ky_hieu;

@@ -1,0 +1,1 @@
+SELECT DISTINCT Khoa_hoc, Nien_khoa FROM STU_Lop ORDER BY Khoa_hoc;

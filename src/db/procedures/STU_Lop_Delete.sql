@@ -1,0 +1,1 @@
+DELETE FROM STU_Lop WHERE ID_lop = @ID_lop;
