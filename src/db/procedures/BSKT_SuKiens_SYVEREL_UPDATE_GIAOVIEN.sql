@@ -1,0 +1,1 @@
+UPDATE BSKT_SuKien SET ID_cb = NULLIF(@ID_cb, '') WHERE ID = @ID;
