@@ -147,3 +147,94 @@ Public Class DanhSachLopTests
         Assert.Equal("2,1,0", Col(dt, "So_buoi"))
     End Sub
 End Class
+
+Public Class LopBSKTTests
+    Public Sub New()
+        Seed()
+        TestDb.Run("INSERT INTO PLAN_KeHoachTuan (Ky_dang_ky, Tuan_thu, Tuan_thu_trong_dot) VALUES (5, 36, 1), (5, 44, 9), (5, 51, 16)",
+                   "INSERT INTO BSKT_SuKien (ID_lop_bskt, Thu, Tiet, So_tiet, ID_phong, ID_cb, Da_xep_lich, Tu_tuan, Den_tuan) VALUES (11, 2, 1, 3, 1, 9, 1, 36, 44), (13, 4, 6, 3, 1, 9, 1, 44, 51)")
+    End Sub
+
+    <Fact>
+    Public Sub LoadsAnIntakesClassesWithGroupCounts()
+        Dim bu As New LopBSKT_Bussines(5)
+        Assert.Equal(3, bu.Count)
+        Assert.Equal(11, bu(0).ID_lop_bskt)
+        Assert.Equal(1, bu(0).So_nhom)
+        Assert.Equal(0, bu(1).So_nhom)
+        Assert.Equal(2, bu(0).So_buoi_tuan)
+        Assert.Equal("Nguyễn Thầy", bu(0).Ho_ten_gv)
+        Assert.Equal("P101", bu(0).Ten_phong)
+        Assert.Equal(3, bu(0).Si_so)
+        Assert.Equal(#9/1/2025#, bu(0).Tu_ngay)
+        Assert.Equal(2, bu.Tim_chi_so(13))
+        Assert.Equal(-1, bu.Tim_chi_so(99))
+        Assert.Equal(-1, bu.Tim_ID_lop("không có"))
+        Assert.Equal(0, New LopBSKT_Bussines(6).Count)
+    End Sub
+
+    <Fact>
+    Public Sub ConvertsCalendarWeeksToWeeksOfThePeriodAndBack()
+        Dim bu As New LopBSKT_Bussines(5)
+        bu.FillTuanTrongDot(5)
+        Assert.Equal(1, bu(0).Tu_tuan_trong_dot)
+        Assert.Equal(9, bu(0).Den_tuan_trong_dot)
+        Assert.Equal(16, bu(2).Den_tuan_trong_dot)
+        Dim lop As New TELVILIOLopBSKT With {.Tu_tuan_trong_dot = 9, .Den_tuan_trong_dot = 16}
+        bu.ConvertToTuanInDB(lop)
+        Assert.Equal(44, lop.Tu_tuan)
+        Assert.Equal(51, lop.Den_tuan)
+    End Sub
+
+    <Fact>
+    Public Sub NamesClassesAndGroupsInTheGrid()
+        Dim dt As DataTable = New LopBSKT_Bussines().DanhSachLopHocPhanTinChi(5)
+        Assert.Equal("CTDL (N01),CTDL (N01.TH01),GT (N01)", Col(dt, "Ten_lop_tc"))
+        Assert.Equal("Sáng", dt.Rows(0)("Ten_ca"))
+        Assert.Equal("Cấu trúc dữ liệu", dt.Rows(1)("Ten_mon"))
+    End Sub
+
+    <Fact>
+    Public Sub ListsRegistrationsAndTheirCounts()
+        Dim bu As New LopBSKT_Bussines()
+        Dim dk As DataTable = bu.HienThi_TELVILIOLopSVDangKyTinChi(0, 1, "2025-2026", 0, 0, 0, 0, "11,13")
+        Assert.Equal("1,2,3,1", Col(dk, "ID_thi_sinh"))
+        Assert.False(CBool(dk.Rows(0)("Chon")))
+        Assert.Equal("3,1", Col(bu.HienThi_TELVILIOThongKeSVLopTinChi1(1, "2025-2026", 0, 0, 0, 0, "11,13"), "So_sv_dang_ky"))
+        Assert.Equal("2,1,1", Col(bu.HienThi_TELVILIOThongKeSVDangKyTinChi(1, "2025-2026", 0, 0, 0, 0, "11,13"), "So_lop_dang_ky"))
+        Assert.Equal("2,3", Col(bu.HienThi_DanhSach_ChuaHoc(5, 51), "ID_thi_sinh"))
+    End Sub
+
+    <Fact>
+    Public Sub CancelsAClassOrARegistrationWithAReason()
+        Dim bu As New LopBSKT_Bussines()
+        bu.CapNhat_TELVILIOHuyLop(13, 1, "Ít học viên")
+        Assert.Equal(2, New LopBSKT_Bussines(5).Count)
+        Assert.Equal("1", Col(bu.HienThi_TELVILIOLopSVDangKyTinChi(1, 1, "", 0, 0, 0, 0, "13"), "ID_thi_sinh"))
+        bu.CapNhat_TELVILIOHuyDangKySV(11, 2, "Bận")
+        Assert.Equal("1|Bận", Cell("SELECT Huy_dang_ky || '|' || Ly_do FROM BSKT_DanhSachLop WHERE ID_lop_bskt = 11 AND ID_thi_sinh = 2"))
+    End Sub
+
+    <Fact>
+    Public Sub ChecksACandidatesTimetableForAClash()
+        Dim bu As New LopBSKT_Bussines()
+        Dim thu, tiet As Integer
+        bu.TKB_Lop_tin_chi(11, thu, tiet)
+        Assert.Equal(2, thu)
+        Assert.Equal(1, tiet)
+        bu.TKB_Lop_tin_chi(12, thu, tiet)
+        Assert.Equal(0, thu)
+        Assert.False(bu.KiemTra_TKB_SV(5, 2, 1, 1))
+        Assert.True(bu.KiemTra_TKB_SV(5, 2, 1, 3))
+        Assert.True(bu.KiemTra_TKB_SV(5, 3, 1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub FindsTheTermAndListsRoomAndTeacherTimetables()
+        Dim bu As New LopBSKT_Bussines()
+        Assert.Equal(5, bu.Ky_dang_ky(1, 1, "2025-2026"))
+        Assert.Equal(0, bu.Ky_dang_ky(1, 2, "2025-2026"))
+        Assert.Equal("P101,P101", Col(bu.tkb_PhongHoc(5), "So_phong"))
+        Assert.Equal("11,13", Col(bu.tkb_GiaoVien(5), "ID_lop_bskt"))
+    End Sub
+End Class
