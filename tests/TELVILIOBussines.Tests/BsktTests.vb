@@ -238,3 +238,177 @@ Public Class LopBSKTTests
         Assert.Equal("11,13", Col(bu.tkb_GiaoVien(5), "ID_lop_bskt"))
     End Sub
 End Class
+
+Public Class MonBSKTTests
+    Public Sub New()
+        Seed()
+    End Sub
+
+    Private Shared Function Sessions(ByVal ID_lop_bskt As Integer) As String
+        Return Col(TestDb.Rows("SELECT So_tiet || '@' || Tu_tuan || '-' || Den_tuan || '/' || Thu || '/' || Da_xep_lich AS s FROM BSKT_SuKien WHERE ID_lop_bskt = " & ID_lop_bskt & " ORDER BY ID"), "s")
+    End Function
+
+    <Fact>
+    Public Sub LoadsSubjectsWithTheirClassesAndTheTerm()
+        Dim bu As New MonBSKT_Bussines(5)
+        Assert.Equal(2, bu.Count)
+        Assert.Equal("Cấu trúc dữ liệu", bu(0).Ten_mon)
+        Assert.Equal(2, bu(0).dsLopTinChi.Count)
+        Assert.Equal(13, bu(1).dsLopTinChi(0).ID_lop_bskt)
+        Assert.Equal(1, bu.Dot)
+        Assert.Equal("2025-2026", bu.Nam_hoc)
+        Assert.Equal(#12/31/2025#, bu.Den_ngay)
+        Dim other As New MonBSKT_Bussines()
+        other.HienThi_MonBSKT(5)
+        Assert.Equal(2, other.Count)
+        other.Remove(0)
+        Assert.Equal("Giải tích", other(0).Ten_mon)
+        Assert.Equal(0, New MonBSKT_Bussines(6).Count)
+    End Sub
+
+    <Fact>
+    Public Sub ShowsSubjectAndClassGrids()
+        Dim bu As New MonBSKT_Bussines(5)
+        Assert.Equal("50,51", Col(bu.DanhSachHocPhan(), "ID_mon"))
+        Dim mon As DataTable = bu.DanhSachMonTinChi()
+        Assert.Equal("45,30", Col(mon, "So_tiet"))
+        Assert.Equal("Cấu trúc dữ liệu(CTDL),Giải tích(GT)", Col(bu.DanhSachMonTinChiTKB(), "Ten_mon"))
+        Assert.Equal("11,12,13", Col(bu.DanhSachMonLopBSKT(), "ID_lop_bskt"))
+        Assert.Equal("11,12,13", Col(bu.DanhSachMonLopTinChi_TCT(), "ID_lop_bskt"))
+        Assert.Equal("11,12", Col(bu.DanhSachLopTinChi(0), "ID_lop_bskt"))
+        Assert.Equal("12", Col(bu.DanhSachNhomTinChi(0, 11), "ID_lop_bskt"))
+        Assert.Equal(0, bu.DanhSachPhamViDangKy(0).Rows.Count)
+        Assert.Equal(0, bu.Tim_idx(1))
+        Assert.Equal(1, bu.Tim_lop_idx("MA1", "GT"))
+        Assert.Equal(1, bu.Tim_lop_tc_idx(0, 1, 11))
+    End Sub
+
+    <Fact>
+    Public Sub ShowsTeacherAndRoomAssignment()
+        Dim bu As New MonBSKT_Bussines(5)
+        Dim gv As DataTable = bu.DanhSachPhanGiaoVien(7).DefaultView.ToTable()
+        ' only permanent teachers are named
+        Assert.Equal("Nguyễn Thầy,,Nguyễn Thầy", Col(gv, "Ho_ten"))
+        Assert.Equal(0, bu.DanhSachPhanGiaoVien(8).Rows.Count)
+        Assert.Equal("P101,P102,P101", Col(bu.DanhSachPhanPhongHoc().DefaultView.ToTable(), "Ten_phong"))
+    End Sub
+
+    <Fact>
+    Public Sub CountsTheTermsWeeksAndDates()
+        Dim bu As New MonBSKT_Bussines(5)
+        Assert.Equal(1, bu.Lay_TuanDau(#9/1/2025#))
+        Assert.Equal(2, bu.Lay_TuanDau(#9/8/2025#))
+        Assert.Equal(2, bu.Lay_DenTuan(#9/12/2025#))
+        Assert.Equal(#9/8/2025#, bu.Lay_TuNgay(2))
+        Assert.Equal(#9/5/2025#, bu.Lay_DenNgay(1))
+        Assert.Equal(#9/12/2025#, bu.Lay_NgayCuoiTuan(#9/8/2025#))
+        Assert.Equal(5, bu.getKyDangKy(1, 1, "2025-2026"))
+        Assert.Equal(0, bu.getKyDangKy(2, 1, "2025-2026"))
+    End Sub
+
+    <Fact>
+    Public Sub KeepsSubjects()
+        Dim bu As New MonBSKT_Bussines()
+        Assert.True(bu.KiemTra_MonTinChi(5, 50, 3))
+        Assert.False(bu.KiemTra_MonTinChi(5, 50, 2))
+        Assert.True(bu.KiemTra_MonTinChi_Ten(5, "GT"))
+        Assert.False(bu.KiemTra_MonTinChi_TenUpdate(2, 5, "GT"))
+        Assert.True(bu.KiemTra_MonTinChi_TenUpdate(1, 5, "GT"))
+        Dim mon As New TELVILIOMonBSKT With {.ID_dot_tuyen = 5, .ID_mon = 51, .Ky_hieu_lop = "GT2", .So_hoc_trinh = 2, .Ly_thuyet = 30}
+        Assert.Equal(3, bu.ThemMoi_TELVILIOMonBSKT(mon))
+        Assert.Equal(4, bu.ThemMoi_TELVILIOMonBSKT_CoSo(New TELVILIOMonBSKT With {.ID_dot_tuyen = 5, .ID_mon = 50, .Ky_hieu_lop = "CTDL2"}))
+        mon.Thuc_hanh = 10
+        Assert.Equal(1, bu.CapNhat_TELVILIOMonBSKT(mon, 3))
+        Assert.Equal(1, bu.KhoaMo_MonTinChi(True, 3))
+        Assert.Equal("10|1", Cell("SELECT Thuc_hanh || '|' || Locked FROM BSKT_Mon WHERE ID_mon_bskt = 3"))
+        Assert.Equal(1, bu.Xoa_TELVILIOMonBSKT(4))
+        Assert.Equal(3, New MonBSKT_Bussines(5).Count)
+    End Sub
+
+    <Fact>
+    Public Sub KeepsClasses()
+        Dim bu As New MonBSKT_Bussines()
+        Dim lop As New TELVILIOLopBSKT With {.ID_mon_bskt = 2, .STT_lop = 2, .Ky_hieu_lop = "GT", .Ten_lop_hp = "GT (N02)", .So_sv_max = 30, .Tu_ngay = #11/1/2025#, .Den_ngay = #12/20/2025#, .ID_phong = 2, .ID_cb = "8"}
+        Assert.Equal(14, bu.ThemMoi_TELVILIOLopBSKT(lop))
+        Assert.Equal(15, bu.ThemMoi_TELVILIOLopBSKT_Full_Time(lop))
+        lop.So_sv_max = 25
+        Assert.Equal(1, bu.CapNhat_TELVILIOLopBSKT(lop, 14))
+        Assert.Equal(1, bu.CapNhat_TELVILIOLopBSKTEdit(lop, 15))
+        lop.ID_chuyen_nganh = 1000
+        Assert.Equal(1, bu.CapNhat_TELVILIOLopBSKT_PhamVi(lop, 14))
+        Dim m As New MonBSKT_Bussines(5)
+        Dim loaded As TELVILIOLopBSKT = m(1).dsLopTinChi(1)
+        Assert.Equal(25, loaded.So_sv_max)
+        Assert.Equal(1000, loaded.ID_chuyen_nganh)
+        Assert.Equal("8", loaded.ID_cb)
+        TestDb.Run("INSERT INTO BSKT_SuKien (ID_lop_bskt, Thu, Tiet, So_tiet) VALUES (14, 2, 1, 3)")
+        Assert.Equal(1, bu.Check_SuKien_LopTinChi(14).Rows.Count)
+        Assert.Equal(2, bu.Xoa_TELVILIOLopBSKT(14))
+        Assert.Equal(0, bu.Check_SuKien_LopTinChi(14).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CreatesAClassAndGeneratesItsUnplacedSessions()
+        Dim bu As New MonBSKT_Bussines()
+        Dim lop As New TELVILIOLopBSKT With {.ID_mon_bskt = 2, .STT_lop = 2, .Ten_lop_hp = "GT (N02)", .ID_phong = 1, .ID_cb = "9"}
+        Dim gd As New List(Of Giai_doan) From {New Giai_doan With {.Noi_dung = "6/3", .Tu_tuan = 44, .Den_tuan = 47}, New Giai_doan With {.Noi_dung = "4", .Tu_tuan = 48, .Den_tuan = 51}}
+        ' 9 hours make 3 sessions of 3; 4 hours make 2 of 2
+        Assert.Equal(14, bu.ThemMoi_TELVILIOLopBSKT_SinhSuKienTuDong(lop, gd))
+        Assert.Equal("3@44-47/-1/0,3@44-47/-1/0,3@44-47/-1/0,2@48-51/-1/0,2@48-51/-1/0", Sessions(14))
+        ' So_tiet_tuan 7 over 2 sessions a week: 3 and 4
+        Assert.Equal(15, bu.ThemMoi_TELVILIOLopBSKT_SinhSuKienTuDong(lop, gd.Take(1).ToList(), 7, 2, 2))
+        Assert.Equal("3@44-47/-1/0,4@44-47/-1/0", Sessions(15))
+        ' sessions of at most So_boi_tiet periods
+        Assert.Equal(16, bu.ThemMoi_TELVILIOLopBSKT_SinhSuKienTuDong_ThamSoCapTiet(lop, gd.Take(1).ToList(), 5))
+        Assert.Equal("4@44-47/-1/0,5@44-47/-1/0", Sessions(16))
+        Assert.Equal(11, bu.SinhSuKienTuDongTuLopTinChi(11, gd.Skip(1).ToList(), 6, 2, 1, "9"))
+        Assert.Equal("3@48-51/-1/0,3@48-51/-1/0", Sessions(11))
+    End Sub
+
+    <Fact>
+    Public Sub KeepsRegistrationScopes()
+        Dim bu As New MonBSKT_Bussines()
+        TestDb.Run("INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, Khoa_hoc, ID_dt) VALUES (70, 'CH25A', 2, 25, 3), (71, 'CH25B', 2, 25, 3)")
+        Assert.Equal(1, bu.CapNhat_TELVILIOPhamViDangKy(New TELVILIOPhamViDangKy With {.ID_he = 2, .ID_khoa = 10, .Khoa_hoc = 25, .ID_chuyen_nganh = 1000}, 1))
+        Dim pv As DataTable = bu.HienThi_PhamViDangKyTheoMonTinChi(1)
+        Assert.Equal("Thạc sĩ", pv.Rows(0)("Ten_he"))
+        Assert.False(CBool(pv.Rows(0)("Chon")))
+        Assert.Equal(1, bu.Xoa_TELVILIOPhamViDangKy(1))
+        ' admin classes allowed into a BSKT class
+        Assert.False(bu.CheckExist_tkbPhamViDangKyLop(11, 70))
+        Assert.Equal(1, bu.ThemMoi_ESStkbPhamViDangKyLop(11, 70))
+        Assert.True(bu.CheckExist_tkbPhamViDangKyLop(11, 70))
+        Assert.Equal("70", Col(bu.HienThi_ESStkbPhamViDangKyLop_DanhSach(5, 3), "ID_lop"))
+        Assert.Equal("12,13", Col(bu.HienThi_ESStkbPhamViDangKyLopChon_DanhSach(5, 70), "ID_lop_bskt"))
+        Assert.Equal("12,13", Col(bu.HienThi_ESStkbPhamViDangKyLopChon_DanhSach_TheoNhomChuyenNganh(5, 70), "ID_lop_bskt"))
+        Assert.Equal("71", Col(bu.HienThi_ESStkbPhamViDangKy_ChuyenNganh_DanhSach(5, 2, 25, 1, 3), "ID_lop"))
+        Assert.Equal("70", Col(bu.HienThi_ESStkbPhamViDangKy_ChuyenNganh_DanhSach_DaPhanBo(5, 2, 25, 1, 3), "ID_lop"))
+        Assert.Equal("11", Col(bu.HienThi_ESStkbPhamViDangKyLopPhanBo_DanhSach(5, 3, 70, 0, "11,12"), "ID_lop_bskt"))
+        Assert.Equal(0, bu.HienThi_ESStkbPhamViDangKyLopPhanBo_DanhSach(5, 3, 70, 1, "13").Rows.Count)
+        Assert.Equal("11", Col(bu.HienThi_ESStkbPhamViDangKyLopPhanBo_DanhSach_LoaiMonTinChi(5, 3, 70, 0, "1"), "ID_lop_bskt"))
+        Assert.Equal(1, bu.Xoa_ESStkbPhamViDangKyLop(11, 70))
+        ' courses allowed for an admin class
+        Assert.Equal(1, bu.ThemMoi_ESStkbPhamViDangKyHocPhan(50, 70))
+        Assert.True(bu.CheckExist_tkbPhamViDangKyHocPhan(50, 70))
+        Assert.Equal("50", Col(bu.HienThi_ESStkbPhamViDangKyHocPhan_DanhSach(70), "ID_mon"))
+        Assert.Equal("51", Col(bu.HienThi_ESStkbPhamViDangKyHocPhanChon_DanhSach(70), "ID_mon"))
+        Assert.Equal("50", Col(bu.HienThi_ESStkbPhamViDangKyHocPhanPhanBo_DanhSach(3), "ID_mon"))
+        Assert.Equal(1, bu.Xoa_ESStkbPhamViDangKyHocPhan(50, 70))
+        Assert.False(bu.CheckExist_tkbPhamViDangKyHocPhan(50, 70))
+    End Sub
+
+    <Fact>
+    Public Sub LooksUpCurriculumTermRulesAndOtherPlans()
+        TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet VALUES (2, 10, 100, 1000, 25, 50, 1, 1, 1), (2, 10, 100, 1000, 25, 51, 2, 1, 0)",
+                   "INSERT INTO PLAN_HocKyDangKyQuyDinh VALUES (1, '2025-2026', 2, 10, 25)",
+                   "INSERT INTO PLAN_KeHoachKhac (Hoc_ky, Nam_hoc, Ky_hieu, Tu_ngay, Den_ngay) VALUES (1, '2025-2026', 'T', '2025-11-03', '2025-11-10')",
+                   "INSERT INTO PLAN_KeHoachKyHieu VALUES ('T', 'Thi'), ('H', 'Học')")
+        Dim bu As New MonBSKT_Bussines()
+        Assert.Equal("50,51", Col(bu.HienThi_TELVILIODanhSachMonTinChi(1, 0, 0, 0, 2, 10, 100, 1000, 25), "ID_mon"))
+        Assert.Equal("50", Col(bu.HienThi_TELVILIODanhSachMonTinChi(1, 0, 1, 0, 2, 10, 100, 1000, 25), "ID_mon"))
+        Assert.Equal("51", Col(bu.HienThi_TELVILIODanhSachMonTinChi(0, 2, 0, 1, 2, 10, 100, 1000, 25), "ID_mon"))
+        Assert.Equal("25", Col(bu.HienThi_ESStkbHocKyDangKyQuyDinh_DanhSach(1, "2025-2026"), "So_tin_chi_max"))
+        Assert.Equal("T", Col(bu.HienThi_ESStkbKeHoachKhac_DanhSach(1, "2025-2026"), "Ky_hieu"))
+        Assert.Equal("H,T", Col(bu.HienThi_ESStkbKeHoachKyHieu_DanhSach(), "Ky_hieu"))
+    End Sub
+End Class
