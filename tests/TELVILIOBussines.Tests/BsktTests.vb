@@ -412,3 +412,46 @@ Public Class MonBSKTTests
         Assert.Equal("H,T", Col(bu.HienThi_ESStkbKeHoachKyHieu_DanhSach(), "Ky_hieu"))
     End Sub
 End Class
+
+Public Class KeHoachMonTests
+    Public Sub New()
+        Seed()
+        TestDb.Run("INSERT INTO NCS_NganhXa_NganhGan VALUES (1, 1000, 3000, 2), (2, 1000, 1001, 2)",
+                   "INSERT INTO NCS_NganhXa_NganhGan_HocPhan VALUES (1, 50, 30, 15, 3), (1, 51, 30, 0, 2), (2, 51, 30, 0, 2)")
+    End Sub
+
+    <Fact>
+    Public Sub GeneratesTheIntakesPlanFromCandidatesRequiredCourses()
+        Dim bu As New KeHoachMon_BLL(5)
+        Assert.Equal(0, bu.Count)
+        bu.TaoKehoachChiTietMon(5)
+        Dim kh As New KeHoachMon_BLL(5)
+        Assert.Equal(2, kh.Count)
+        Assert.Equal("Cấu trúc dữ liệu|3|15|2025|Thạc sĩ", kh(0).Ten_mon & "|" & kh(0).So_hoc_trinh & "|" & kh(0).Thuc_hanh & "|" & kh(0).Nam_hoc & "|" & kh(0).Ten_he)
+        ' generating again updates the loaded entries instead of adding new ones
+        TestDb.Run("UPDATE NCS_NganhXa_NganhGan_HocPhan SET Ly_thuyet = 45 WHERE ID_mon = 50")
+        kh.TaoKehoachChiTietMon(5)
+        Dim lai As New KeHoachMon_BLL(5)
+        Assert.Equal(2, lai.Count)
+        Assert.Equal(45, lai(lai.Tim_mon_hoc(50, 1000, 2, 5)).Ly_thuyet)
+        Assert.Equal(-1, lai.Tim_mon_hoc(50, 1001, 2, 5))
+        Assert.Equal(1, lai.Tim_mon_hoc(lai(1).ID_kh_mon))
+    End Sub
+
+    <Fact>
+    Public Sub SavesAnEntryAndAssignsTeacherAndRoom()
+        Dim bu As New KeHoachMon_BLL()
+        Assert.Equal(1, bu.Insert_KeHoachMon(New KeHoachMon With {.ID_dot_tuyen = 5, .Nam_hoc = "2025", .ID_he = 2, .ID_chuyen_nganh = 1000, .ID_mon = 51, .Ly_thuyet = 30, .So_hoc_trinh = 2}))
+        Assert.Equal(1, bu.Insert_KeHoachMon(New KeHoachMon With {.ID_dot_tuyen = 5, .Nam_hoc = "2025", .ID_he = 2, .ID_chuyen_nganh = 1000, .ID_mon = 50}))
+        Assert.Equal(1, bu.Update_KeHoachMon(New KeHoachMon With {.ID_dot_tuyen = 5, .Nam_hoc = "2025", .ID_he = 2, .ID_chuyen_nganh = 1001, .ID_mon = 51, .Ly_thuyet = 20, .So_hoc_trinh = 2}, 1))
+        Assert.Equal(1, bu.Update_KeHoachMon_GiaoVien(1, "9", 1))
+        Dim kh As New KeHoachMon_BLL(0, "2025", 2, 0, 7, 51)
+        Assert.Equal(1, kh.Count)
+        Assert.Equal("1001|20|9|Nguyễn Thầy|P101", kh(0).ID_chuyen_nganh & "|" & kh(0).Ly_thuyet & "|" & kh(0).ID_cb & "|" & kh(0).Ho_ten & "|" & kh(0).So_phong)
+        ' the variant for courses without an exam
+        TestDb.Run("UPDATE dmMonHoc SET Khong_to_chuc_thi = 1 WHERE ID_mon = 50")
+        Dim khongThi As New KeHoachMon_BLL(0, "2025", 2, 0, 0, 0, 1)
+        Assert.Equal(1, khongThi.Count)
+        Assert.Equal(50, khongThi(0).ID_mon)
+    End Sub
+End Class
