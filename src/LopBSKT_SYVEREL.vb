@@ -245,7 +245,7 @@ Public Class LopBSKT_SYVEREL
         End If
         Dim query As String = "Update PLAN_Loptinchi_tc set Id_cb=" & idCbValue & " where ID_lop_bskt=" & lopTinchi.ID_lop_bskt
         Dim Resul As Integer
-        Connect.Execute(query)
+        Resul = Connect.Execute(query)
 
         Return Resul
     End Function

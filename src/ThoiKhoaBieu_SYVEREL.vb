@@ -1154,7 +1154,7 @@ Public Class ThoiKhoaBieu_SYVEREL
         ' A non-positive ID_phong is treated as "no room" and never passes.
         If ID_phong <= 0 Then Return False
 
-        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_phong = ID_phong And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= sk.Tiet And x.Tu_tuan <= mTuan_thu And x.Den_tuan >= mTuan_thu).ToList
+        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_phong = ID_phong And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= tiet And x.Tu_tuan <= mTuan_thu And x.Den_tuan >= mTuan_thu).ToList
         If listTraBS_K.Count > 0 Then Return False
         ' Capacity is checked only on request. It is skipped when the class is not found (So_sv
         ' -1) or when the room's Suc_chua is 0.
@@ -1164,7 +1164,7 @@ Public Class ThoiKhoaBieu_SYVEREL
             If Not IsNothing(bt_OkLT) Then
                 So_sv = bt_OkLT.So_sv
             End If
-            Dim phongHoc As TELVILIOPhongHoc = bllPhongHoc.Item(bllPhongHoc.Tim_chi_so(sk.ID_phong))
+            Dim phongHoc As TELVILIOPhongHoc = bllPhongHoc.Item(bllPhongHoc.Tim_chi_so(ID_phong))
             If So_sv > -1 And phongHoc.Suc_chua > 0 And phongHoc.Suc_chua < So_sv Then Return False
         End If
         Return True
@@ -1191,7 +1191,7 @@ Public Class ThoiKhoaBieu_SYVEREL
     ''' students.
     ''' </summary>
     Public Function isPhongHocOK_Message(ByVal sk As Su_kienModel, ByVal ID_phong As Integer, ByVal thu As Integer, ByVal tiet As Integer, ByVal mTu_tuan As Integer, ByVal mDen_tuan As Integer, Optional ByVal checkSucChua As Boolean = True) As String
-        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_phong = ID_phong And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= sk.Tiet And (x.Tu_tuan <= mDen_tuan And x.Den_tuan >= mTu_tuan)).ToList
+        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_phong = ID_phong And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= tiet And (x.Tu_tuan <= mDen_tuan And x.Den_tuan >= mTu_tuan)).ToList
         If listTraBS_K.Count > 0 Then Return "Trùng lịch phòng với lớp khác"
         If checkSucChua Then
             Dim So_sv As Integer = -1
@@ -1205,7 +1205,7 @@ Public Class ThoiKhoaBieu_SYVEREL
         Return String.Empty
     End Function
     Public Function isPhongHocOK_Message(ByVal sk As Su_kienModel, ByVal ID_phong As Integer, ByVal thu As Integer, ByVal tiet As Integer, ByVal mTu_ngay As Date, ByVal mDen_ngay As Date, Optional ByVal checkSucChua As Boolean = True) As String
-        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_phong = ID_phong And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= sk.Tiet And (x.Tu_ngay <= mDen_ngay And x.Den_ngay >= mTu_ngay)).ToList
+        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_phong = ID_phong And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= tiet And (x.Tu_ngay <= mDen_ngay And x.Den_ngay >= mTu_ngay)).ToList
         If listTraBS_K.Count > 0 Then Return "Trùng lịch phòng với lớp khác"
         If checkSucChua Then
             Dim So_sv As Integer = -1
@@ -1225,7 +1225,7 @@ Public Class ThoiKhoaBieu_SYVEREL
     ''' </summary>
     Public Function isGiaoVienOK(ByVal sk As Su_kienModel, ByVal ID_cb As String, ByVal thu As Integer, ByVal tiet As Integer) As Boolean
         If ID_cb <= 0 Then Return True
-        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_cb = ID_cb And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= sk.Tiet And x.Tu_tuan <= mTuan_thu And x.Den_tuan >= mTuan_thu).ToList
+        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_cb = ID_cb And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= tiet And x.Tu_tuan <= mTuan_thu And x.Den_tuan >= mTuan_thu).ToList
         If listTraBS_K.Count > 0 Then Return False
         Return True
     End Function
@@ -1233,12 +1233,12 @@ Public Class ThoiKhoaBieu_SYVEREL
     ''' Week-range variant that returns a message. It has no guard for a missing teacher.
     ''' </summary>
     Public Function isGiaoVienOK_Message(ByVal sk As Su_kienModel, ByVal ID_cb As String, ByVal thu As Integer, ByVal tiet As Integer, ByVal mTu_tuan As Integer, ByVal mDen_tuan As Integer) As String
-        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_cb = ID_cb And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= sk.Tiet And (x.Tu_tuan <= mDen_tuan And x.Den_tuan >= mTu_tuan)).ToList
+        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_cb = ID_cb And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= tiet And (x.Tu_tuan <= mDen_tuan And x.Den_tuan >= mTu_tuan)).ToList
         If listTraBS_K.Count > 0 Then Return "Trùng lịch giáo viên"
         Return String.Empty
     End Function
     Public Function isGiaoVienOK_Message(ByVal sk As Su_kienModel, ByVal ID_cb As String, ByVal thu As Integer, ByVal tiet As Integer, ByVal mTu_ngay As Date, ByVal mDen_ngay As Date) As String
-        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_cb = ID_cb And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= sk.Tiet And (x.Tu_ngay <= mDen_ngay And x.Den_ngay >= mTu_ngay)).ToList
+        Dim listTraBS_K As List(Of Su_kienModel) = (From x In listSuKien Where x.Thu >= 0 And x.Tiet >= 0 And x.ID_cb = ID_cb And x.ID <> sk.ID And x.Thu = thu And x.Tiet <= tiet + sk.So_tiet - 1 And x.Tiet + x.So_tiet - 1 >= tiet And (x.Tu_ngay <= mDen_ngay And x.Den_ngay >= mTu_ngay)).ToList
         If listTraBS_K.Count > 0 Then Return "Trùng lịch giáo viên"
         Return String.Empty
     End Function
@@ -1771,7 +1771,7 @@ Public Class ThoiKhoaBieu_SYVEREL
 
     ''' <summary>
     ''' Teacher busy grid. An ID_bm of -1 means all departments. Sessions are filtered by date
-    ''' overlap with mNgay_bat_dau_tuan and mNgay_ket_thuc_tuan, not by Tuan_thu. The selected
+    ''' overlap with Ngay_bat_dau_tuan and Ngay_ket_thuc_tuan, not by Tuan_thu. The selected
     ''' teacher sorts first.
     ''' </summary>
     Public Function LichBanGiaoVien(ByVal Tuan_thu As Integer, ByVal ID_cb As String, Optional ByVal ID_bm As Integer = -1) As DataTable
@@ -1793,7 +1793,7 @@ Public Class ThoiKhoaBieu_SYVEREL
                 r("Ma_cb") = bllGiaoVien.Item(i).Ma_cb
                 r("Ho_ten") = bllGiaoVien.Item(i).Ho_ten
                 Dim listSuKienCuaGiaoVien As List(Of Su_kienModel) = (From x In mlistSuKien Where x.ID_cb = r("ID_cb") AndAlso x.isXep _
-                                                                      AndAlso x.Tu_ngay <= mNgay_ket_thuc_tuan AndAlso x.Den_ngay >= mNgay_bat_dau_tuan).ToList
+                                                                      AndAlso x.Tu_ngay <= _mNgay_ket_thuc_tuan AndAlso x.Den_ngay >= _mNgay_bat_dau_tuan).ToList
                 For Each sk As Su_kienModel In listSuKienCuaGiaoVien
                     If r("T." & sk.Thu).ToString.Trim <> "" Then
                         r("T." & sk.Thu) = r("T." & sk.Thu) & vbCrLf & "---" & vbCrLf & sk.Ten_lop_bskt & vbCrLf & (sk.Tiet + 1).ToString & "-" & (sk.Tiet + sk.So_tiet).ToString

@@ -60,12 +60,14 @@ CREATE TABLE PLAN_GiaoVien (ID_cb INT PRIMARY KEY, Ma_cb NVARCHAR(20), Ho_ten NV
 CREATE TABLE PLAN_PhongHoc (ID_phong INT PRIMARY KEY, So_phong NVARCHAR(50), Suc_chua INT, ID_loai_phong INT);
 CREATE TABLE BSKT_Mon (
     ID_mon_bskt INTEGER PRIMARY KEY, ID_dot_tuyen INT, ID_mon INT, Ky_hieu_lop NVARCHAR(50), So_tin_chi FLOAT, Ly_thuyet INT, Thuc_hanh INT,
-    Bai_tap INT, Bai_tap_lon INT, He_so FLOAT, So_tien INT, Kien_thuc INT, Locked BIT, Phan_tram_CC FLOAT, Phan_tram_KT FLOAT, Phan_tram_TP FLOAT
+    Bai_tap INT, Bai_tap_lon INT, He_so FLOAT, So_tien INT, Kien_thuc INT, Locked BIT, Phan_tram_CC FLOAT, Phan_tram_KT FLOAT, Phan_tram_TP FLOAT,
+    Ghi_chu NVARCHAR(200)
 );
 CREATE TABLE BSKT_Lop (
     ID_lop_bskt INTEGER PRIMARY KEY, ID_mon_bskt INT, ID_lop_lt INT, STT_lop INT, STT_lop_lt INT, Ky_hieu_lop NVARCHAR(50), Ten_lop_bskt NVARCHAR(200),
     So_sv_min INT, So_sv_max INT, Tu_ngay DATETIME, Den_ngay DATETIME, Tu_tuan INT, Den_tuan INT, So_tiet_tuan INT, ID_phong INT, ID_cb INT,
-    Ca_hoc INT, Huy_lop BIT, Ly_do NVARCHAR(200), ID_chuyen_nganh INT, ID_chuyen_nganhs NVARCHAR(200), He_so FLOAT
+    Ca_hoc INT, Huy_lop BIT, Ly_do NVARCHAR(200), ID_chuyen_nganh INT, ID_chuyen_nganhs NVARCHAR(200), He_so FLOAT,
+    ID_he INT
 );
 CREATE TABLE BSKT_DanhSachLop (
     ID_lop_bskt INT, ID_thi_sinh INT, Duyet BIT, Rut_huy BIT, Huy_dang_ky BIT, Nganh2 BIT, Ly_do NVARCHAR(200),
@@ -91,3 +93,25 @@ CREATE TABLE BSKT_KeHoachMon (
 );
 CREATE TABLE MARK_ToChucThiNienChe (ID_thi INT PRIMARY KEY, Hoc_ky INT, Nam_hoc NVARCHAR(20), ID_mon INT, ID_lop INT, Dot_thi INT, Lan_thi INT, Ngay_thi DATETIME, Cap_tiet INT);
 CREATE TABLE MARK_ToChucThiNienCheChiTiet (ID_thi INT, ID_phong INT, ID_giao_vien INT, Ghi_chu NVARCHAR(200));
+
+-- ThoiKhoaBieu_SYVEREL, LopBSKT_SYVEREL, SuKien_TinChi_SYVEREL
+CREATE VIEW BSKT_vThoiKhoaBieu AS
+SELECT 'False' AS isRemove, sk.ID, sk.ID_lop_bskt, IFNULL(l.ID_lop_lt, 0) AS ID_lop_lt, l.STT_lop, l.Ten_lop_bskt, m.ID_dot_tuyen, m.ID_mon, mh.Ky_hieu, mh.Ten_mon,
+    mh.ID_bm, bm.ID_khoa, m.So_tin_chi, m.So_tien, CAST(sk.Thu + 2 AS TEXT) AS Thu, CAST(sk.Tiet + 1 AS TEXT) AS Tiet, sk.So_tiet, sk.Tu_tuan, sk.Den_tuan,
+    'Thứ ' || (sk.Thu + 2) || ', tiết ' || (sk.Tiet + 1) || '-' || (sk.Tiet + sk.So_tiet) || ', tuần ' || sk.Tu_tuan || '-' || sk.Den_tuan AS Thoi_gian,
+    IFNULL(ph.So_phong, '') AS So_phong, IFNULL(strftime('%d/%m/%Y', sk.Tu_ngay), '') AS Tu_ngay, IFNULL(strftime('%d/%m/%Y', sk.Den_ngay), '') AS Den_ngay, gv.Ho_ten
+FROM BSKT_SuKien sk JOIN BSKT_Lop l ON l.ID_lop_bskt = sk.ID_lop_bskt JOIN BSKT_Mon m ON m.ID_mon_bskt = l.ID_mon_bskt
+LEFT JOIN dmMonHoc mh ON mh.ID_mon = m.ID_mon LEFT JOIN dmBoMon bm ON bm.ID_bm = mh.ID_bm
+LEFT JOIN PLAN_PhongHoc ph ON ph.ID_phong = sk.ID_phong LEFT JOIN PLAN_GiaoVien gv ON gv.ID_cb = sk.ID_cb
+WHERE sk.Thu >= 0 AND sk.Tiet >= 0;
+CREATE TABLE E_DangkyDayBu (
+    ID INTEGER PRIMARY KEY, ID_lop_bskt INT, ID_cb INT, Ngay_day_bu DATETIME, Thu INT, Tiet INT, So_tiet INT, ID_phong INT, Hoc_ky INT, Nam_hoc NVARCHAR(20),
+    Status INT, Nguoi_duyet NVARCHAR(100), Ly_do_khong_duyet NVARCHAR(200), Ngay_duyet DATETIME
+);
+CREATE TABLE PLAN_LopTinChi_TC (ID_lop_bskt INT, ID_cb INT);
+CREATE TABLE BSKT_MonTinChi_TC (
+    ID_mon_bskt INTEGER PRIMARY KEY, Ky_dang_ky INT, Ky_hieu_lop_tc NVARCHAR(50), ID_mon INT, So_tin_chi INT, He_so FLOAT, So_tien INT, Ly_thuyet INT, Thuc_hanh INT,
+    Bai_tap INT, Bai_tap_lon INT, Locked BIT, Elearning BIT, Ngay_dang_ky DATETIME, Ghi_chu NVARCHAR(200), ID_co_so_dao_tao INT
+);
+CREATE TABLE BSKT_LopTinChi_TC (ID_lop_bskt INT PRIMARY KEY, ID_mon_bskt INT, ID_lops NVARCHAR(200), Ghi_chu NVARCHAR(200));
+CREATE TABLE BSKT_PhamViDangKy_TC (ID_mon_bskt INT, ID_he INT, ID_khoa INT, Khoa_hoc INT, ID_nganh INT, ID_chuyen_nganh INT);

@@ -1,0 +1,1 @@
+SELECT * FROM BSKT_vThoiKhoaBieu WHERE ID_dot_tuyen = @Ky_dang_ky ORDER BY Ten_mon, ID_lop_bskt, ID;
