@@ -14,10 +14,6 @@ Namespace Global.TELVILIO.DataAccess
             Return Connect.ExecuteSP(sp, prms)
         End Function
 
-        Private Function Thamso(ByVal Ten As String, ByVal GiaTri As Object, ByVal Loai As String) As SqlParameter()
-            Return {New SqlParameter("@" & Ten, GiaTri), New SqlParameter("@Loai", Loai)}
-        End Function
-
         Public Function BaoVeDeCuong_HoiDong_Insert(ByVal obj As TELVILIOBaoVeDeCuong_HoiDong) As Integer
             Return Luu("STU_HoiDongDeCuong_Insert", obj, "HoiDong")
         End Function

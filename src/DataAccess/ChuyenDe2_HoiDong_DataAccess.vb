@@ -14,10 +14,6 @@ Namespace Global.TELVILIO.DataAccess
             Return Connect.ExecuteSP(sp, prms)
         End Function
 
-        Private Function Thamso(ByVal Ten As String, ByVal GiaTri As Object, ByVal Loai As String) As SqlParameter()
-            Return {New SqlParameter("@" & Ten, GiaTri), New SqlParameter("@Loai", Loai)}
-        End Function
-
         Public Function ChuyenDe2_HoiDong_Insert(ByVal obj As TELVILIOChuyenDe2_HoiDong) As Integer
             Return Luu("STU_ChuyenDeHoiDong_Insert", obj, "CD2")
         End Function

@@ -15,10 +15,6 @@ Namespace Global.TELVILIO.DataAccess
             Return Connect.ExecuteSP(sp, prms)
         End Function
 
-        Private Function Thamso(ByVal Ten As String, ByVal GiaTri As Object, ByVal Loai As String) As SqlParameter()
-            Return {New SqlParameter("@" & Ten, GiaTri), New SqlParameter("@Loai", Loai)}
-        End Function
-
         Public Function XetDuyetLuanAn_CapTruong_DanhGia_Insert(ByVal obj As TELVILIOXetDuyetLuanAn_CapTruong_DanhGia) As Integer
             Return Luu("STU_DanhGiaBaoVeTruong_Insert", obj, "XetDuyet")
         End Function
