@@ -1,10 +1,6 @@
 Namespace Global.TELVILIO.Objects
     ''' <summary>A master's admission quota for a major and year.</summary>
     Public Class TELVILIOXacDinhChiTieuTuyenSinh_ThacSi
-        Public Property Id_chi_tieu As Integer
-        Public Property Nam_tuyen_sinh As Integer
-        Public Property ID_nganh As Integer
-        Public Property Chi_tieu As Integer
-        Public Property Ghi_chu As String
+        Inherits TELVILIOXacDinhChiTieuTuyenSinh
     End Class
 End Namespace
