@@ -5,14 +5,7 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     Public Class BaoVeDeCuong_DanhGia_DataAccess
         Private Function Luu(ByVal sp As String, ByVal obj As TELVILIOBaoVeDeCuong_DanhGia, ByVal Loai As String) As Integer
-            Dim prms(5) As SqlParameter
-            prms(0) = New SqlParameter("@ID_hoi_dong_danh_gia_de_cuong", obj.ID_hoi_dong_danh_gia_de_cuong)
-            prms(1) = New SqlParameter("@ID_y_tuong_hoi_dong_de_cuong", obj.ID_y_tuong_hoi_dong_de_cuong)
-            prms(2) = New SqlParameter("@Nguoi_danh_gia", If(obj.Nguoi_danh_gia, ""))
-            prms(3) = New SqlParameter("@Diem", obj.Diem)
-            prms(4) = New SqlParameter("@Nhan_xet", If(obj.Nhan_xet, ""))
-            prms(5) = New SqlParameter("@Loai", Loai)
-            Return Connect.ExecuteSP(sp, prms)
+            Return LuuDanhGia(sp, "ID_hoi_dong_danh_gia_de_cuong", obj.ID_hoi_dong_danh_gia_de_cuong, "ID_y_tuong_hoi_dong_de_cuong", obj.ID_y_tuong_hoi_dong_de_cuong, obj.Nguoi_danh_gia, obj.Diem, obj.Nhan_xet, Loai)
         End Function
 
         Public Function BaoVeDeCuong_DanhGia_Insert(ByVal obj As TELVILIOBaoVeDeCuong_DanhGia) As Integer

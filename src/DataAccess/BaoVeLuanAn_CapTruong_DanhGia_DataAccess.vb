@@ -5,14 +5,7 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     Public Class BaoVeLuanAn_CapTruong_DanhGia_DataAccess
         Private Function Luu(ByVal sp As String, ByVal obj As TELVILIOBaoVeLuanAn_CapTruong_DanhGia, ByVal Loai As String) As Integer
-            Dim prms(5) As SqlParameter
-            prms(0) = New SqlParameter("@ID_hoi_dong_danh_gia_truong", obj.ID_hoi_dong_danh_gia_truong)
-            prms(1) = New SqlParameter("@ID_hoi_dong_bao_ve_truong", obj.ID_hoi_dong_bao_ve_truong)
-            prms(2) = New SqlParameter("@Nguoi_danh_gia", If(obj.Nguoi_danh_gia, ""))
-            prms(3) = New SqlParameter("@Diem", obj.Diem)
-            prms(4) = New SqlParameter("@Nhan_xet", If(obj.Nhan_xet, ""))
-            prms(5) = New SqlParameter("@Loai", Loai)
-            Return Connect.ExecuteSP(sp, prms)
+            Return LuuDanhGia(sp, "ID_hoi_dong_danh_gia_truong", obj.ID_hoi_dong_danh_gia_truong, "ID_hoi_dong_bao_ve_truong", obj.ID_hoi_dong_bao_ve_truong, obj.Nguoi_danh_gia, obj.Diem, obj.Nhan_xet, Loai)
         End Function
 
         Public Function BaoVeLuanAn_CapTruong_DanhGia_Insert(ByVal obj As TELVILIOBaoVeLuanAn_CapTruong_DanhGia) As Integer

@@ -5,14 +5,7 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     Public Class ChuyenDe1_DanhGia_DataAccess
         Private Function Luu(ByVal sp As String, ByVal obj As TELVILIOChuyenDe1_DanhGia, ByVal Loai As String) As Integer
-            Dim prms(5) As SqlParameter
-            prms(0) = New SqlParameter("@ID_chuyen_de_danh_gia", obj.ID_chuyen_de_danh_gia)
-            prms(1) = New SqlParameter("@ID_chuyen_de_hoi_dong", obj.ID_chuyen_de_hoi_dong)
-            prms(2) = New SqlParameter("@Nguoi_danh_gia", If(obj.Nguoi_danh_gia, ""))
-            prms(3) = New SqlParameter("@Diem", obj.Diem)
-            prms(4) = New SqlParameter("@Nhan_xet", If(obj.Nhan_xet, ""))
-            prms(5) = New SqlParameter("@Loai", Loai)
-            Return Connect.ExecuteSP(sp, prms)
+            Return LuuDanhGia(sp, "ID_chuyen_de_danh_gia", obj.ID_chuyen_de_danh_gia, "ID_chuyen_de_hoi_dong", obj.ID_chuyen_de_hoi_dong, obj.Nguoi_danh_gia, obj.Diem, obj.Nhan_xet, Loai)
         End Function
 
         Public Function ChuyenDe1_DanhGia_Insert(ByVal obj As TELVILIOChuyenDe1_DanhGia) As Integer

@@ -1,10 +1,26 @@
 Imports System.Data.SqlClient
+Imports TELVILIOConnect
 
 Namespace Global.TELVILIO.DataAccess
-    ''' <summary>The parameters of a defence-stage procedure that takes one value and the stage (Loai).</summary>
+    ''' <summary>Parameters shared by the defence-stage procedures, which all take the stage (Loai).</summary>
     Friend Module ThamSoLoai
         Friend Function Thamso(ByVal Ten As String, ByVal GiaTri As Object, ByVal Loai As String) As SqlParameter()
             Return {New SqlParameter("@" & Ten, GiaTri), New SqlParameter("@Loai", Loai)}
+        End Function
+
+        ''' <summary>Saves an evaluation of a stage: its id and committee id under the stage's own names.</summary>
+        Friend Function LuuDanhGia(ByVal sp As String, ByVal TenID As String, ByVal ID As Object, ByVal TenID_hoi_dong As String, ByVal ID_hoi_dong As Object,
+                                   ByVal Nguoi_danh_gia As String, ByVal Diem As Object, ByVal Nhan_xet As String, ByVal Loai As String) As Integer
+            Return Connect.ExecuteSP(sp, {New SqlParameter("@" & TenID, ID), New SqlParameter("@" & TenID_hoi_dong, ID_hoi_dong),
+                New SqlParameter("@Nguoi_danh_gia", If(Nguoi_danh_gia, "")), New SqlParameter("@Diem", Diem),
+                New SqlParameter("@Nhan_xet", If(Nhan_xet, "")), New SqlParameter("@Loai", Loai)})
+        End Function
+
+        ''' <summary>Saves a stage's committee: its id under the stage's own name.</summary>
+        Friend Function LuuHoiDong(ByVal sp As String, ByVal TenID As String, ByVal ID As Object, ByVal ID_sv As Object, ByVal So_quyet_dinh As String,
+                                   ByVal Ngay_bao_ve As Object, ByVal Loai As String) As Integer
+            Return Connect.ExecuteSP(sp, {New SqlParameter("@" & TenID, ID), New SqlParameter("@ID_sv", ID_sv),
+                New SqlParameter("@So_quyet_dinh", If(So_quyet_dinh, "")), New SqlParameter("@Ngay_bao_ve", Ngay_bao_ve), New SqlParameter("@Loai", Loai)})
         End Function
     End Module
 End Namespace

@@ -5,14 +5,7 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     Public Class XetDuyetCoSo_DanhGia_DataAccess
         Private Function Luu(ByVal sp As String, ByVal obj As TELVILIOXetDuyetCoSo_DanhGia, ByVal Loai As String) As Integer
-            Dim prms(5) As SqlParameter
-            prms(0) = New SqlParameter("@Id_danh_gia_bao_ve_co_so", obj.Id_danh_gia_bao_ve_co_so)
-            prms(1) = New SqlParameter("@Id_hoi_dong_bao_ve_co_so", obj.Id_hoi_dong_bao_ve_co_so)
-            prms(2) = New SqlParameter("@Nguoi_danh_gia", If(obj.Nguoi_danh_gia, ""))
-            prms(3) = New SqlParameter("@Diem", obj.Diem)
-            prms(4) = New SqlParameter("@Nhan_xet", If(obj.Nhan_xet, ""))
-            prms(5) = New SqlParameter("@Loai", Loai)
-            Return Connect.ExecuteSP(sp, prms)
+            Return LuuDanhGia(sp, "Id_danh_gia_bao_ve_co_so", obj.Id_danh_gia_bao_ve_co_so, "Id_hoi_dong_bao_ve_co_so", obj.Id_hoi_dong_bao_ve_co_so, obj.Nguoi_danh_gia, obj.Diem, obj.Nhan_xet, Loai)
         End Function
 
         Public Function XetDuyetCoSo_DanhGia_Insert(ByVal obj As TELVILIOXetDuyetCoSo_DanhGia) As Integer

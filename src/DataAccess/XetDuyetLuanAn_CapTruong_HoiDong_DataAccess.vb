@@ -5,13 +5,7 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     Public Class XetDuyetLuanAn_CapTruong_HoiDong_DataAccess
         Private Function Luu(ByVal sp As String, ByVal obj As TELVILIOXetDuyetLuanAn_CapTruong_HoiDong, ByVal Loai As String) As Integer
-            Dim prms(4) As SqlParameter
-            prms(0) = New SqlParameter("@ID_hoi_dong_bao_ve_truong", obj.ID_hoi_dong_bao_ve_truong)
-            prms(1) = New SqlParameter("@ID_sv", obj.ID_sv)
-            prms(2) = New SqlParameter("@So_quyet_dinh", If(obj.So_quyet_dinh, ""))
-            prms(3) = New SqlParameter("@Ngay_bao_ve", obj.Ngay_bao_ve)
-            prms(4) = New SqlParameter("@Loai", Loai)
-            Return Connect.ExecuteSP(sp, prms)
+            Return LuuHoiDong(sp, "ID_hoi_dong_bao_ve_truong", obj.ID_hoi_dong_bao_ve_truong, obj.ID_sv, obj.So_quyet_dinh, obj.Ngay_bao_ve, Loai)
         End Function
 
         Public Function XetDuyetLuanAn_CapTruong_HoiDong_Insert(ByVal obj As TELVILIOXetDuyetLuanAn_CapTruong_HoiDong) As Integer
