@@ -7,7 +7,6 @@ Namespace Global.TELVILIO.Objects
         Public Property Nam As Integer
         Public Property Lan As Integer
         Public Property isThacSy As Boolean
-        Public Property ID_hoi_dong_chi_tiet As Integer
         Public Property Ma_cb As String
         Public Property Ho_ten As String
         Public Property Chuc_danh As String
