@@ -7,10 +7,6 @@ Public Class BaoVeLuanAnTests
         TestDb.Run("INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'NCS10', 'An', 1), (11, 'NCS11', 'Binh', 1)")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub UnitLevelDefence_CommitteeEvaluationsAndCheck()
         Dim hd As New BaoVeCoSo_HoiDong_Bussines, dg As New BaoVeCoSo_DanhGia_Bussines

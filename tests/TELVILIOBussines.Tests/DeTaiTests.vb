@@ -10,10 +10,6 @@ Public Class DeTaiTests
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'SV10', 'An', 1), (11, 'SV11', 'Binh', 1), (12, 'SV12', 'Chi', 2), (13, 'SV13', 'Dung', 3)")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub DeTai_ListsTopicsOfTheClassesAndTheirYearsAndRounds()
         Dim b As New DeTai_Business

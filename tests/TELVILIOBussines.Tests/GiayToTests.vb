@@ -12,10 +12,6 @@ Public Class GiayToTests
                    "INSERT INTO STU_GiayToNamHe VALUES (1, 2025, 1, 1), (2, 2025, 1, 1), (3, 2025, 1, 1), (1, 2025, 1, 2), (2, 2024, 1, 1)")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     Private Shared Sub Nop(ByVal ID_sv As Integer, ByVal ID_giay_to As Integer, Optional ByVal Ban_chinh As Boolean = True, Optional ByVal Ghi_chu As String = Nothing)
         Call New GiayToNop_Bussines().Insert_GiayToNop(New TELVILIOHoSoNop With {.ID_sv = ID_sv, .ID_giay_to = ID_giay_to, .Ban_chinh = Ban_chinh, .Ban_sao = Not Ban_chinh, .Ghi_chu_nop = Ghi_chu})
     End Sub

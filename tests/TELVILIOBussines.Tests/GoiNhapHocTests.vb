@@ -15,10 +15,6 @@ Public Class GoiNhapHocTests
                    "INSERT INTO STU_GiayToNamHe VALUES (1, 2025, 1, 1), (3, 2025, 1, 1), (2, 2025, 1, 2), (1, 2025, 2, 1), (2, 2024, 1, 1)")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub ListsTheIntakesAdmittedAndEnrolledStudents()
         Dim b As New GoiNhapHoc_New_Bussines

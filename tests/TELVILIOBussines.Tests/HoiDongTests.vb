@@ -8,10 +8,6 @@ Public Class HoiDongTests
         TestDb.Run("INSERT INTO STU_Lop (ID_lop, Ten_lop) VALUES (1, 'K60A'), (2, 'K60B'), (3, 'K61A')")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub DanhSachHoiDong_KeepsCommitteesAndFindsThemByClassYearRoundOrMasterFlag()
         Dim b As New DanhSachHoiDong_Bussines

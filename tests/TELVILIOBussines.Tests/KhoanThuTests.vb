@@ -17,10 +17,6 @@ Public Class KhoanThuTests
         Return id
     End Function
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub IssuesAReceiptWithItsLines()
         Dim b As New BienLaiThuKhac_Bussines

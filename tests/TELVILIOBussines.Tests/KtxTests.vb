@@ -9,10 +9,6 @@ Public Class KtxTests
                    "INSERT INTO KTX_ThietBi (ID_thiet_bi, Ten_thiet_bi) VALUES (1, 'Giuong'), (2, 'Quat'), (3, 'Ban')")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub ClosesAMonthsUtilityChargesPerRoomUpToTheDate()
         TestDb.Run("INSERT INTO KTX_DienNuoc VALUES (5, '2025-03-05', 100, 50), (5, '2025-03-20', 200, 30), (5, '2025-03-28', 999, 9), (5, '2025-02-10', 77, 7), (6, '2025-03-10', 40, 10)")

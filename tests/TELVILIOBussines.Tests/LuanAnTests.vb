@@ -9,10 +9,6 @@ Public Class LuanAnTests
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'SV10', 'An', 1), (11, 'SV11', 'Binh', 1), (12, 'SV12', 'Chi', 2), (13, 'SV13', 'Dung', 3)")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     Private Shared Function YTuong(ByVal ten As String) As TELVILIOLuanAnDangkyYTuong
         Return New TELVILIOLuanAnDangkyYTuong With {.Id_sv = "10", .Ma_Luan_An_VN = "LA-" & ten, .Ten_Luan_An_VN = ten, .Ho_ten_cb1 = "GS Hung", .Ho_ten_cb2 = "TS Lan"}
     End Function

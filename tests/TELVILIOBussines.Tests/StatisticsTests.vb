@@ -9,10 +9,6 @@ Public Class StatisticsTests
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'SV10', 'An', 1), (11, 'SV11', 'Binh', 1), (12, 'SV12', 'Chi', 2)")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub ListsTheGraduatesOfAMonthWithAndWithoutTheProgrammeFilter()
         TestDb.Run("INSERT INTO STU_TotNghiep (ID_sv, So_quyet_dinh, Ngay_quyet_dinh) VALUES (10, 'TN1', '2025-06-15'), (11, 'TN2', '2025-07-01'), (12, 'TN1', '2025-06-20')")

@@ -9,10 +9,6 @@ Public Class StudentAdministrationTests
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, Ngay_sinh, ID_lop) VALUES (10, 'SV10', 'An', '2003-05-04', 1), (11, 'SV11', 'Binh', NULL, 1), (12, 'SV12', 'Chi', NULL, 2), (13, 'SV13', 'Dung', NULL, 3)")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub KeepsTheAlumniList()
         Dim cs As New DanhSachCuuSinhVien_Bussines

@@ -9,10 +9,6 @@ Public Class StudentRecordsTests
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, Ngay_sinh, Gioi_tinh, ID_lop) VALUES (10, 'SV10', 'An', '2003-05-04', 'Nam', 1), (11, 'SV11', 'Binh', '2003-01-02', 'Nu', 1), (12, 'SV12', 'Chi', '2004-03-03', 'Nu', 2)")
     End Sub
 
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
-
     <Fact>
     Public Sub ListsAClassesCitizenIdRecordsAndOneStudentsRecord()
         TestDb.Run("INSERT INTO STU_QuanLyCCCD (Id_Cccd, So_Cccd, Ngay_cap, Image_MatTruoc) VALUES (10, '001', '2021-04-01', 'f10.jpg'), (11, '002', NULL, NULL), (12, '003', '2022-01-01', NULL)")

@@ -24,3 +24,10 @@ Public Class TestDb
         Return Connect.SelectTable(sql)
     End Function
 End Class
+
+''' <summary>The values of one column of a table's rows, joined with commas.</summary>
+Public Module TestColumns
+    Public Function Col(ByVal dt As DataTable, ByVal name As String) As String
+        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
+    End Function
+End Module
