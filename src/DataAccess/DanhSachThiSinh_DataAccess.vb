@@ -4,21 +4,12 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     ''' <summary>Entrance-exam candidates, subject sittings, rooms, bags, anonymisation codes and scores.</summary>
     Public Class DanhSachThiSinh_DataAccess
-        ''' <summary>Parameters from name/value pairs; Nothing goes as DBNull.</summary>
-        Private Shared Function Prms(ByVal nv() As Object) As SqlParameter()
-            Dim p(nv.Length \ 2 - 1) As SqlParameter
-            For i As Integer = 0 To p.Length - 1
-                p(i) = New SqlParameter(CStr(nv(2 * i)), If(nv(2 * i + 1), DBNull.Value))
-            Next
-            Return p
-        End Function
-
         Private Shared Function Sel(ByVal sp As String, ByVal ParamArray nv() As Object) As DataTable
-            Return Connect.SelectTableSP(sp, Prms(nv))
+            Return Connect.SelectTableSP(sp, ThamSoCap(nv))
         End Function
 
         Private Shared Function Exe(ByVal sp As String, ByVal ParamArray nv() As Object) As Integer
-            Return Connect.ExecuteSP(sp, Prms(nv))
+            Return Connect.ExecuteSP(sp, ThamSoCap(nv))
         End Function
 
 #Region "Candidates"

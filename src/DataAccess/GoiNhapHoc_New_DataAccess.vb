@@ -5,16 +5,8 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     ''' <summary>Admitted students are those of an intake year (Nam_nhap_hoc); enrolled ones have a Ngay_nhap_hoc.</summary>
     Public Class GoiNhapHoc_New_DataAccess
-        Private Function P(ByVal ParamArray nv() As Object) As SqlParameter()
-            Dim prms(nv.Length \ 2 - 1) As SqlParameter
-            For i As Integer = 0 To prms.Length - 1
-                prms(i) = New SqlParameter(CStr(nv(2 * i)), nv(2 * i + 1))
-            Next
-            Return prms
-        End Function
-
         Private Function SinhVien(ByVal Nam_nhap_hoc As String, ByVal Noi_tinh As Integer, ByVal Da_nhap_hoc As Integer) As DataTable
-            Return Connect.SelectTableSP("STU_HoSoSinhVien_NhapHoc_Load", P("@Nam_nhap_hoc", Nam_nhap_hoc, "@Noi_tinh", Noi_tinh, "@Da_nhap_hoc", Da_nhap_hoc))
+            Return Connect.SelectTableSP("STU_HoSoSinhVien_NhapHoc_Load", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc, "@Noi_tinh", Noi_tinh, "@Da_nhap_hoc", Da_nhap_hoc))
         End Function
 
         Public Function Load_DanhSach_NhapHoc(ByVal Nam_nhap_hoc As Integer) As DataTable
@@ -34,7 +26,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Private Function LienHe(ByVal Nam_nhap_hoc As String, ByVal Lien_he As String) As DataTable
-            Return Connect.SelectTableSP("STU_HoSoSinhVien_NhapHoc_LienHe", P("@Nam_nhap_hoc", Nam_nhap_hoc, "@Lien_he", Lien_he))
+            Return Connect.SelectTableSP("STU_HoSoSinhVien_NhapHoc_LienHe", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc, "@Lien_he", Lien_he))
         End Function
 
         Public Function Load_DanhSach_TuyChonIn_SDT(ByVal Nam_nhap_hoc As String) As DataTable
@@ -50,19 +42,19 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function Load_DanhSach_InGiayBao(ByVal Nam_nhap_hoc As String, ByVal Id_he As Integer) As DataTable
-            Return Connect.SelectTableSP("STU_HoSoSinhVien_InGiayBao", P("@Nam_nhap_hoc", Nam_nhap_hoc, "@ID_he", Id_he))
+            Return Connect.SelectTableSP("STU_HoSoSinhVien_InGiayBao", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc, "@ID_he", Id_he))
         End Function
 
         Public Function Load_GiayTo_InGiayBao(ByVal Nam_nhap_hoc As String, ByVal Id_he As Integer) As DataTable
-            Return Connect.SelectTableSP("STU_GiayToNamHe_InGiayBao", P("@Nam_nhap_hoc", Nam_nhap_hoc, "@ID_he", Id_he))
+            Return Connect.SelectTableSP("STU_GiayToNamHe_InGiayBao", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc, "@ID_he", Id_he))
         End Function
 
         Public Function Load_KhoanNop_InGiayBao(ByVal Nam_nhap_hoc As String, ByVal Id_he As Integer) As DataTable
-            Return Connect.SelectTableSP("STU_KhoanNopGiayBao_Load", P("@Nam_nhap_hoc", Nam_nhap_hoc, "@ID_he", Id_he))
+            Return Connect.SelectTableSP("STU_KhoanNopGiayBao_Load", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc, "@ID_he", Id_he))
         End Function
 
         Public Function InPhieu_NhapTruong(ByVal ID_sv As String) As DataTable
-            Return Connect.SelectTableSP("STU_HoSoSinhVien_PhieuNhapTruong", P("@ID_sv", ID_sv))
+            Return Connect.SelectTableSP("STU_HoSoSinhVien_PhieuNhapTruong", ThamSoCap("@ID_sv", ID_sv))
         End Function
 
         Public Function Load_CacLoai_GiayTo() As DataTable
@@ -70,19 +62,19 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function Load_CacLoai_GiayTo_TheoNam(ByVal Nam_nhap_hoc As String) As DataTable
-            Return Connect.SelectTableSP("STU_GiayToNamHe_LoadTheoNam", P("@Nam_nhap_hoc", Nam_nhap_hoc))
+            Return Connect.SelectTableSP("STU_GiayToNamHe_LoadTheoNam", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc))
         End Function
 
         Public Function Load_GiayToNop_TheoSV(ByVal ID_sv As String) As DataTable
-            Return Connect.SelectTableSP("STU_HoSoNop_Load", P("@ID_sv", ID_sv))
+            Return Connect.SelectTableSP("STU_HoSoNop_Load", ThamSoCap("@ID_sv", ID_sv))
         End Function
 
         Public Function Load_GiayToNop_TheoSV_TheoNam(ByVal Nam_nhap_hoc As String) As DataTable
-            Return Connect.SelectTableSP("STU_HoSoNop_LoadTheoNam", P("@Nam_nhap_hoc", Nam_nhap_hoc))
+            Return Connect.SelectTableSP("STU_HoSoNop_LoadTheoNam", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc))
         End Function
 
         Public Function CheckExist_HoSoNop(ByVal ID_sv As String, ByVal ID_giay_to As Integer) As Boolean
-            Return Connect.SelectTableSP("STU_HoSoNop_CheckExist", P("@ID_sv", ID_sv, "@ID_giay_to", ID_giay_to)).Rows.Count > 0
+            Return Connect.SelectTableSP("STU_HoSoNop_CheckExist", ThamSoCap("@ID_sv", ID_sv, "@ID_giay_to", ID_giay_to)).Rows.Count > 0
         End Function
 
         Public Function Insert_HoSoNop(ByVal obj As TELVILIOHoSoNop) As Integer
@@ -94,56 +86,56 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function Delete_HoSoNop(ByVal ID_sv As String, ByVal ID_giay_to As Integer) As Integer
-            Return Connect.ExecuteSP("STU_HoSoNop_Delete", P("@ID_sv", ID_sv, "@ID_giay_to", ID_giay_to))
+            Return Connect.ExecuteSP("STU_HoSoNop_Delete", ThamSoCap("@ID_sv", ID_sv, "@ID_giay_to", ID_giay_to))
         End Function
 
         Public Function Delete_HoSoNop(ByVal ID_sv As String) As Integer
-            Return Connect.ExecuteSP("STU_HoSoNop_Delete", P("@ID_sv", ID_sv, "@ID_giay_to", -1))
+            Return Connect.ExecuteSP("STU_HoSoNop_Delete", ThamSoCap("@ID_sv", ID_sv, "@ID_giay_to", -1))
         End Function
 
         Public Function Insert_DanhSach(ByVal obj As TELVILIODanhSach) As Integer
-            Return Connect.ExecuteSP("STU_DanhSach_Insert", P("@ID_sv", obj.ID_sv, "@ID_lop", obj.ID_lop))
+            Return Connect.ExecuteSP("STU_DanhSach_Insert", ThamSoCap("@ID_sv", obj.ID_sv, "@ID_lop", obj.ID_lop))
         End Function
 
         ''' <summary>Moves the student to class ID_lop.</summary>
         Public Function Update_DanhSach_NhapHoc(ByVal ID_sv As String, ByVal ID_lop As Integer) As Integer
-            Return Connect.ExecuteSP("STU_DanhSach_Update", P("@ID_sv", ID_sv, "@ID_lop", ID_lop))
+            Return Connect.ExecuteSP("STU_DanhSach_Update", ThamSoCap("@ID_sv", ID_sv, "@ID_lop", ID_lop))
         End Function
 
         Public Function Delete_DanhSach(ByVal ID_sv As String, ByVal ID_lop As Integer) As Integer
-            Return Connect.ExecuteSP("STU_DanhSach_Delete", P("@ID_sv", ID_sv, "@ID_lop", ID_lop))
+            Return Connect.ExecuteSP("STU_DanhSach_Delete", ThamSoCap("@ID_sv", ID_sv, "@ID_lop", ID_lop))
         End Function
 
         Public Function Load_SoSV_Lop(ByVal Id_lop As Integer) As DataTable
-            Return Connect.SelectTableSP("STU_DanhSach_SoSVLop", P("@ID_lops", CStr(Id_lop), "@Nam_nhap_hoc", -1))
+            Return Connect.SelectTableSP("STU_DanhSach_SoSVLop", ThamSoCap("@ID_lops", CStr(Id_lop), "@Nam_nhap_hoc", -1))
         End Function
 
         ''' <summary>Lop is a comma list of ID_lop; counts only the intake year's students.</summary>
         Public Function Load_SoSV_DaNhapLop(ByVal Lop As String, ByVal Nam_nhap_hoc As String) As DataTable
-            Return Connect.SelectTableSP("STU_DanhSach_SoSVLop", P("@ID_lops", Lop, "@Nam_nhap_hoc", Nam_nhap_hoc))
+            Return Connect.SelectTableSP("STU_DanhSach_SoSVLop", ThamSoCap("@ID_lops", Lop, "@Nam_nhap_hoc", Nam_nhap_hoc))
         End Function
 
         ''' <summary>Records the enrolment: Ngay_nhap_hoc and the contacts.</summary>
         Public Sub Update_GoiNhapHoc(ByVal obj As TELVILIOGoiNhapHoc, ByVal ID_sv As String)
-            Connect.ExecuteSP("STU_HoSoSinhVien_NhapHoc_Update", P("@ID_sv", ID_sv, "@Ngay_nhap_hoc", obj.Ngay_nhap_hoc,
+            Connect.ExecuteSP("STU_HoSoSinhVien_NhapHoc_Update", ThamSoCap("@ID_sv", ID_sv, "@Ngay_nhap_hoc", obj.Ngay_nhap_hoc,
                 "@Dien_thoai", If(obj.Dien_thoai, ""), "@Email", If(obj.Email, ""), "@Facebook", If(obj.Facebook, "")))
         End Sub
 
         Public Sub UpdateDangKyHoc(ByVal obj As TELVILIOGoiNhapHoc, ByVal ID_sv As String)
-            Connect.ExecuteSP("STU_DangKyHoc_Update", P("@ID_sv", ID_sv, "@ID_nganh", obj.ID_nganh, "@Ngay_dang_ky", obj.Ngay_dang_ky))
+            Connect.ExecuteSP("STU_DangKyHoc_Update", ThamSoCap("@ID_sv", ID_sv, "@ID_nganh", obj.ID_nganh, "@Ngay_dang_ky", obj.Ngay_dang_ky))
         End Sub
 
         Public Sub DeleteSinhVienDangKyHoc(ByVal ID_sv As String)
-            Connect.ExecuteSP("STU_DangKyHoc_Delete", P("@ID_sv", ID_sv))
+            Connect.ExecuteSP("STU_DangKyHoc_Delete", ThamSoCap("@ID_sv", ID_sv))
         End Sub
 
         ''' <summary>Dates left at Date.MinValue do not bound the count.</summary>
         Public Function Load_TK_SinhVienDangKy_TheoNganh(ByVal Nam_nhap_hoc As String, ByVal Tu_ngay As Date, ByVal Den_ngay As Date) As DataTable
-            Return Connect.SelectTableSP("STU_DangKyHoc_ThongKeTheoNganh", P("@Nam_nhap_hoc", Nam_nhap_hoc, "@Tu_ngay", Tu_ngay, "@Den_ngay", Den_ngay))
+            Return Connect.SelectTableSP("STU_DangKyHoc_ThongKeTheoNganh", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc, "@Tu_ngay", Tu_ngay, "@Den_ngay", Den_ngay))
         End Function
 
         Public Function Load_DSSV_NhapHoc_ChuaNopTien(ByVal Nam_nhap_hoc As String) As DataTable
-            Return Connect.SelectTableSP("STU_HoSoSinhVien_NhapHoc_ChuaNopTien", P("@Nam_nhap_hoc", Nam_nhap_hoc))
+            Return Connect.SelectTableSP("STU_HoSoSinhVien_NhapHoc_ChuaNopTien", ThamSoCap("@Nam_nhap_hoc", Nam_nhap_hoc))
         End Function
     End Class
 End Namespace

@@ -2,8 +2,18 @@ Imports System.Data.SqlClient
 Imports TELVILIOConnect
 
 Namespace Global.TELVILIO.DataAccess
-    ''' <summary>Parameters shared by the defence-stage procedures, which all take the stage (Loai).</summary>
-    Friend Module ThamSoLoai
+    ''' <summary>Parameter builders shared by the data-access classes.</summary>
+    Friend Module ThamSoChung
+        ''' <summary>Parameters from name/value pairs; Nothing goes as DBNull.</summary>
+        Friend Function ThamSoCap(ByVal ParamArray nv() As Object) As SqlParameter()
+            Dim p(nv.Length \ 2 - 1) As SqlParameter
+            For i As Integer = 0 To p.Length - 1
+                p(i) = New SqlParameter(CStr(nv(2 * i)), If(nv(2 * i + 1), DBNull.Value))
+            Next
+            Return p
+        End Function
+
+        ''' <summary>A defence-stage procedure's one value and its stage (Loai).</summary>
         Friend Function Thamso(ByVal Ten As String, ByVal GiaTri As Object, ByVal Loai As String) As SqlParameter()
             Return {New SqlParameter("@" & Ten, GiaTri), New SqlParameter("@Loai", Loai)}
         End Function
