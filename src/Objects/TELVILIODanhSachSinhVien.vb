@@ -1,5 +1,5 @@
 Namespace Global.TELVILIO.Objects
-    ''' <summary>A student of a class list with their language-certificate data.</summary>
+    ''' <summary>A student (or candidate) of a class list, with language-certificate data.</summary>
     Public Class TELVILIODanhSachSinhVien
         Public Property ID_sv As Integer
         Public Property ID_dt1 As Integer
@@ -21,5 +21,18 @@ Namespace Global.TELVILIO.Objects
         Public Property Trang_thai_hoc As String
         Public Property Noi_cap_chung_chi As String
         Public Property Don_vi_cap_chung_chi As String
+        Public Property ID_thi_sinh As Integer
+        Public Property ID_gioi_tinh As Integer
+        Public Property Ma_ho_so As String
+        Public Property Ho_Dem As String
+        Public Property Ten As String
+        Public Property Noi_sinh As String
+        Public Property Chuyen_nganh_tot_nghiep As String
+        Public Property Thuoc_nganh As String
+        Public Property Chuyen_nganh As String
+        Public Property Ten_lop_hp As String
+        Public Property Ten_lop As String
+        Public Property VanDau As String
+        Public Property Ngoai_ngu As String
     End Class
 End Namespace
