@@ -25,10 +25,6 @@ Friend Module BsktData
                    "INSERT INTO BSKT_DanhSachLop (ID_lop_bskt, ID_thi_sinh, Duyet, Rut_huy, Huy_dang_ky, Nganh2) VALUES (11, 1, 0, 0, 0, 0), (11, 2, 0, 0, 0, 0), (11, 3, 0, 1, 0, 0), (13, 1, 0, 0, 0, 0)")
     End Sub
 
-    Friend Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return LopTests.Col(dt, name)
-    End Function
-
     Friend Function Cell(ByVal sql As String) As String
         Return TestDb.Rows(sql).Rows(0)(0).ToString()
     End Function

@@ -6,11 +6,17 @@ Imports TELVILIOConnect
 ''' <summary>A fresh SQLite database from db/schema.sql, in a temp folder, for one test.</summary>
 Public Class TestDb
     Public ReadOnly File As String
+    Private Shared mEmpty As String
 
     Public Sub New()
+        If mEmpty Is Nothing Then
+            mEmpty = Path.Combine(Path.GetTempPath(), "telvilio-schema-" & Guid.NewGuid().ToString("N") & ".db")
+            TELVILIO.Bussines.My.MySettings.Default.TELVILIO_ConnectionString = "Data Source=" & mEmpty
+            Connect.ExecuteScript("BEGIN;" & IO.File.ReadAllText(Path.Combine(Connect.DbFolder, "schema.sql")) & ";COMMIT;")
+        End If
         File = Path.Combine(Path.GetTempPath(), "telvilio-" & Guid.NewGuid().ToString("N") & ".db")
+        IO.File.Copy(mEmpty, File)
         TELVILIO.Bussines.My.MySettings.Default.TELVILIO_ConnectionString = "Data Source=" & File
-        Connect.ExecuteScript(IO.File.ReadAllText(Path.Combine(Connect.DbFolder, "schema.sql")))
     End Sub
 
     ''' <summary>Puts rows in with plain SQL.</summary>
