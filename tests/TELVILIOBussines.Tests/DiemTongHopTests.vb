@@ -42,10 +42,6 @@ Public Class DiemTongHopTests
         Return dt.Select("ID_sv='" & ID_sv & "'")(0)(cot).ToString
     End Function
 
-    Private Shared Function Cot(ByVal dt As DataTable, ByVal c As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow).Select(Function(x) x(c).ToString))
-    End Function
-
     <Fact>
     Public Sub TermSummaryGradesEachStudentAndSavesTheTerm()
         Dim t = Ky(1).TongHopDiemHocKy_ThangDiem4(0, 1, 1, True, False, 1, NH)
@@ -53,10 +49,10 @@ Public Class DiemTongHopTests
         Assert.Equal("3.4|8.04|3.4|5|Gioi|3", String.Join("|", {"TBCHT", "TBCHT10", "TBCTL", "So_hoc_trinh_tl", "Xep_loai", "M100"}.Select(Function(c) V(t, "10", c))))
         ' SV11 first attempt: TOAN F owed, (0*3 + 1*2)/5 = 0.4, only LY accumulated: 1.0
         Assert.Equal("0.4|3.86|1|2|1|Kem", String.Join("|", {"TBCHT", "TBCHT10", "TBCTL", "So_hoc_trinh_tl", "So_mon_no", "Xep_loai"}.Select(Function(c) V(t, "11", c))))
-        Assert.Equal("10:4:3.4:5,11:1:0.4:2", Cot(TestDb.Rows("SELECT ID_sv || ':' || ID_xep_loai || ':' || TBCHT_KY_Max || ':' || CAST(So_hoc_trinh_tl AS INT) AS k FROM MARK_TongHopDiemKy ORDER BY ID_sv"), "k"))
+        Assert.Equal("10:4:3.4:5,11:1:0.4:2", Col(TestDb.Rows("SELECT ID_sv || ':' || ID_xep_loai || ':' || TBCHT_KY_Max || ':' || CAST(So_hoc_trinh_tl AS INT) AS k FROM MARK_TongHopDiemKy ORDER BY ID_sv"), "k"))
         ' the resit counts from attempt 2: (2*3 + 1*2)/5 = 1.6, and the stored summary is updated
         Assert.Equal("1.6", V(Ky(1).TongHopDiemHocKy_ThangDiem4(0, 2, 1, True, False, 1, NH), "11", "TBCHT"))
-        Assert.Equal("10:3.4,11:1.6", Cot(TestDb.Rows("SELECT ID_sv || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemKy ORDER BY ID_sv"), "k"))
+        Assert.Equal("10:3.4,11:1.6", Col(TestDb.Rows("SELECT ID_sv || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemKy ORDER BY ID_sv"), "k"))
     End Sub
 
     <Fact>
@@ -72,7 +68,7 @@ Public Class DiemTongHopTests
             Assert.Equal("9:Gioi,6:Yeu", V(t, "10", "ID_xep_loai") & ":" & V(t, "10", "Xep_loai") & "," & V(t, "11", "ID_xep_loai") & ":" & V(t, "11", "Xep_loai"))
         Next
         ' the 10-point term summaries store the 10-point average and band
-        Assert.Equal("10:9:8.04,11:6:3.86", Cot(TestDb.Rows("SELECT ID_sv || ':' || ID_xep_loai || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemKy ORDER BY ID_sv"), "k"))
+        Assert.Equal("10:9:8.04,11:6:3.86", Col(TestDb.Rows("SELECT ID_sv || ':' || ID_xep_loai || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemKy ORDER BY ID_sv"), "k"))
     End Sub
 
     <Fact>
@@ -82,7 +78,7 @@ Public Class DiemTongHopTests
             Assert.Equal("2.78|7.13|9|Kha", String.Join("|", {"TBCHT", "TBCHT10", "So_hoc_trinh", "Xep_loai"}.Select(Function(c) V(t, "10", c))))
             Assert.Equal("0.4|3.86|Yeu", String.Join("|", {"TBCHT", "TBCHT10", "Xep_loai"}.Select(Function(c) V(t, "11", c))))
         Next
-        Assert.Equal("10:8:7.13,11:6:3.86", Cot(TestDb.Rows("SELECT ID_sv || ':' || ID_xep_loai || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemNam ORDER BY ID_sv"), "k"))
+        Assert.Equal("10:8:7.13,11:6:3.86", Col(TestDb.Rows("SELECT ID_sv || ':' || ID_xep_loai || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemNam ORDER BY ID_sv"), "k"))
         ' the best attempt: SV11 (6.3*3 + 5*2)/5 = 5.78
         Assert.Equal("5.78", V(Ky(0).TongHopDiemNamHoc_ThangDiem10(0, NH, 2, 2, True, False), "11", "TBCHT10"))
     End Sub
@@ -240,7 +236,7 @@ Public Class DiemTongHopTests
     End Sub
     <Fact>
     Public Sub RangeFilterAndBelowLetterCount()
-        Dim Ids = Function(dt As DataTable) Cot(dt, "ID_sv")
+        Dim Ids = Function(dt As DataTable) Col(dt, "ID_sv")
         ' [Tu_diem, Den_diem) on the 4-point average, or on the 10-point one when asked
         Assert.Equal("10", Ids(Ky(1).TongHopDiemHocKy_NEW11_NienChe(0, 1, 2, True, False, 1, NH, 2, 4)))
         Assert.Equal("11", Ids(Ky(1).TongHopDiemHocKy_NEW11_NienChe(0, 1, 2, True, False, 1, NH, 0, 5, True)))
@@ -286,7 +282,7 @@ Public Class DiemTongHopTests
                        K().TongHopDiemTinChiTichLuy_ThangDiem4_CaiThien_V2(False, 1, True, 1.5, 2), K().TongHopDiemTinChiTichLuy_ThangDiem4(1, True, 1.5, 2),
                        K().TongHopDiemTinChiTichLuy_ThangDiem10(1, True, 1.5, 2), K().TongHopDiemTinChiTichLuy_CacLanHoc(1, True, 1.5, 2),
                        K().TongHopDiemTinChiTichLuy_CacLanHoc_ThangDiem10(1, True, 1.5, 2.1)}
-            Assert.Equal("11", Cot(t, "ID_sv"))
+            Assert.Equal("11", Col(t, "ID_sv"))
         Next
     End Sub
     <Fact>
