@@ -1,0 +1,122 @@
+Imports TELVILIO.Bussines
+
+''' <summary>Exam eligibility, retakes, academic standing, promotion, warnings, thesis eligibility, second major.</summary>
+Public Class DiemHocVuTests
+    Const NH As String = "2024-2025"
+
+    Public Sub New()
+        Dim db As New TestDb()
+        ' class K60A (programme 5) with An, Binh, Chi; subjects 100 (3 cr), 101 (2 cr) in term 1, 102 (2 cr) in term 2
+        TestDb.Run("INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, Khoa_hoc, ID_chuyen_nganh, ID_dt, Nien_khoa) VALUES (1, 'K60A', 1, 60, 7, 5, '2024-2028')",
+                   "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'SV10', 'An', 1), (11, 'SV11', 'Binh', 1), (12, 'SV12', 'Chi', 1)",
+                   "INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (100, 'TOAN', 'Toan'), (101, 'LY', 'Ly'), (102, 'HOA', 'Hoa')",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, He_so_diem, Nhom_tu_chon, Tu_chon, Khong_tinh_TBCHT, Mon_tot_nghiep) VALUES (5, 100, 1, 1, 3, 1, 0, 0, 0, 0), (5, 101, 2, 1, 2, 1, 0, 0, 0, 0), (5, 102, 3, 2, 2, 1, 0, 0, 0, 0)",
+                   "INSERT INTO MARK_ThanhPhanMon (ID_thanh_phan, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Chon_mac_dinh, Chuyen_can, Nhom, Ten_nhom, Ty_le_nhom) VALUES (1, 1, 'CC', 'Chuyen can', 10, 1, 1, 1, 'QT', 40), (2, 2, 'KT', 'Kiem tra', 30, 1, 0, 1, 'QT', 40)",
+                   "INSERT INTO MARK_DiemQuyDoi (ID_xep_loai, Xep_loai, Diem_chu, Tu_diem, Den_diem, Tich_luy, Diem_so, ThongTu_QuyChe) VALUES (1, 'Kem', 'F', 0, 3.9, 0, 0, '1323'), (2, 'Trung binh', 'D', 4, 5.4, 1, 1, '1323'), (3, 'Kha', 'B', 5.5, 8.4, 1, 3, '1323'), (4, 'Gioi', 'A', 8.5, 10, 1, 4, '1323')",
+                   "INSERT INTO MARK_XepLoaiHocTap (ID_xep_loai, Xep_loai, Tu_diem, Den_diem, Thang_diem) VALUES (1, 'Kem', 0, 0.99, 4), (2, 'Yeu', 1, 1.99, 4), (3, 'Trung binh', 2, 2.49, 4), (4, 'Kha', 2.5, 3.19, 4), (5, 'Gioi', 3.2, 4, 4)",
+                   "INSERT INTO MARK_XepHangNamDaoTao (ID_xep_hang, Nam_thu, Tu_tin_chi, Den_tin_chi) VALUES (1, 1, 0, 29.9), (2, 2, 30, 59.9), (3, 3, 60, 200)",
+                   "INSERT INTO HT_ThamSoHeThong (ID_nhom, ID_tham_so, Gia_tri, Active, ThongTu_QuyChe) VALUES ('12', 'LamTron_Diem_TongHop', '2', 1, ''), ('12', 'Lam_tron_TBCMH', '1', 1, ''), ('12', 'So_lan_thi_lai', '1', 1, ''), ('12', 'Diem_kiem_tra_bo_phan_dat', '4', 1, ''), ('12', 'Diem_chuyen_can_dat', '5', 1, '')",
+                   "INSERT INTO MARK_ThanhPhanMon_Lop (ID_dv, Hoc_ky, Nam_hoc, ID_lop, ID_mon, Ky_dang_ky, ID_thanh_phan, Ty_le, Nhom, Ty_le_nhom) VALUES ('DV', 1, '2024-2025', 1, 100, 0, 1, 10, 1, 40), ('DV', 1, '2024-2025', 1, 100, 0, 2, 30, 1, 40)")
+    End Sub
+
+    ''' <summary>Mark records: (ID_diem, ID_sv, ID_mon, Hoc_ky); components "ID_diem:ID_tp:Diem"; attempts "ID_diem:Lan:TBCMH:Diem_chu:Diem_so:Ghi_chu".</summary>
+    Private Shared Sub Diem(ByVal ds As String, Optional ByVal tp As String = "", Optional ByVal thi As String = "")
+        For Each r In ds.Split(";"c)
+            Dim v = r.Split(":"c)
+            TestDb.Run(String.Format("INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, ID_he, Hoc_ky, Nam_hoc, Tinh_tich_luy, ThongTu_QuyChe) VALUES ({0}, 'DV', {1}, {2}, 5, 1, {3}, '{4}', 1, '1323')", v(0), v(1), v(2), v(3), NH))
+        Next
+        If tp <> "" Then
+            For Each r In tp.Split(";"c)
+                Dim v = r.Split(":"c)
+                TestDb.Run(String.Format("INSERT INTO MARK_DiemThanhPhan (ID_diem, ID_thanh_phan, Diem, Lan_thi, Hoc_ky, Nam_hoc, Ky_phu) SELECT {0}, {1}, {2}, 1, Hoc_ky, Nam_hoc, 0 FROM MARK_Diem WHERE ID_diem = {0}", v(0), v(1), v(2)))
+            Next
+        End If
+        If thi <> "" Then
+            For Each r In thi.Split(";"c)
+                Dim v = r.Split(":"c)
+                TestDb.Run(String.Format("INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Ghi_chu, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi, Locked) SELECT {0}, {1}, {2}, {2}, '{3}', {4}, '{5}', Hoc_ky, Nam_hoc, 0, 0 FROM MARK_Diem WHERE ID_diem = {0}", v(0), v(1), v(2), v(3), v(4), If(v.Length > 5, v(5), "")))
+            Next
+        End If
+    End Sub
+
+    Private Shared Function SinhVien(ByVal ParamArray ids() As Integer) As DataTable
+        Dim dt As New DataTable
+        For Each c In {"ID_sv", "Ma_sv", "Ho_ten", "Ten_lop", "VanDau", "Ten"}
+            dt.Columns.Add(c)
+        Next
+        dt.Columns.Add("Ngay_sinh", GetType(Date))
+        dt.Columns.Add("ID_lop", GetType(Integer)) : dt.Columns.Add("ID_dt", GetType(Integer)) : dt.Columns.Add("ID_he", GetType(Integer))
+        Dim ten() As String = {"An", "Binh", "Chi"}
+        For Each id As Integer In ids
+            dt.Rows.Add(id.ToString, "SV" & id, ten(id - 10), "K60A", "", ten(id - 10), DBNull.Value, 1, 5, 2)
+        Next
+        Return dt
+    End Function
+
+    Private Shared Function Cot(ByVal dt As DataTable, ByVal col As String) As String
+        Return String.Join(",", dt.Rows.Cast(Of DataRow).Select(Function(r) r(col).ToString))
+    End Function
+
+    <Fact>
+    Public Sub ExamEligibilityListsFromComponentMarks()
+        ' An CC 8 KT 6; Binh CC 0 (attendance 0); Chi KT 0 (weighted sum 0) -> only An may sit
+        Diem("1:10:100:1;2:11:100:1;3:12:100:1", "1:1:8;1:2:6;2:1:0;2:2:7;3:1:9;3:2:0")
+        Dim d As New Diem_Bussines("DV", 1, NH, 100, "1", SinhVien(10, 11, 12))
+        Assert.Equal("10", Cot(d.DanhSachDuDieuKienDuThi(100), "ID_sv"))
+        ' component rules (.51): attendance 0 < 5, KT 0 < 4; An's average 6 passes
+        Dim ko As DataTable = d.DanhSachKhongDuDieuKienDuThi(100, 5, SinhVien())
+        Assert.Equal("11,12", Cot(ko, "ID_sv"))
+        Assert.Equal("Điểm chuyên cần không đạt", ko.Rows(0)("Ly_do"))
+        Assert.Equal("Điểm X không đạt: 0 chi tiết: 0*30", ko.Rows(1)("Ly_do"))
+        ' students already listed as debtors are left out
+        Assert.Equal("12", Cot(d.DanhSachKhongDuDieuKienDuThi(100, 5, SinhVien(11)), "ID_sv"))
+        Assert.Equal("10", Cot(d.DanhSachDuDieuKienDuThi_TheoHocTap(100), "ID_sv"))
+        ' credit-class session: weighted component average below 5 -> Chi (9*10 + 0*30)/40 = 2.25
+        Dim tc As New Diem_Bussines("DV", 1, NH, 100, 0, 0, SinhVien(10, 11, 12))
+        Dim tran As DataTable = tc.DanhSachKhongDuDieuKienDuThi(100, 5)
+        Assert.Equal("12:Do điểm kiểm tra 2.25", String.Join(",", tran.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ly_do"))))
+        ' fees owed in the term (NHP), and absentees of the exam
+        TestDb.Run("INSERT INTO BSKT_DangKyMon (ID_sv, ID_mon, ID_lop_tc, Hoc_ky, Nam_hoc, Ky_dang_ky, So_tin_chi, No_hoc_phi) VALUES (11, 100, 0, 1, '2024-2025', 0, 3, 1), (12, 100, 0, 1, '2024-2025', 0, 3, 0)",
+                   "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Ghi_chu, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES (3, 1, 'K', 1, '2024-2025', 0)")
+        Dim hp As DataTable = d.DanhSachKhongDuDieuKienDuThi_TheoHocPhi(100, 1, NH, 1, 0, 0)
+        Assert.Equal("11:NHP", String.Join(",", hp.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ly_do"))))
+        Assert.Equal("12", Cot(d.HienThi_DanhSachKhongThi_TC_DanhSach(100, 1, NH, 0), "ID_sv"))
+        Assert.Equal(0, d.DanhSachKhongDuDieuKienDuThi_TheoHocTap(100, 1, NH, 0, 1).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub RetakeAndRelearnSummaries()
+        ' term 1: An 100 F then 101 D(4.5); Binh 100 F,F,F (relearn); Chi 101 note X
+        Diem("1:10:100:1;2:11:100:1;3:12:101:1;4:10:101:1", "1:1:8;1:2:6", "1:1:3:F:0;2:1:2:F:0;2:2:3:F:0;2:3:1:F:0;3:1:0::0:X;4:1:4.5:D:1")
+        Dim sv As DataTable = SinhVien(10, 11, 12)
+        Dim d As New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv)
+        Dim Mon = Function(t As DataTable) String.Join(",", t.Rows.Cast(Of DataRow).Select(Function(r) r("ID_mon") & ":" & r("So_sv")))
+        ' attempt 1 failed (F, or no letter with TBCMH < 4 as Chi's X) -> resit
+        Assert.Equal("100:2,101:1", Mon(d.TongHopDiemThiLai(0, 1, NH)))
+        Assert.Equal("100:2,101:1", Mon(d.TongHopDiemThiLai_ToanKhoa(0, 1, NH)))
+        Assert.Equal("100:1", Mon(d.TongHopDiemThiLai(1, 1, NH)))
+        Assert.Equal("100:1", Mon(d.TongHopDiemThiLai_ToanKhoa(1, 1, NH)))
+        Assert.Equal("101:1", Mon(d.TongHopDiemThiLai(2, 1, NH)))
+        Assert.Equal("11", Cot(d.TongHopDiemThiLai_ThieuDiem_SinhVien(100, False, 1, 1, NH), "ID_sv"))
+        Assert.Equal("11", Cot(d.TongHopDiemThiLai_ThieuDiem_SinhVien_ToanKhoa(100, False, 1, 1, NH), "ID_sv"))
+        ' grade raising (6/7): students listed, subject list has no such branch
+        Assert.Equal("10", Cot(d.TongHopDiemThiLai_ThieuDiem_SinhVien(101, False, 6, 1, NH), "ID_sv"))
+        Assert.Equal(0, d.TongHopDiemThiLai(6, 1, NH).Rows.Count)
+        ' annual-system rule: below 5 fails, so An's D (4.5) is a retake too
+        Assert.Equal("100:2,101:2", Mon(d.TongHopDiemThiLai_NienChe(0, 1, NH)))
+        Assert.Equal("100:2,101:2", Mon(d.TongHopDiemThiLai_NienChe_ToanKhoa(0, 1, NH)))
+        Assert.Equal("10,12", Cot(d.TongHopDiemThiLai_ThieuDiem_SinhVien_NienChe(101, False, 0, 1, NH), "ID_sv"))
+        Assert.Equal("10,12", Cot(d.TongHopDiemThiLai_ThieuDiem_SinhVien_NienChe_ToanKhoa(101, False, 0, 1, NH), "ID_sv"))
+        ' a filtered list copied for organising the retake, every row chosen
+        Dim ds As DataTable = d.TongHopDiemThiLai_ThieuDiem_SinhVien(100, False, 0, 1, NH)
+        ds.DefaultView.RowFilter = "ID_sv = '11'"
+        Dim chon As DataTable = d.DanhSach_ToChucThiLai(ds)
+        Assert.Equal("11:True", chon.Rows(0)("ID_sv") & ":" & chon.Rows(0)("Chon"))
+        ' stored lists: retake summary of the classes, students needing attempt 2 (4- and 10-point), relearners
+        Assert.Equal("101:LY:1,100:TOAN:2", String.Join(",", d.TongHop_ThiLai("DV", "1", 1, NH).Rows.Cast(Of DataRow).Select(Function(r) r("ID_mon") & ":" & r("Ky_hieu") & ":" & r("So_sinh_vien"))))
+        Assert.Equal("10:100,11:100,12:101", String.Join(",", d.HienThi_DanhSachSinhVien_HocLaiThiLai("DV", "5", "1", 1, NH, 2).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("ID_mon"))))
+        Assert.Equal("10:101,10:100,11:100,12:101", String.Join(",", d.HienThi_DanhSachSinhVien_HocLaiThiLai_ThangDiem10("DV", "5", "1", 1, NH, 2).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("ID_mon"))))
+        Assert.Equal("10,11", Cot(d.HienThi_DanhSachSinhVien_HocLai("DV", "5", "1", 100), "ID_sv"))
+        Assert.Equal("10,12", Cot(d.HienThi_DanhSachSinhVien_HocLai_ThangDiem10("DV", "5", "1", 101), "ID_sv"))
+    End Sub
+End Class
