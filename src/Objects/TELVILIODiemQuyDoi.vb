@@ -53,6 +53,11 @@ Namespace Global.TELVILIO.Objects
             Return b IsNot Nothing AndAlso b.Tich_luy
         End Function
 
+        ''' <summary>Whether a letter grade is an accumulated one (callers pass the letter as well as the mark).</summary>
+        Public Function TichLuy(ByVal Diem_chu As String, Optional ByVal ThongTu_QuyChe As String = "") As Boolean
+            Return mList.Where(If(Cua(ThongTu_QuyChe), Function(x) True)).Any(Function(b) b.Diem_chu = Diem_chu AndAlso b.Tich_luy)
+        End Function
+
         ''' <summary>The letter of the lowest band (e.g. F).</summary>
         Public Function DiemChuMin(Optional ByVal ThongTu_QuyChe As String = "") As String
             Dim b = mList.Where(If(Cua(ThongTu_QuyChe), Function(x) True)).OrderBy(Function(x) x.Tu_diem).FirstOrDefault()

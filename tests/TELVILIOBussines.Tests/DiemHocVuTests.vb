@@ -119,4 +119,52 @@ Public Class DiemHocVuTests
         Assert.Equal("10,11", Cot(d.HienThi_DanhSachSinhVien_HocLai("DV", "5", "1", 100), "ID_sv"))
         Assert.Equal("10,12", Cot(d.HienThi_DanhSachSinhVien_HocLai_ThangDiem10("DV", "5", "1", 101), "ID_sv"))
     End Sub
+    <Fact>
+    Public Sub SecondProgrammeEligibilityAndCarriedGrades()
+        ' An: 100 B (7, 3 points) with KT 6, 101 A (9, 4 points); Binh: 100 F only
+        Diem("1:10:100:1;2:10:101:1;3:11:100:1", "1:2:6", "1:1:7:B:3;2:1:9:A:4;3:1:2:F:0")
+        TestDb.Run("INSERT INTO MARK_XepHangHocLuc (ID_xep_hang, Xep_hang, Tu_diem, Den_diem) VALUES (3, 'Kha', 2.5, 3.19), (4, 'Gioi', 3.2, 3.59)",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh) VALUES (6, 100, 1, 1, 3), (6, 102, 2, 1, 2)")
+        ' candidates: credit-weighted 4-point average of accumulated courses (3*3 + 4*2)/5 = 3.4, terms with a pass
+        Dim d As New Diem_Bussines("DV", 0, 0, "", "1", 5, SinhVien(10, 11))
+        Dim ung_vien As DataTable = SinhVien(10, 11)
+        ung_vien.Columns.Add("Chon", GetType(Boolean))
+        Dim xet As DataTable = d.XetHoc2ChuongTrinh(ung_vien)
+        Assert.Equal("3.4:Gioi:1", xet.Rows(0)("TBCHT") & ":" & xet.Rows(0)("Xep_loai") & ":" & xet.Rows(0)("Ky_tich_luy"))
+        Assert.True(IsDBNull(xet.Rows(1)("TBCHT")))
+        ' common courses of both majors with An's best result
+        Dim s As New Diem_Bussines("DV", "10", 5)
+        Dim trung As New DataTable
+        For Each c In {"ID_mon", "Ky_hieu", "Ten_mon", "So_hoc_trinh", "Hoc_ky", "Nam_hoc"}
+            trung.Columns.Add(c)
+        Next
+        trung.Rows.Add("100")
+        Dim t As DataTable = s.DiemSinhVienToanKhoa_Nganh1TrungNganh2("10", trung)
+        Assert.Equal("100:7:B", String.Join(",", t.Rows.Cast(Of DataRow).Select(Function(r) r("ID_mon") & ":" & r("TBCM") & ":" & r("Diem_chu"))))
+        ' carry 100 to the new major's record 50, as "R" (and "R2" for an equivalent course)
+        TestDb.Run("INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc) VALUES (50, 'DV', 10, 100, 6, 1, '2024-2025'), (51, 'DV', 10, 102, 6, 1, '2024-2025')")
+        s.KeThuaDiemNganh1ChoNganh2(100, "10", 50, "u")
+        s.KeThuaDiemNganh1ChoNganh2_MonTuongDuong(101, "10", 51, "u")
+        Assert.Equal("50:1:7:R,51:1:9:R2", String.Join(",", TestDb.Rows("SELECT ID_diem, Lan_thi, TBCMH, Ghi_chu FROM MARK_DiemThi WHERE ID_diem >= 50 ORDER BY ID_diem").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & r(2) & ":" & r(3))))
+        Assert.Equal("6", TestDb.Rows("SELECT Diem FROM MARK_DiemThanhPhan WHERE ID_diem = 50 AND ID_thanh_phan = 2").Rows(0)(0).ToString)
+        ' old-major courses not carried, new-major courses without grades, overlapping courses
+        Assert.Equal("101", Cot(s.HienThi_DanhSachMonDiemNganhCu_ChuaKeThua("DV", "10", 6), "ID_mon"))
+        ' both new-major courses now have attempts (100 carried, 102 from its equivalent)
+        Assert.Equal("", Cot(s.HienThi_DanhSachMonNganhMoiChuaCoDiem("DV", "10", 6), "ID_mon"))
+        Assert.Equal("1:100", String.Join(",", s.HienThi_DanhSachMonNganhCuTrungNganhMoiDaChon("DV", "10", 6).Rows.Cast(Of DataRow).Select(Function(r) r("ID_diem") & ":" & r("ID_mon"))))
+        Assert.Equal(1, s.ThemMoi_ChuyenDiemNganhCu_Moi(6, 100, 100, 1))
+        Assert.Equal(1, TestDb.Rows("SELECT COUNT(*) FROM MARK_ChuyenDiemNganh WHERE ID_dt = 6 AND ID_diem_chuyen = 1").Rows(0)(0))
+        ' undo the carried grades of 100
+        s.XoaDiemKeThuaDiemNganh1ChoNganh2(100, "10", 50, 1, NH, "u", 1)
+        Assert.Equal(0, TestDb.Rows("SELECT (SELECT COUNT(*) FROM MARK_DiemThi WHERE ID_diem = 50) + (SELECT COUNT(*) FROM MARK_DiemThanhPhan WHERE ID_diem = 50)").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub CreditClassRegistrationCheck()
+        TestDb.Run("INSERT INTO BSKT_DangKyMon (ID_sv, ID_mon, ID_lop_tc, Hoc_ky, Nam_hoc, Ky_dang_ky, So_tin_chi) VALUES (10, 100, 3, 1, '2024-2025', 1, 3)")
+        Dim d As New Diem_Bussines()
+        Assert.True(d.KiemTraTonTai_DangKyLopTinChi_TheoMon_Ky(1, NH, 100, "10", 1))
+        Assert.False(d.KiemTraTonTai_DangKyLopTinChi_TheoMon_Ky(1, NH, 101, "10", 1))
+        Assert.False(d.KiemTraTonTai_DangKyLopTinChi_TheoMon_Ky(2, NH, 100, "10", 1))
+    End Sub
 End Class
