@@ -267,6 +267,9 @@ Partial Public Class Diem_Bussines
                         Else
                             If dt_sinhvien.Rows(0)("Hoc_ky") = Hoc_ky Then
                                 Found1_2 = True
+                                ky_hoc1 = dt_sinhvien.Rows(0)("Hoc_ky")
+                                str_nam_hoc1 = dt_sinhvien.Rows(0)("Nam_hoc")
+                                ly_do1 = dt_sinhvien.Rows(0)("Ly_do")
                             End If
                             If CInt(Left(dt_sinhvien.Rows(1)("Nam_hoc"), 4)) = nam_hoc_sau - 1 Then
                                 If dt_sinhvien.Rows(1)("Hoc_ky") = 2 Then

@@ -167,4 +167,27 @@ Public Class DiemHocVuTests
         Assert.False(d.KiemTraTonTai_DangKyLopTinChi_TheoMon_Ky(1, NH, 101, "10", 1))
         Assert.False(d.KiemTraTonTai_DangKyLopTinChi_TheoMon_Ky(2, NH, 100, "10", 1))
     End Sub
+    <Fact>
+    Public Sub WarningHistoryAndStoredReviewResults()
+        ' dismissed in 2024-2025 term 1: An warned once, Binh in 2 consecutive terms, Chi in 3
+        TestDb.Run("INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Lan_canh_bao, Thoi_hoc, Ly_do) VALUES (10, 1, '2024-2025', 1, 1, 'A1'), (11, 1, '2024-2025', 2, 1, 'B1'), (11, 2, '2023-2024', 1, 0, 'B2'), (12, 1, '2024-2025', 3, 1, 'C1'), (12, 2, '2023-2024', 2, 0, 'C2'), (12, 1, '2023-2024', 1, 0, 'C3')")
+        Dim d As New Diem_Bussines()
+        Dim l1 As DataTable = Nothing, l2 As DataTable = Nothing, l3 As DataTable = Nothing
+        d.XetLenLop_TongHop_DanhSach(l1, l2, l3, 1, NH, 1, 60, 7)
+        Dim Ds = Function(t As DataTable) String.Join(",", t.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ly_do1") & "/" & r("Ly_do2").ToString & "/" & r("Ly_do3").ToString))
+        Assert.Equal("10:A1//", Ds(l1))
+        Assert.Equal("11:B1/B2/", Ds(l2))
+        Assert.Equal("12:C1/C2/C3", Ds(l3))
+        ' stored lists of the classes: the term, all terms, per student; the board's decision
+        Assert.Equal("10,11,12", Cot(d.HienThi_DanhSach_XetLenLop(1, NH, "1"), "ID_sv"))
+        Assert.Equal(6, d.HienThi_DanhSach_XetLenLop_CacKy("1").Rows.Count)
+        Assert.Equal("1,2,3", Cot(d.HienThi_DanhSach_XetLenLop_SinhVien("1"), "So_lan_xet"))
+        Assert.Equal(1, d.CapNhat_XetLenLop_HoiDong("11", 1, NH, 2))
+        Assert.Equal("11:2", String.Join(",", d.HienThi_DanhSach_XetLenLop_DaXet(1, NH, "1").Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Lan_canh_bao_hd"))))
+        Assert.Equal("11", Cot(d.HienThi_DanhSach_XetLenLop_DaXet_CacKy("1"), "ID_sv"))
+        ' exam-rule violators of a subject in the term
+        Diem("1:10:100:1;2:11:100:1", "", "1:1:0:F:0;2:1:7:B:3")
+        TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu_thi = 'Quay cop' WHERE ID_diem = 1")
+        Assert.Equal("10:Quay cop", String.Join(",", d.Tong_hop_Mark_SinhVienViPham("DV", 1, NH, 100, 5).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ghi_chu_thi"))))
+    End Sub
 End Class
