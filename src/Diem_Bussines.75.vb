@@ -431,13 +431,13 @@ Partial Public Class Diem_Bussines
                 drSinhVien("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT_Cty)
 
                 drSinhVien("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_Cty)
-                drSinhVien("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_Cty)
+                drSinhVien("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT_Cty)
             Else
                 drSinhVien("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(TBCHT_Cty)
                 drSinhVien("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT_Cty)
 
                 drSinhVien("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_Cty)
-                drSinhVien("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_Cty)
+                drSinhVien("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT_Cty)
             End If
 
             drSinhVien("So_TCTL") = TongTC

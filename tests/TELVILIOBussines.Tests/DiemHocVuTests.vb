@@ -41,14 +41,14 @@ Public Class DiemHocVuTests
 
     Private Shared Function SinhVien(ByVal ParamArray ids() As Integer) As DataTable
         Dim dt As New DataTable
-        For Each c In {"ID_sv", "Ma_sv", "Ho_ten", "Ten_lop", "VanDau", "Ten"}
+        For Each c In {"ID_sv", "Ma_sv", "Ho_ten", "Ten_lop", "VanDau", "Ten", "Nien_khoa"}
             dt.Columns.Add(c)
         Next
         dt.Columns.Add("Ngay_sinh", GetType(Date))
         dt.Columns.Add("ID_lop", GetType(Integer)) : dt.Columns.Add("ID_dt", GetType(Integer)) : dt.Columns.Add("ID_he", GetType(Integer))
         Dim ten() As String = {"An", "Binh", "Chi"}
         For Each id As Integer In ids
-            dt.Rows.Add(id.ToString, "SV" & id, ten(id - 10), "K60A", "", ten(id - 10), DBNull.Value, 1, 5, 2)
+            dt.Rows.Add(id.ToString, "SV" & id, ten(id - 10), "K60A", "", ten(id - 10), "2024-2028", DBNull.Value, 1, 5, 2)
         Next
         Return dt
     End Function
@@ -189,5 +189,27 @@ Public Class DiemHocVuTests
         Diem("1:10:100:1;2:11:100:1", "", "1:1:0:F:0;2:1:7:B:3")
         TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu_thi = 'Quay cop' WHERE ID_diem = 1")
         Assert.Equal("10:Quay cop", String.Join(",", d.Tong_hop_Mark_SinhVienViPham("DV", 1, NH, 100, 5).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ghi_chu_thi"))))
+    End Sub
+    ''' <summary>First term of cohort 2024-2028: An B+A (3.4), Binh F+D, Chi F only; first-term, any-term and year-1 rules on.</summary>
+    Private Shared Function HocVu() As DataTable
+        Diem("1:10:100:1;2:10:101:1;3:11:100:1;4:11:101:1;5:12:100:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:2:F:0;4:1:4.5:D:1;5:1:1:F:0")
+        TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, Ten_chuong_trinh, So_hoc_trinh, So_ky_hoc, So_ky_toi_da) VALUES (5, 'CT', 120, 8, 12)",
+                   "INSERT INTO MARK_XepHangHocLuc (ID_xep_hang, Xep_hang, Tu_diem, Den_diem) VALUES (1, 'Yeu', 0, 1.99), (4, 'Gioi', 3.2, 4)",
+                   "INSERT INTO HT_ThamSoHeThong (ID_nhom, ID_tham_so, Gia_tri, Active, ThongTu_QuyChe) VALUES ('12', 'KyDau_TBCTL', '0.8', 1, ''), ('12', 'KyBatKy_TBCTL', '1', 1, ''), ('12', 'NamDau_TBCTL', '1.2', 1, '')")
+        Return SinhVien(10, 11, 12)
+    End Function
+
+    <Fact>
+    Public Sub TermAcademicStandingReview()
+        Dim d As New Diem_Bussines("DV", 0, 1, NH, "1", 5, HocVu())
+        Dim x As DataTable = d.XetLenLop(1, NH)
+        ' An: (3*3 + 4*2)/5 = 3.4 accumulated and for the term, no breach
+        Assert.Equal("3.4:3.4:5:Gioi:0:False", String.Join(":", {"TBCTL", "TBCHT_Ky", "So_TCTL", "Xep_loai", "So_lan_vi_pham", "Thoi_hoc"}.Select(Function(c) x.Rows(0)(c).ToString)))
+        ' Binh: accumulated D only 1*2/2 = 1; term (0*3 + 1*2)/5 = 0.4 < 0.8 first term, 1 < 1.2 year 1; 3 F credits owed
+        Assert.Equal("1:0.4:2:3:2", String.Join(":", {"TBCTL", "TBCHT_Ky", "So_TCTL", "So_TC_No", "So_lan_vi_pham"}.Select(Function(c) x.Rows(1)(c).ToString)))
+        Assert.Equal("HK đầu khoá học - Năm học 2024-2025 có TBCHT là 0.4 < 0.8" & vbCrLf & ",Năm thứ 1 có TBCTL là 1< 1.2" & vbCrLf, x.Rows(1)("Ly_do"))
+        ' Chi: nothing accumulated
+        Assert.Equal("HK đầu khoá học - Năm học 2024-2025 có TBCHT là 0 < 0.8" & vbCrLf & ", TBC tích luỹ là 0", x.Rows(2)("Ly_do"))
+        Assert.Equal(2, x.Rows(2)("So_lan_vi_pham"))
     End Sub
 End Class
