@@ -703,12 +703,12 @@ Partial Public Class Diem_Bussines
                     R("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(TBCHT_toan_khoa)
                     R("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT_toan_khoa)
                     R("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_toan_khoa)
-                    R("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_toan_khoa)
+                    R("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT_toan_khoa)
                 Else
                     R("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(TBCHT_toan_khoa)
                     R("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT_toan_khoa)
                     R("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_toan_khoa)
-                    R("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_toan_khoa)
+                    R("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT_toan_khoa)
                 End If
 
                 R("So_TCTL") = So_TCHT3T

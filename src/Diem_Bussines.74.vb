@@ -574,12 +574,12 @@ Partial Public Class Diem_Bussines
                 drSinhVien("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(diem_so_hs4_HT)
                 drSinhVien("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(diem_so_hs4_HT)
                 drSinhVien("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(diem_so_hs4_HT)
-                drSinhVien("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(diem_so_hs4_HT)
+                drSinhVien("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(diem_so_hs4_HT)
             Else
                 drSinhVien("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(diem_so_hs4_HT)
                 drSinhVien("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(diem_so_hs4_HT)
                 drSinhVien("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(diem_so_hs4_HT)
-                drSinhVien("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(diem_so_hs4_HT)
+                drSinhVien("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(diem_so_hs4_HT)
             End If
 
             drSinhVien("So_TCTL") = tong_so_TC_TL

@@ -241,8 +241,7 @@ Partial Public Class Diem_Bussines
                     End If
                 End If
             Else
-                ' This replaces any reasons already collected for the student.
-                sLyDo = "TBC tích luỹ là 0"
+                sLyDo = IIf(sLyDo.Trim <> "", sLyDo & ", ", "") & "TBC tích luỹ là 0"
             End If
 
             If Diem_TBCHT > 0 Then

@@ -41,14 +41,17 @@ Public Class DiemHocVuTests
 
     Private Shared Function SinhVien(ByVal ParamArray ids() As Integer) As DataTable
         Dim dt As New DataTable
-        For Each c In {"ID_sv", "Ma_sv", "Ho_ten", "Ten_lop", "VanDau", "Ten", "Nien_khoa"}
+        For Each c In {"ID_sv", "Ma_sv", "Ho_ten", "Ten_lop", "VanDau", "Ten", "Nien_khoa", "ThongTu_QuyChe"}
             dt.Columns.Add(c)
         Next
         dt.Columns.Add("Ngay_sinh", GetType(Date))
         dt.Columns.Add("ID_lop", GetType(Integer)) : dt.Columns.Add("ID_dt", GetType(Integer)) : dt.Columns.Add("ID_he", GetType(Integer))
+        For Each c In {"ID_dt_sv", "ThoiGianDaoTao", "Nam_nhap_hoc", "Trang_thai"}
+            dt.Columns.Add(c, GetType(Integer))
+        Next
         Dim ten() As String = {"An", "Binh", "Chi"}
         For Each id As Integer In ids
-            dt.Rows.Add(id.ToString, "SV" & id, ten(id - 10), "K60A", "", ten(id - 10), "2024-2028", DBNull.Value, 1, 5, 2)
+            dt.Rows.Add(id.ToString, "SV" & id, ten(id - 10), "K60A", "", ten(id - 10), "2024-2028", "1323", DBNull.Value, 1, 5, 2, 0, 4, 2024, 0)
         Next
         Return dt
     End Function
@@ -195,7 +198,8 @@ Public Class DiemHocVuTests
         Diem("1:10:100:1;2:10:101:1;3:11:100:1;4:11:101:1;5:12:100:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:2:F:0;4:1:4.5:D:1;5:1:1:F:0")
         TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, Ten_chuong_trinh, So_hoc_trinh, So_ky_hoc, So_ky_toi_da) VALUES (5, 'CT', 120, 8, 12)",
                    "INSERT INTO MARK_XepHangHocLuc (ID_xep_hang, Xep_hang, Tu_diem, Den_diem) VALUES (1, 'Yeu', 0, 1.99), (4, 'Gioi', 3.2, 4)",
-                   "INSERT INTO HT_ThamSoHeThong (ID_nhom, ID_tham_so, Gia_tri, Active, ThongTu_QuyChe) VALUES ('12', 'KyDau_TBCTL', '0.8', 1, ''), ('12', 'KyBatKy_TBCTL', '1', 1, ''), ('12', 'NamDau_TBCTL', '1.2', 1, '')")
+                   "INSERT INTO HT_ThamSoHeThong (ID_nhom, ID_tham_so, Gia_tri, Active, ThongTu_QuyChe) VALUES ('12', 'KyDau_TBCTL', '0.8', 1, ''), ('12', 'KyBatKy_TBCTL', '1', 1, ''), ('12', 'NamDau_TBCTL', '1.2', 1, '')",
+                   "INSERT INTO BSKT_DangKyMon (ID_sv, ID_mon, Hoc_ky, Nam_hoc, So_tin_chi) SELECT ID_sv, ID_mon, Hoc_ky, Nam_hoc, 3 FROM MARK_Diem")
         Return SinhVien(10, 11, 12)
     End Function
 
