@@ -463,7 +463,6 @@ CREATE TABLE MARK_ThanhPhanThi (
 CREATE TABLE MARK_ThanhPhanThi_Lop (
     ID_dv NVARCHAR(10), Hoc_ky INT, Nam_hoc NVARCHAR(20), ID_lop INT, ID_lop_tc INT, ID_mon INT, Ky_dang_ky INT,
     ID_thanh_phan_thi INT, Ty_le FLOAT, Nhom INT, Ty_le_nhom FLOAT, Diem_toi_da FLOAT, DiemDatTu FLOAT, ThiLai_KeThuaDiemDat BIT
-    ID_thanh_phan_thi INT, Ty_le FLOAT, Nhom INT, Ty_le_nhom FLOAT
 );
 CREATE TABLE MARK_DiemQuyDoi (
     ID_xep_loai INT, Xep_loai NVARCHAR(50), Diem_chu NVARCHAR(5), Tu_diem FLOAT, Den_diem FLOAT,
@@ -485,7 +484,6 @@ CREATE TABLE PLAN_ChuongTrinhDaoTao (ID_dt INT PRIMARY KEY, Ten_chuong_trinh NVA
 CREATE TABLE PLAN_ChuongTrinhDaoTaoChiTiet (
     ID_dt INT, ID_mon INT, STT_mon INT, Ky_thu INT, So_hoc_trinh FLOAT, He_so_diem FLOAT, Kien_thuc INT,
     Nhom_tu_chon INT, Nhom_tu_chon_chung INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
-    Nhom_tu_chon INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
 );
 CREATE TABLE HT_ThamSoHeThong (ID_nhom NVARCHAR(10), ID_tham_so NVARCHAR(100), Gia_tri NVARCHAR(100), Active INT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_TongHopDiemKy (
