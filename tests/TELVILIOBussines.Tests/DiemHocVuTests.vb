@@ -216,4 +216,33 @@ Public Class DiemHocVuTests
         Assert.Equal("HK đầu khoá học - Năm học 2024-2025 có TBCHT là 0 < 0.8" & vbCrLf & ", TBC tích luỹ là 0", x.Rows(2)("Ly_do"))
         Assert.Equal(2, x.Rows(2)("So_lan_vi_pham"))
     End Sub
+    <Fact>
+    Public Sub TermReviewVariantsApplyTheirOwnRules()
+        Dim sv As DataTable = HocVu()
+        Dim Xet = Function(v As String) CType(CallByName(New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv), v, CallType.Method, 1, NH), DataTable)
+        Dim LyDo = Function(t As DataTable) String.Join("|", t.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do").ToString.Replace(vbCrLf, "")))
+        ' older regulation and the summary review: first term and year-1 rules; "TBC tích luỹ là 0" joins Chi's reasons
+        Assert.Equal("|HK đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|HK đầu khoá học có TBCHT kỳ 0 < 0.8, TBC tích luỹ là 0", LyDo(Xet("XetLenLop_QuyCheCu")))
+        Assert.Equal("|Học kỳ đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|Học kỳ đầu khoá học có TBCHT kỳ 0 < 0.8, TBC tích luỹ là 0", LyDo(Xet("XetLenLop_TongHop")))
+        ' 2021 and shared regulations: only the first-term rule counts in the first term
+        For Each v In {"XetLenLop_V2021", "XetLenLop_QCChung_IXLAVIO"}
+            Dim x As DataTable = Xet(v)
+            Assert.Equal("|HK đầu khoá học - Năm học 2024-2025 có TBCHT là 0.4 < 0.8|HK đầu khoá học - Năm học 2024-2025 có TBCHT là 0 < 0.8, TBC tích luỹ là 0", LyDo(x))
+            Assert.Equal("Gioi:Kem:1", x.Rows(0)("Xep_loai") & ":" & x.Rows(1)("Xep_loai") & ":" & x.Rows(1)("So_lan_vi_pham"))
+        Next
+        ' 2023 regulation counts warnings from the start of the course
+        Dim n As DataTable = Xet("XetLenLop_New2023")
+        Assert.Equal("|TBCHK < 0.8 kì 1|TBCHK < 0.8 kì 1, TBC tích luỹ là 0", LyDo(n))
+        Assert.Equal("0,1,1", Cot(n, "Lan_canh_bao_khong_lien_tiep"))
+        ' regulation 913: a student under a dismissal decision is left out
+        TestDb.Run("INSERT INTO MARK_QuyetDinhThoiHoc VALUES (1, 1, 1, '2024-2025')", "INSERT INTO MARK_QuyetDinhThoiHocChiTiet VALUES (1, 12)")
+        Dim q As DataTable = Xet("XetLenLop_QC913_ZalnoVan")
+        Assert.Equal("10,11", Cot(q, "ID_sv"))
+        Assert.Equal("|TBCHK < 0.8 kì 1", LyDo(q))
+        ' dismissal review: only students stored at warning level 2 in the classes are reviewed
+        TestDb.Run("INSERT INTO STU_DanhSach VALUES (10, 1), (11, 1), (12, 1)", "INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Lan_canh_bao) VALUES (11, 1, '2024-2025', 2), (12, 1, '2024-2025', 1)")
+        Dim th As DataTable = New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv).XetLenLop_ThoiHoc(1, NH, 2, "1")
+        Assert.Equal("|HK đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|", LyDo(th))
+        Assert.Equal(",1,", Cot(th, "TBCTL"))
+    End Sub
 End Class
