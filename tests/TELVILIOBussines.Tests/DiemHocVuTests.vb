@@ -7,7 +7,7 @@ Public Class DiemHocVuTests
     Public Sub New()
         Dim db As New TestDb()
         ' class K60A (programme 5) with An, Binh, Chi; subjects 100 (3 cr), 101 (2 cr) in term 1, 102 (2 cr) in term 2
-        TestDb.Run("INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, Khoa_hoc, ID_chuyen_nganh, ID_dt, Nien_khoa) VALUES (1, 'K60A', 1, 60, 7, 5, '2024-2028')",
+        TestDb.Run("INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, Khoa_hoc, ID_chuyen_nganh, ID_dt, Nien_khoa) VALUES (1, 'K60A', 2, 60, 7, 5, '2024-2028')",
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'SV10', 'An', 1), (11, 'SV11', 'Binh', 1), (12, 'SV12', 'Chi', 1)",
                    "INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (100, 'TOAN', 'Toan'), (101, 'LY', 'Ly'), (102, 'HOA', 'Hoa')",
                    "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, He_so_diem, Nhom_tu_chon, Tu_chon, Khong_tinh_TBCHT, Mon_tot_nghiep) VALUES (5, 100, 1, 1, 3, 1, 0, 0, 0, 0), (5, 101, 2, 1, 2, 1, 0, 0, 0, 0), (5, 102, 3, 2, 2, 1, 0, 0, 0, 0)",
@@ -46,12 +46,12 @@ Public Class DiemHocVuTests
         Next
         dt.Columns.Add("Ngay_sinh", GetType(Date))
         dt.Columns.Add("ID_lop", GetType(Integer)) : dt.Columns.Add("ID_dt", GetType(Integer)) : dt.Columns.Add("ID_he", GetType(Integer))
-        For Each c In {"ID_dt_sv", "ThoiGianDaoTao", "Nam_nhap_hoc", "Trang_thai"}
+        For Each c In {"ID_dt_sv", "ThoiGianDaoTao", "Nam_nhap_hoc", "Trang_thai", "Khoa_hoc"}
             dt.Columns.Add(c, GetType(Integer))
         Next
         Dim ten() As String = {"An", "Binh", "Chi"}
         For Each id As Integer In ids
-            dt.Rows.Add(id.ToString, "SV" & id, ten(id - 10), "K60A", "", ten(id - 10), "2024-2028", "1323", DBNull.Value, 1, 5, 2, 0, 4, 2024, 0)
+            dt.Rows.Add(id.ToString, "SV" & id, ten(id - 10), "K60A", "", ten(id - 10), "2024-2028", "1323", DBNull.Value, 1, 5, 2, 0, 4, 2024, 0, 60)
         Next
         Return dt
     End Function
@@ -176,7 +176,7 @@ Public Class DiemHocVuTests
         TestDb.Run("INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Lan_canh_bao, Thoi_hoc, Ly_do) VALUES (10, 1, '2024-2025', 1, 1, 'A1'), (11, 1, '2024-2025', 2, 1, 'B1'), (11, 2, '2023-2024', 1, 0, 'B2'), (12, 1, '2024-2025', 3, 1, 'C1'), (12, 2, '2023-2024', 2, 0, 'C2'), (12, 1, '2023-2024', 1, 0, 'C3')")
         Dim d As New Diem_Bussines()
         Dim l1 As DataTable = Nothing, l2 As DataTable = Nothing, l3 As DataTable = Nothing
-        d.XetLenLop_TongHop_DanhSach(l1, l2, l3, 1, NH, 1, 60, 7)
+        d.XetLenLop_TongHop_DanhSach(l1, l2, l3, 1, NH, 2, 60, 7)
         Dim Ds = Function(t As DataTable) String.Join(",", t.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ly_do1") & "/" & r("Ly_do2").ToString & "/" & r("Ly_do3").ToString))
         Assert.Equal("10:A1//", Ds(l1))
         Assert.Equal("11:B1/B2/", Ds(l2))
@@ -244,5 +244,31 @@ Public Class DiemHocVuTests
         Dim th As DataTable = New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv).XetLenLop_ThoiHoc(1, NH, 2, "1")
         Assert.Equal("|HK đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|", LyDo(th))
         Assert.Equal(",1,", Cot(th, "TBCTL"))
+    End Sub
+    <Fact>
+    Public Sub AnnualPromotionReview()
+        ' 10-point marks of 2024-2025: An 7, 9, 8; Binh 4, 5, 4; Chi 3, 4 (100: 3 cr, 101, 102: 2 cr)
+        Diem("1:10:100:1;2:10:101:1;3:10:102:2;4:11:100:1;5:11:101:1;6:11:102:2;7:12:100:1;8:12:101:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:8:B:3;4:1:4:D:1;5:1:5:D:1;6:1:4:D:1;7:1:3:F:0;8:1:4:D:1")
+        TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, So_ky_toi_da) VALUES (5, 12)")
+        Dim d As New Diem_Bussines("DV", 0, 0, "", "1", 5, SinhVien(10, 11, 12))
+        Dim lop As New DataTable
+        lop.Columns.Add("ID_lop", GetType(Integer)) : lop.Rows.Add(1)
+        Dim tiep As DataTable = Nothing, ngung As DataTable = Nothing, thoi As DataTable = Nothing
+        Dim kq As DataTable = d.XetLenLop_NC(lop, NH, tiep, ngung, thoi)
+        Assert.Equal("3:1:1:1", String.Join(":", {"Tong_so_sv", "Hoc_tiep", "Ngung_hoc", "Thoi_hoc"}.Select(Function(c) kq.Rows(0)(c).ToString)))
+        ' An continues: 55/7; Binh suspended: 30/7 = 4.29 in [3.5, 5); Chi dismissed: 17/5 = 3.4 < 3.5
+        Assert.Equal("10:7.86", tiep.Rows(0)("ID_sv") & ":" & tiep.Rows(0)("TBCHT_Nam"))
+        Assert.Equal("11:4.29:3.5<=4.29<5.0:3.5<= 4.29 <5.0:2:Toan(TOAN): 4; Hoa(HOA): 4", String.Join(":", {"ID_sv", "TBCHT_Nam", "Ly_do1", "Ly_do2", "So_mon_no", "No_mon"}.Select(Function(c) ngung.Rows(0)(c).ToString)))
+        Assert.Equal("12:3.4:3.4<3.5:5", String.Join(":", {"ID_sv", "TBCHT", "Ly_do2", "So_TC_no"}.Select(Function(c) thoi.Rows(0)(c).ToString)))
+        ' year by year for An, with a year-2 course (term 3) of 6: year 2 = 6, cumulative 67/9
+        TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (103, 'SINH', 'Sinh')", "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh) VALUES (5, 103, 4, 3, 2)")
+        Diem("9:10:103:1", "", "9:1:6:B:3")
+        Dim nam As DataTable = New Diem_Bussines("DV", "10", 5).TongHopDiem_TungNam_NC("10", "2024-2028")
+        Assert.Equal("2024-2025:7.86:7.86,2025-2026:6:7.44", String.Join(",", nam.Rows.Cast(Of DataRow).Select(Function(r) r("Nam_hoc") & ":" & r("TBCHT_Nam") & ":" & r("TBCHT_SauXNam"))))
+        ' rule table: a year below 3.5 dismisses, [3.5, 5) suspends, cumulative after year 2 below 4 dismisses
+        Dim ngh As String = "", th1 As String = "", th2 As String = ""
+        nam.Rows(1)("TBCHT_Nam") = 4 : nam.Rows(1)("TBCHT_SauXNam") = 3.9
+        d.DieukienThoihoc_Ngunghoc_TheoNam(nam, "2025-2026", ngh, th1, th2)
+        Assert.Equal("3.5<=4<5.0||Điểm tích luỹ đến năm thứ 2 có 3.9<4.0", ngh & "|" & th1 & "|" & th2)
     End Sub
 End Class
