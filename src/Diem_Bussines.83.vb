@@ -483,7 +483,7 @@ Partial Public Class Diem_Bussines
 				' column converts back.
 				dr_sinh_vien("TBCHT") = Format(mTBCHT, "##.00")
 				dr_sinh_vien("TBCHT10") = Format(mTBC10, "##.00")
-				dr_sinh_vien("Diem_thuong") = Format(mTBC10, "##.00")
+				dr_sinh_vien("Diem_thuong") = nDiem_thuong_khac
 				' Classification and rank come from the 10-point average mTBC10.
 				dr_sinh_vien("ID_xep_loai") = dsXepLoaiHocTap_thangdiem10.IDXepLoaiHocTap_thangdiem10(mTBC10)
 				dr_sinh_vien("Xep_hang") = dsXepLoaiHocTap_thangdiem10.TELVILIOXeploaihoctap_thangdiem10(mTBC10)

@@ -441,10 +441,9 @@ Partial Public Class Diem_Bussines
                 dr("TBCHT10") = Format(TBCHT10, "##.00")
                 dr("Diem_thuong") = Format(diem_thuong, "##.00")
 
-                ' ID_xep_loai is classified from TBCHT10. Xep_hang is classified by the same
-                ' lookup from TBCHT after the bonus.
+                ' ID_xep_loai and Xep_hang are classified from TBCHT10.
                 dr("ID_xep_loai") = dsXepLoaiHocTap_thangdiem10.IDXepLoaiHocTap_thangdiem10(TBCHT10)
-                dr("Xep_hang") = dsXepLoaiHocTap_thangdiem10.IDXepLoaiHocTap_thangdiem10(TBCHT)
+                dr("Xep_hang") = dsXepLoaiHocTap_thangdiem10.TELVILIOXeploaihoctap_thangdiem10(TBCHT10)
                 dr("So_mon_no") = So_mon_no
                 ' This column receives the thesis-subject count.
                 dr("So_mon_no_mon_do_an") = So_mon_no_khoa_luan

@@ -372,6 +372,9 @@ Partial Public Class Diem_Bussines
         mdtKetQua.Columns.Add("TBCHT", GetType(Double))
         mdtKetQua.Columns.Add("ID_xep_loai", GetType(Integer))
         mdtKetQua.Columns.Add("Xep_hang", GetType(String))
+        mdtKetQua.Columns.Add("Chon1", GetType(Boolean))
+        mdtKetQua.Columns.Add("So_mon_no", GetType(Integer))
+        mdtKetQua.Columns.Add("So_hoc_trinh", GetType(Double))
         Dim Diem_chu$, Index_diem%, ID_mon%
         Dim Tong_diem_so#, Tong_so_HT1#, TBC_he_so_4#
         Dim Diem_so#, Tong_so_hoc_trinh#

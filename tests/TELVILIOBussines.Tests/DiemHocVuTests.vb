@@ -271,4 +271,58 @@ Public Class DiemHocVuTests
         d.DieukienThoihoc_Ngunghoc_TheoNam(nam, "2025-2026", ngh, th1, th2)
         Assert.Equal("3.5<=4<5.0||Điểm tích luỹ đến năm thứ 2 có 3.9<4.0", ngh & "|" & th1 & "|" & th2)
     End Sub
+    ''' <summary>Whole programme: An B, A, B; Binh F, A, B; Chi A, A and 102 not taken; graduation ranks on the 4-point scale; conduct table.</summary>
+    Private Shared Function TotNghiep(ByRef dtRL As DataTable) As DataTable
+        Diem("1:10:100:1;2:10:101:1;3:10:102:2;4:11:100:1;5:11:101:1;6:11:102:2;7:12:100:1;8:12:101:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:7:B:3;4:1:2:F:0;5:1:9:A:4;6:1:7:B:3;7:1:9:A:4;8:1:9:A:4")
+        TestDb.Run("INSERT INTO MARK_XepHangTotNghiep (ID_xep_hang, Xep_hang, Tu_diem, Den_diem, Thang_diem) VALUES (1, 'Trung binh', 2, 2.49, 4), (2, 'Kha', 2.5, 3.19, 4), (3, 'Gioi', 3.2, 3.59, 4), (4, 'Xuat sac', 3.6, 4, 4)")
+        dtRL = New DataTable
+        For Each c In {"ID_sv", "Xep_loai"}
+            dtRL.Columns.Add(c)
+        Next
+        For Each c In {"Diem_thuong", "ID_xep_loai", "Tong_diem"}
+            dtRL.Columns.Add(c, GetType(Double))
+        Next
+        dtRL.Rows.Add("10", "Tot", 0, 2, 85) : dtRL.Rows.Add("11", "Kha", 0, 3, 70) : dtRL.Rows.Add("12", "Yeu", 0, 5, 40)
+        TestDb.Run("INSERT INTO MARK_XepLoaiHocTap (ID_xep_loai, Xep_loai, Tu_diem, Den_diem, Thang_diem) VALUES (11, 'Trung binh 10', 5, 6.49, 10), (12, 'Kha 10', 6.5, 7.99, 10), (13, 'Gioi 10', 8, 10, 10)")
+        Return SinhVien(10, 11, 12)
+    End Function
+    <Fact>
+    Public Sub ThesisEligibility()
+        Dim rl As DataTable = Nothing
+        Dim sv As DataTable = TotNghiep(rl)
+        Dim Mo = Function() New Diem_Bussines("DV", 0, 0, "", "1", 5, sv)
+        ' An: (3*3 + 4*2 + 3*2)/7 = 3.29 (10-point 53/7 = 7.57); Binh owes 100 (F); Chi has not taken 102
+        Dim lv As DataTable = Mo().XetLuanVan(2, 5)
+        Assert.Equal("10:3.29:Gioi:7:0", String.Join(",", lv.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("Xep_hang") & ":" & r("So_tin_chi") & ":" & r("So_mon_no"))))
+        Assert.Equal(0, Mo().XetLuanVan(3.3, 5).Rows.Count)
+        Assert.Equal(0, Mo().XetLuanVan(2, 8).Rows.Count)
+        ' graduation project (4-point, 10-point, annual): only An, with conduct score and no bonus
+        Dim da As DataTable = Mo().XetNhanDoAn_TotNghiep(2, 5, 1, rl)
+        Assert.Equal("10:3.29:7.57:85", String.Join(",", da.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("TBCHT10") & ":" & r("Tong_diem_rl"))))
+        Dim da10 As DataTable = Mo().XetNhanDoAn_TotNghiep_ThangDiem10(5, 5, 1, rl)
+        Assert.Equal("10:7.57:Kha 10:0", String.Join(",", da10.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Xep_hang") & ":" & r("Diem_thuong"))))
+        Assert.Equal("10", Cot(Mo().XetNhanDoAn_TotNghiep_NC(5, 5, 1, rl), "ID_sv"))
+        ' transfer to thesis: first attempts only, narrowed to Binh: (4*2 + 3*2)/4 = 3.5, one owed course
+        Dim ct As DataView = Mo().ChuyenThi_LuanVan("11").DefaultView
+        Assert.Equal("11:3.5:1:4", ct(0)("ID_sv") & ":" & ct(0)("TBCHT") & ":" & ct(0)("So_mon_no") & ":" & ct(0)("So_hoc_trinh"))
+        Assert.Equal(1, ct.Count)
+    End Sub
+
+    <Fact>
+    Public Sub GraduationExamAndDebtSummary()
+        Dim rl As DataTable = Nothing
+        Dim sv As DataTable = TotNghiep(rl)
+        Dim Mo = Function() New Diem_Bussines("DV", 0, 0, "", "1", 5, sv)
+        ' every student is listed: reasons, owed counts, credits and rank
+        Dim t4 As DataTable = Mo().TongHop_XetThiNoThiTotNghiep(rl.DefaultView)
+        Assert.Equal("|Chưa học môn bắt buộc : TOAN - Toan; Chưa đạt điểm môn bắt buộc: TOAN - Toan(F)|Chưa học môn bắt buộc : HOA - Hoa", String.Join("|", t4.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
+        Assert.Equal("0:7:Gioi,2:7:Gioi,1:5:Xuat sac", String.Join(",", t4.Rows.Cast(Of DataRow).Select(Function(r) r("So_mon_no") & ":" & r("So_hoc_trinh") & ":" & r("Xep_hang"))))
+        ' 10-point summary ranks on the 10-point averages 53/7, 38/7, 9
+        Dim t10 As DataTable = Mo().TongHop_XetThiNoThiTotNghiep_ThangDiem10(rl.DefaultView)
+        Assert.Equal("7.57:Kha 10,5.43:Trung binh 10,9:Gioi 10", String.Join(",", t10.Rows.Cast(Of DataRow).Select(Function(r) r("TBCHT10") & ":" & r("Xep_hang"))))
+        ' annual system: owed courses by 10-point mark
+        Dim nc As DataTable = Mo().TongHop_XetThiNoThiTotNghiep_NC()
+        Assert.Equal("|Môn nợ: TOAN-Toan; " & vbCrLf & "TOAN - Toan(2)|Môn nợ: HOA-Hoa", String.Join("|", nc.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
+        Assert.Equal("7,2,9", Cot(nc, "M100"))
+    End Sub
 End Class
