@@ -276,7 +276,7 @@ Partial Public Class Diem_Bussines
         'Tính tổng số tín chỉ tự chọn đã học và thực hiện loại bỏ điểm nhóm tự chọn
         dtDanhSachMonSapXep.DefaultView.RowFilter = ""
         If dtNhomTuChonBC.Rows.Count > 0 Then
-            dtNhomTuChon.Columns.Add("Tong_diem")
+            dtNhomTuChon.Columns.Add("Tong_diem", GetType(Double))
             dtNhomTuChon.Columns.Add("So_tin_chi_tu_chon_da_hoc", GetType(Integer))
             For m As Integer = 0 To dtNhomTuChon.Rows.Count - 1
                 dtDanhSachMonSapXep.DefaultView.RowFilter = "Nhom_tu_chon = " & dtNhomTuChon.Rows(m)("Nhom_tu_chon")

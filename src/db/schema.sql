@@ -506,3 +506,4 @@ CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chu
 -- Diem_Bussines academic standing, promotion, thesis eligibility, second major (issue 12)
 CREATE TABLE MARK_QuyetDinhThoiHoc (ID_qd INTEGER PRIMARY KEY, Loai_qd INT, Hoc_ky INT, Nam_hoc NVARCHAR(20));
 CREATE TABLE MARK_QuyetDinhThoiHocChiTiet (ID_qd INT, ID_sv INT);
+CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChonChung (ID_dt INT, Nhom_tu_chon_chung INT, So_nhom_tu_chon INT, So_nhom_tu_chon_dang_ky INT, So_tin_chi_nhom FLOAT);

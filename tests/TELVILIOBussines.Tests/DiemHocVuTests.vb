@@ -325,4 +325,17 @@ Public Class DiemHocVuTests
         Assert.Equal("|Môn nợ: TOAN-Toan; " & vbCrLf & "TOAN - Toan(2)|Môn nợ: HOA-Hoa", String.Join("|", nc.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
         Assert.Equal("7,2,9", Cot(nc, "M100"))
     End Sub
+    <Fact>
+    Public Sub DropsSurplusElectiveScores()
+        ' group 1 counts 1 of 110 (10), 111 (6); group 2 counts 2 of 120 (8), 121 (7); the shared group keeps 1 of the two groups
+        TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (110, 'TC1', 'a'), (111, 'TC2', 'b'), (120, 'TC3', 'c'), (121, 'TC4', 'd')",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Nhom_tu_chon, Nhom_tu_chon_chung, Tu_chon) VALUES (5, 110, 4, 2, 2, 1, 1, 1), (5, 111, 5, 2, 2, 1, 1, 1), (5, 120, 6, 2, 2, 2, 1, 1), (5, 121, 7, 2, 2, 2, 1, 1)",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoNhomTuChon VALUES (5, 1, 2, 1, 2), (5, 2, 2, 2, 4)",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoNhomTuChonChung VALUES (5, 1, 2, 1, 0)")
+        Diem("1:10:110:2;2:10:111:2;3:10:120:2;4:10:121:2", "", "1:1:10:A:4;2:1:6:B:3;3:1:8:B:3;4:1:7:B:3")
+        Dim d As New Diem_Bussines("DV", "10", 5)
+        d.Kiem_tra_diem_mon_nhom_tu_chon("10", 5)
+        ' 111 is beyond group 1's quota; then group 2 (average 7.5) is below group 1 (10) and goes as a whole
+        Assert.Equal("110:False,111:True,120:True,121:True", String.Join(",", Enumerable.Range(0, d.Count).Select(Function(i) d(i).ID_mon & ":" & d(i).isMon_khong_tinh_diem_nhom_tu_chon)))
+    End Sub
 End Class
