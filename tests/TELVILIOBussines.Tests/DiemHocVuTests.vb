@@ -121,6 +121,11 @@ Public Class DiemHocVuTests
         Assert.Equal("10:101,10:100,11:100,12:101", String.Join(",", d.HienThi_DanhSachSinhVien_HocLaiThiLai_ThangDiem10("DV", "5", "1", 1, NH, 2).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("ID_mon"))))
         Assert.Equal("10,11", Cot(d.HienThi_DanhSachSinhVien_HocLai("DV", "5", "1", 100), "ID_sv"))
         Assert.Equal("10,12", Cot(d.HienThi_DanhSachSinhVien_HocLai_ThangDiem10("DV", "5", "1", 101), "ID_sv"))
+        ' on the class's subject sheet, a zero attendance mark bars Binh from the resit, unless it is a certificate course
+        TestDb.Run("INSERT INTO MARK_DiemThanhPhan (ID_diem, ID_thanh_phan, Diem, Lan_thi, Hoc_ky, Nam_hoc, Ky_phu) VALUES (2, 1, 0, 1, 1, '2024-2025', 0)")
+        Dim c As New Diem_Bussines("DV", 1, NH, 100, "1", sv)
+        Assert.Equal("10", Cot(c.TongHopDiemThiLai_ThieuDiem_SinhVien(100, False, 0, 1, NH), "ID_sv"))
+        Assert.Equal("10,11", Cot(c.TongHopDiemThiLai_ThieuDiem_SinhVien(100, True, 0, 1, NH), "ID_sv"))
     End Sub
     <Fact>
     Public Sub SecondProgrammeEligibilityAndCarriedGrades()
