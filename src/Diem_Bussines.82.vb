@@ -77,7 +77,7 @@ Partial Public Class Diem_Bussines
             diem_thuong = 0
             ' The conduct table is filtered to the current student. Only its first matching
             ' row is read.
-            If dtRL.DefaultView IsNot Nothing Then
+            If dtRL IsNot Nothing Then
                 dtRL.DefaultView.RowFilter = "ID_sv='" & r("ID_sv").ToString & "'"
                 If dtRL.DefaultView.Count > 0 Then
                     ' ToString of DBNull is empty, so blank bonus or conduct fields leave the

@@ -304,6 +304,8 @@ Public Class DiemHocVuTests
         ' graduation project (4-point, 10-point, annual): only An, with conduct score and no bonus
         Dim da As DataTable = Mo().XetNhanDoAn_TotNghiep(2, 5, 1, rl)
         Assert.Equal("10:3.29:7.57:85", String.Join(",", da.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("TBCHT10") & ":" & r("Tong_diem_rl"))))
+        ' Chi owes one course (1 allowed) and is kept out by conduct 40 < 50 only; without a conduct table she is listed
+        Assert.Equal("10:,12:", String.Join(",", Mo().XetNhanDoAn_TotNghiep(2, 5, 1, Nothing).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Tong_diem_rl").ToString)))
         Dim da10 As DataTable = Mo().XetNhanDoAn_TotNghiep_ThangDiem10(5, 5, 1, rl)
         Assert.Equal("10:7.57:Kha 10:0", String.Join(",", da10.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Xep_hang") & ":" & r("Diem_thuong"))))
         Assert.Equal("10", Cot(Mo().XetNhanDoAn_TotNghiep_NC(5, 5, 1, rl), "ID_sv"))
