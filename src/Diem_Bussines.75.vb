@@ -113,6 +113,7 @@ Partial Public Class Diem_Bussines
             '_______________________________________________________
 
             TBCTL = 0
+            TBCHT_Ky_Truoc = 0 : TBCTL_Ky_Truoc = 0
             TongDiem = 0
             TongTC = 0
             TongDiem_tmp = 0

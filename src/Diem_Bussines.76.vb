@@ -94,7 +94,7 @@ Partial Public Class Diem_Bussines
             Tong_So_TC_TL = 0
             So_TCHT_KyTruoc = 0
             TBCTL_KyTruoc = 0
-            TBCHT_Ky_KyTruoc = 0
+            TBCHT_Ky_KyTruoc = 0 : TBCTL_KyNay_KyTruoc = 0
             Tong_Diem_HT = 0
             Diem_TBC = 0
             ID_dt = 0

@@ -222,6 +222,19 @@ Public Class DiemHocVuTests
         Assert.Equal(2, x.Rows(2)("So_lan_vi_pham"))
     End Sub
     <Fact>
+    Public Sub TermReviewPreviousTermIsEachStudentsOwn()
+        ' 2025-2026 term 1: An (cohort 2024) had 100 = B in 2024-2025 term 2; Chi (cohort 2025) is in her first term
+        Diem("1:10:100:2;2:10:101:1;3:12:100:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:7:B:3")
+        TestDb.Run("UPDATE MARK_Diem SET Nam_hoc = '2025-2026' WHERE ID_diem > 1", "UPDATE MARK_DiemThi SET Nam_hoc_thi = '2025-2026' WHERE ID_diem > 1")
+        Dim sv As DataTable = SinhVien(10, 12)
+        sv.Rows(1)("Nien_khoa") = "2025-2029"
+        Dim x As DataTable = New Diem_Bussines("DV", 0, 1, "2025-2026", "1", 5, sv).XetLenLop(1, "2025-2026")
+        Assert.Equal("3:4,0:3", String.Join(",", x.Rows.Cast(Of DataRow).Select(Function(r) r("TBCHT_Ky_Truoc") & ":" & r("TBCHT_Ky"))))
+        Dim c As DataTable = New Diem_Bussines("DV", 0, 1, "2025-2026", "1", 5, sv).XetLenLop_QuyCheCu(1, "2025-2026")
+        Assert.Equal("3,0", Cot(c, "TBCHT_Ky_Truoc"))
+    End Sub
+
+    <Fact>
     Public Sub TermReviewVariantsApplyTheirOwnRules()
         Dim sv As DataTable = HocVu()
         Dim Xet = Function(v As String) CType(CallByName(New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv), v, CallType.Method, 1, NH), DataTable)
