@@ -542,31 +542,31 @@ Partial Public Class Diem_Bussines
                 ' Each program-length block applies only when So_nam_da_hoc, the count of full
                 ' years before the review year, equals its year count. A rule whose QuyChe is
                 ' empty applies under every regulation. A block that fires sets dismissal.
-                If So_lan_canh_bao_chuong_trinh_2_nam > 0 And So_lan_canh_bao_chuong_trinh_2_nam_Active = True And So_lan_canh_bao_chuong_trinh_2_nam > So_lan_canh_bao_da_vi_pham And So_nam_da_hoc = 2 Then
+                If So_lan_canh_bao_chuong_trinh_2_nam > 0 And So_lan_canh_bao_chuong_trinh_2_nam_Active = True And So_lan_canh_bao_da_vi_pham > So_lan_canh_bao_chuong_trinh_2_nam And So_nam_da_hoc = 2 Then
                     If So_lan_canh_bao_chuong_trinh_2_nam_QuyChe = "" Or So_lan_canh_bao_chuong_trinh_2_nam_QuyChe = Thong_tu_quy_che Then
                         Ly_do_cac_ky = IIf(Ly_do_cac_ky <> "", Ly_do_cac_ky & ", ", "") & " Sinh viên chương trình học " & So_nam_da_hoc & " năm vướt quá số lần cảnh báo quy định (" & So_lan_canh_bao_da_vi_pham & "/" & So_lan_canh_bao_chuong_trinh_2_nam & ")"
                         Thoi_hoc_ky = True
                     End If
                 End If
-                If So_lan_canh_bao_chuong_trinh_3_nam > 0 And So_lan_canh_bao_chuong_trinh_3_nam_Active = True And So_lan_canh_bao_chuong_trinh_3_nam > So_lan_canh_bao_da_vi_pham And So_nam_da_hoc = 3 Then
+                If So_lan_canh_bao_chuong_trinh_3_nam > 0 And So_lan_canh_bao_chuong_trinh_3_nam_Active = True And So_lan_canh_bao_da_vi_pham > So_lan_canh_bao_chuong_trinh_3_nam And So_nam_da_hoc = 3 Then
                     If So_lan_canh_bao_chuong_trinh_3_nam_QuyChe = "" Or So_lan_canh_bao_chuong_trinh_3_nam_QuyChe = Thong_tu_quy_che Then
                         Ly_do_cac_ky = IIf(Ly_do_cac_ky <> "", Ly_do_cac_ky & ", ", "") & " Sinh viên chương trình học " & So_nam_da_hoc & " năm vướt quá số lần cảnh báo quy định (" & So_lan_canh_bao_da_vi_pham & "/" & So_lan_canh_bao_chuong_trinh_3_nam & ")"
                         Thoi_hoc_ky = True
                     End If
                 End If
-                If So_lan_canh_bao_chuong_trinh_4_nam > 0 And So_lan_canh_bao_chuong_trinh_4_nam_Active = True And So_lan_canh_bao_chuong_trinh_4_nam > So_lan_canh_bao_da_vi_pham And So_nam_da_hoc = 4 Then
+                If So_lan_canh_bao_chuong_trinh_4_nam > 0 And So_lan_canh_bao_chuong_trinh_4_nam_Active = True And So_lan_canh_bao_da_vi_pham > So_lan_canh_bao_chuong_trinh_4_nam And So_nam_da_hoc = 4 Then
                     If So_lan_canh_bao_chuong_trinh_4_nam_QuyChe = "" Or So_lan_canh_bao_chuong_trinh_4_nam_QuyChe = Thong_tu_quy_che Then
                         Ly_do_cac_ky = IIf(Ly_do_cac_ky <> "", Ly_do_cac_ky & ", ", "") & " Sinh viên chương trình học " & So_nam_da_hoc & " năm vướt quá số lần cảnh báo quy định (" & So_lan_canh_bao_da_vi_pham & "/" & So_lan_canh_bao_chuong_trinh_4_nam & ")"
                         Thoi_hoc_ky = True
                     End If
                 End If
-                If So_lan_canh_bao_chuong_trinh_5_nam > 0 And So_lan_canh_bao_chuong_trinh_5_nam_Active = True And So_lan_canh_bao_chuong_trinh_5_nam > So_lan_canh_bao_da_vi_pham And So_nam_da_hoc = 5 Then
+                If So_lan_canh_bao_chuong_trinh_5_nam > 0 And So_lan_canh_bao_chuong_trinh_5_nam_Active = True And So_lan_canh_bao_da_vi_pham > So_lan_canh_bao_chuong_trinh_5_nam And So_nam_da_hoc = 5 Then
                     If So_lan_canh_bao_chuong_trinh_5_nam_QuyChe = "" Or So_lan_canh_bao_chuong_trinh_5_nam_QuyChe = Thong_tu_quy_che Then
                         Ly_do_cac_ky = IIf(Ly_do_cac_ky <> "", Ly_do_cac_ky & ", ", "") & " Sinh viên chương trình học " & So_nam_da_hoc & " năm vướt quá số lần cảnh báo quy định (" & So_lan_canh_bao_da_vi_pham & "/" & So_lan_canh_bao_chuong_trinh_5_nam & ")"
                         Thoi_hoc_ky = True
                     End If
                 End If
-                If So_lan_canh_bao_chuong_trinh_6_nam > 0 And So_lan_canh_bao_chuong_trinh_6_nam_Active = True And So_lan_canh_bao_chuong_trinh_6_nam > So_lan_canh_bao_da_vi_pham And So_nam_da_hoc = 6 Then
+                If So_lan_canh_bao_chuong_trinh_6_nam > 0 And So_lan_canh_bao_chuong_trinh_6_nam_Active = True And So_lan_canh_bao_da_vi_pham > So_lan_canh_bao_chuong_trinh_6_nam And So_nam_da_hoc = 6 Then
                     If So_lan_canh_bao_chuong_trinh_6_nam_QuyChe = "" Or So_lan_canh_bao_chuong_trinh_6_nam_QuyChe = Thong_tu_quy_che Then
                         Ly_do_cac_ky = IIf(Ly_do_cac_ky <> "", Ly_do_cac_ky & ", ", "") & " Sinh viên chương trình học " & So_nam_da_hoc & " năm vướt quá số lần cảnh báo quy định (" & So_lan_canh_bao_da_vi_pham & "/" & So_lan_canh_bao_chuong_trinh_6_nam & ")"
                         Thoi_hoc_ky = True

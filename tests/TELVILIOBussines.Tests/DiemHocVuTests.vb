@@ -235,6 +235,19 @@ Public Class DiemHocVuTests
     End Sub
 
     <Fact>
+    Public Sub SharedRegulationDismissesBeyondTheWarningsAllowedAfterTwoYears()
+        ' third year (2026-2027 term 1) of cohort 2024: An was warned 3 times, Binh once; 2 are allowed
+        Diem("1:10:100:1;2:11:100:1", "", "1:1:7:B:3;2:1:7:B:3")
+        TestDb.Run("UPDATE MARK_Diem SET Nam_hoc = '2026-2027'", "UPDATE MARK_DiemThi SET Nam_hoc_thi = '2026-2027'",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, So_ky_toi_da) VALUES (5, 12)",
+                   "INSERT INTO HT_ThamSoHeThong (ID_nhom, ID_tham_so, Gia_tri, Active, ThongTu_QuyChe) VALUES ('12', 'So_lan_canh_bao_chuong_trinh_2_nam', '2', 1, '')",
+                   "INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Muc_canh_bao_ky) VALUES (10, 1, '2024-2025', 1), (10, 2, '2024-2025', 1), (10, 1, '2025-2026', 1), (11, 2, '2025-2026', 1)")
+        Dim x As DataTable = New Diem_Bussines("DV", 0, 1, "2026-2027", "1", 5, SinhVien(10, 11)).XetLenLop_QCChung_IXLAVIO(1, "2026-2027")
+        Assert.Equal(" Sinh viên chương trình học 2 năm vướt quá số lần cảnh báo quy định (3/2):True", x.Rows(0)("Ly_do_cac_ky") & ":" & x.Rows(0)("Thoi_hoc"))
+        Assert.Equal(":False", x.Rows(1)("Ly_do_cac_ky") & ":" & x.Rows(1)("Thoi_hoc"))
+    End Sub
+
+    <Fact>
     Public Sub TermReviewVariantsApplyTheirOwnRules()
         Dim sv As DataTable = HocVu()
         Dim Xet = Function(v As String) CType(CallByName(New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv), v, CallType.Method, 1, NH), DataTable)
