@@ -463,7 +463,6 @@ CREATE TABLE MARK_ThanhPhanThi (
 CREATE TABLE MARK_ThanhPhanThi_Lop (
     ID_dv NVARCHAR(10), Hoc_ky INT, Nam_hoc NVARCHAR(20), ID_lop INT, ID_lop_tc INT, ID_mon INT, Ky_dang_ky INT,
     ID_thanh_phan_thi INT, Ty_le FLOAT, Nhom INT, Ty_le_nhom FLOAT, Diem_toi_da FLOAT, DiemDatTu FLOAT, ThiLai_KeThuaDiemDat BIT
-    ID_thanh_phan_thi INT, Ty_le FLOAT, Nhom INT, Ty_le_nhom FLOAT
 );
 CREATE TABLE MARK_DiemQuyDoi (
     ID_xep_loai INT, Xep_loai NVARCHAR(50), Diem_chu NVARCHAR(5), Tu_diem FLOAT, Den_diem FLOAT,
@@ -485,7 +484,6 @@ CREATE TABLE PLAN_ChuongTrinhDaoTao (ID_dt INT PRIMARY KEY, Ten_chuong_trinh NVA
 CREATE TABLE PLAN_ChuongTrinhDaoTaoChiTiet (
     ID_dt INT, ID_mon INT, STT_mon INT, Ky_thu INT, So_hoc_trinh FLOAT, He_so_diem FLOAT, Kien_thuc INT,
     Nhom_tu_chon INT, Nhom_tu_chon_chung INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
-    Nhom_tu_chon INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
 );
 CREATE TABLE HT_ThamSoHeThong (ID_nhom NVARCHAR(10), ID_tham_so NVARCHAR(100), Gia_tri NVARCHAR(100), Active INT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_TongHopDiemKy (
@@ -503,8 +501,3 @@ CREATE TABLE Mark_HocPhanMien (ID_sv INT, ID_mon INT, ID_dt INT);
 CREATE TABLE MARK_XetTotNghiepDangKy (ID_sv INT, Dot_xet NVARCHAR(50));
 CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT);
 CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chuyen INT, ID_diem_chuyen INT);
-CREATE TABLE MARK_XetLenLop (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Lan_canh_bao INT, Lan_canh_bao_hd INT, Thoi_hoc BIT, Ly_do NVARCHAR(500));
-CREATE TABLE MARK_DiemRenLuyen (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Tong_diem FLOAT);
-CREATE TABLE MARK_XepLoaiRenLuyen (Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Diem_thuong FLOAT);
-CREATE TABLE STU_KyLuat (ID_sv INT, Hoc_vu BIT, Muc_xu_ly INT, Ngay_ky_luat DATETIME);
-CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ky_dang_ky INT, So_tin_chi FLOAT);
