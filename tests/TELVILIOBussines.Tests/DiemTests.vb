@@ -208,5 +208,16 @@ Public Class DiemTests
         ' attempt 2 needs a first attempt
         d.CapNhat_ESSdata(sheet, "P1", "1", NH, 2, 5, "Ma", "Diem", tonTai, moiTonTai, sai, moiChuan)
         Assert.Equal("Phải chuyển về điểm lần thi 1", sai.Select("Ma_sv = 'SV11'")(0)("Ghi_chu"))
+        ' by exam number: the caller's room list gives the student
+        Dim phong As New DataTable
+        phong.Columns.Add("So_bao_danh", GetType(Integer)) : phong.Columns.Add("Ma_sv") : phong.Columns.Add("ID_sv", GetType(Integer))
+        phong.Columns.Add("ID_dt", GetType(Integer)) : phong.Columns.Add("Ho_ten") : phong.Columns.Add("Ten_lop")
+        phong.Rows.Add(101, "SV11", 11, 7, "Binh", "K60A")
+        Dim sbd As New DataTable
+        sbd.Columns.Add("SBD") : sbd.Columns.Add("Diem")
+        sbd.Rows.Add("101", "6.5") : sbd.Rows.Add("102", "7")
+        d.CapNhat_ESSdata_Diem_SBD(phong, sbd, "P1", "1", NH, 1, 5, "SBD", "Diem", tonTai, moiTonTai, sai, moiChuan)
+        Assert.Equal("11", moiChuan.Rows(0)("ID_sv"))
+        Assert.Equal(1, moiChuan.Rows.Count + sai.Rows.Count)
     End Sub
 End Class
