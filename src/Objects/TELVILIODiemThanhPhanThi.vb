@@ -20,8 +20,8 @@ Namespace Global.TELVILIO.Objects
         Public Property Dat As Boolean
         Public Property Locked_thi As Boolean
         Public Property Locked_thi_kt As Boolean
-        ''' <summary>Read: loaded from the database; Modified: changed since.</summary>
-        Public Property Read As Boolean = True
+        ''' <summary>Read: taken as stored (nothing to write back); Modified: changed since. A part is written on save unless Read and not Modified.</summary>
+        Public Property Read As Boolean
         Public Property Modified As Boolean
 
         Default Public Property TELVILIODiemThanhPhanThi(ByVal i As Integer) As TELVILIODiemThanhPhanThi
