@@ -487,8 +487,7 @@ CREATE TABLE PLAN_MonTuongDuong (ID_dt INT, ID_mon INT, ID_mon_tuong_duong1 INT,
 CREATE TABLE PLAN_ChuongTrinhDaoTao (ID_dt INT PRIMARY KEY, Ten_chuong_trinh NVARCHAR(200), So_hoc_trinh INT, So_ky_hoc INT, So_ky_toi_da INT);
 CREATE TABLE PLAN_ChuongTrinhDaoTaoChiTiet (
     ID_dt INT, ID_mon INT, STT_mon INT, Ky_thu INT, So_hoc_trinh FLOAT, He_so_diem FLOAT, Kien_thuc INT,
-    Nhom_tu_chon INT, Nhom_tu_chon_chung INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
-    Nhom_tu_chon INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT,
+    Nhom_tu_chon INT, Nhom_tu_chon_chung INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT,
     ID_he INT, ID_khoa INT, ID_nganh INT, ID_chuyen_nganh INT, Khoa_hoc INT, Bat_buoc BIT
 );
 CREATE TABLE HT_ThamSoHeThong (ID_nhom NVARCHAR(10), ID_tham_so NVARCHAR(100), Gia_tri NVARCHAR(100), Active INT, ThongTu_QuyChe NVARCHAR(20));
@@ -512,7 +511,6 @@ CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chu
 CREATE TABLE MARK_QuyetDinhThoiHoc (ID_qd INTEGER PRIMARY KEY, Loai_qd INT, Hoc_ky INT, Nam_hoc NVARCHAR(20));
 CREATE TABLE MARK_QuyetDinhThoiHocChiTiet (ID_qd INT, ID_sv INT);
 CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChonChung (ID_dt INT, Nhom_tu_chon_chung INT, So_nhom_tu_chon INT, So_nhom_tu_chon_dang_ky INT, So_tin_chi_nhom FLOAT);
-CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ky_dang_ky INT, So_tin_chi FLOAT);
 -- Lop_Bussines, DanhSachLop_Bussines, LopBSKT_Bussines, MonBSKT_Bussines, KeHoachMon_BLL, Scheduling_TC_Bussines
 CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100), Thac_sy BIT);
 CREATE TABLE dmKhoa (ID_khoa INT PRIMARY KEY, Ten_khoa NVARCHAR(100));
