@@ -167,3 +167,242 @@ Public Class LopBSKTSyverelTests
         Assert.Equal("1/5,0/2,-1/1", Col(TestDb.Rows("SELECT Thu || '/' || Tiet AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 12 ORDER BY ID"), "s"))
     End Sub
 End Class
+
+Public Class ThoiKhoaBieuTests
+    Public Sub New()
+        SeedSessions()
+    End Sub
+
+    Private Shared Function Sk(ByVal tkb As ThoiKhoaBieu_SYVEREL, ByVal ID As Integer) As Su_kienModel
+        Return tkb.listSuKien.First(Function(x) x.ID = ID)
+    End Function
+
+    <Fact>
+    Public Sub OpensATimetableWorkspace()
+        Dim dot As New ThoiKhoaBieu_SYVEREL(5, True)
+        Assert.Equal("4,1,2,3", Ids(dot.GetListSuKien()))
+        Assert.Equal(3, dot.bllLopTinChi.GetListLopTinChi().Count)
+        Assert.Equal("P101|CTDL (N01)|Cấu trúc dữ liệu|1", Sk(dot, 1).So_phong & "|" & Sk(dot, 1).Ten_lop_bskt & "|" & Sk(dot, 1).Ten_mon & "|" & Sk(dot, 1).STT_Lop)
+        Assert.Equal(2, Sk(dot, 1).Buoi_so)
+        Assert.Equal(4, New ThoiKhoaBieu_SYVEREL(5).listSuKien.Count)
+        ' by intake and week: the week's classes only
+        Dim tuan As New ThoiKhoaBieu_SYVEREL(5, 40)
+        Assert.Equal("11,12", String.Join(",", tuan.bllLopTinChi.GetListLopTinChi().Select(Function(x) x.ID_lop_bskt)))
+        Assert.Equal(0, Sk(tuan, 3).Buoi_so)
+        Assert.Equal(2, tuan.bllGiaoVien.Count)
+        Assert.Equal(2, tuan.bllPhongHoc.Count)
+        ' by term and week range, with the week plan
+        Dim ky As New ThoiKhoaBieu_SYVEREL(5, 2025, 2025, 36, 51, 40)
+        Assert.Equal(9, Sk(ky, 3).Tu_tuan_trong_dot)
+        Assert.NotNull(ky.GetKhTuan())
+        ' from the caller's sessions, then the next week's classes
+        Dim dt As DataTable = TestDb.Rows("SELECT sk.*, l.Ten_lop_bskt, '' AS So_phong, '' AS Ho_ten, 50 AS ID_mon FROM BSKT_SuKien sk JOIN BSKT_Lop l ON l.ID_lop_bskt = sk.ID_lop_bskt")
+        Dim caller As New ThoiKhoaBieu_SYVEREL(dt, 5, 40)
+        Assert.Equal("P102", Sk(caller, 2).So_phong)
+        Assert.Equal(3, caller.GetListLopTinChiTuanSau(44).Count)
+    End Sub
+
+    <Fact>
+    Public Sub ChecksASlotForPeriodRoomTeacherAndCampusClashes()
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 40)
+        Dim sk4 As Su_kienModel = Sk(tkb, 4)
+        Assert.True(tkb.isTietOK(sk4, 0))
+        Assert.False(tkb.isTietOK(sk4, 3))
+        Assert.False(tkb.isTietOK(sk4, 8))
+        Assert.False(tkb.isPhongHocOK(sk4, 1, 0, 0))
+        Assert.False(tkb.isPhongHocOK(sk4, 1, 0, 2))
+        Assert.True(tkb.isPhongHocOK(sk4, 1, 0, 5))
+        Assert.True(tkb.isPhongHocOK(sk4, 1, 2, 0))
+        Assert.False(tkb.isPhongHocOK(sk4, 0, 2, 0))
+        ' capacity on request: 40 expected, P102 seats 20
+        Assert.False(tkb.isPhongHocOK(sk4, 2, 3, 0, True))
+        Assert.True(tkb.isPhongHocOK(sk4, 1, 3, 0, True))
+        Assert.Equal("Trùng lịch phòng với lớp khác", tkb.isPhongHocOK_Message(sk4, 1, 0, 0, 45, 50))
+        Assert.Equal("Sức chứa không đủ số sinh viên dự kiến", tkb.isPhongHocOK_Message(sk4, 2, 3, 0, 36, 44))
+        Assert.Equal("", tkb.isPhongHocOK_Message(sk4, 1, 3, 0, 36, 44))
+        Assert.Equal("Trùng lịch phòng với lớp khác", tkb.isPhongHocOK_Message(sk4, 1, 0, 1, #11/3/2025#, #11/7/2025#))
+        Assert.Equal("", tkb.isPhongHocOK_Message(sk4, 1, 0, 5, #11/3/2025#, #11/7/2025#, False))
+        Assert.False(tkb.isGiaoVienOK(sk4, "9", 0, 1))
+        Assert.True(tkb.isGiaoVienOK(sk4, "9", 1, 0))
+        Assert.True(tkb.isGiaoVienOK(sk4, "0", 0, 0))
+        Assert.Equal("Trùng lịch giáo viên", tkb.isGiaoVienOK_Message(sk4, "8", 1, 5, 36, 44))
+        Assert.Equal("", tkb.isGiaoVienOK_Message(sk4, "8", 1, 5, 45, 51))
+        Assert.Equal("Trùng lịch giáo viên", tkb.isGiaoVienOK_Message(sk4, "9", 0, 0, #9/8/2025#, #9/12/2025#))
+        ' a teacher already teaching that day at another campus
+        Sk(tkb, 1).ID_co_so = 2
+        sk4.ID_co_so = 1
+        Assert.Contains("cơ sở: 2,", tkb.isGiaoVienCoSoOK_Message(sk4, "9", 0, 5, 36, 44))
+        Assert.Equal("", tkb.isGiaoVienCoSoOK_Message(sk4, "9", 1, 5, 36, 44))
+        Assert.Contains("cơ sở: 2,", tkb.isGiaoVienCoSoOK_Message(sk4, "9", 0, 5, #9/8/2025#, #9/12/2025#))
+    End Sub
+
+    <Fact>
+    Public Sub ChecksSessionsOfAClassAgainstEachOther()
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 40)
+        Dim lop11 As List(Of Su_kienModel) = tkb.bllSuKienTinChi.GetListSuKienTheoLopTinChi(11)
+        Dim sk4 As Su_kienModel = Sk(tkb, 4)
+        Assert.False(tkb.isFirst(sk4, lop11))
+        Assert.True(tkb.isFirst(Sk(tkb, 1), lop11))
+        Assert.True(tkb.isBuoiHocOK(sk4, 0, 0, 36, 44, lop11))
+        sk4.Thu = 0
+        sk4.Tiet = 2
+        Assert.False(tkb.isBuoiHocOK(sk4, 0, 2, 36, 44, lop11))
+        Assert.False(tkb.isSuKienTangCuong(sk4, lop11))
+        sk4.Den_tuan = 40
+        Assert.True(tkb.isSuKienTangCuong(sk4, lop11))
+        Assert.Equal(1, tkb.AddThu(5, 3))
+        Assert.Equal(6, tkb.AddThu(5, 2))
+        Assert.Equal(3, tkb.AddThu(1, 2))
+    End Sub
+
+    <Fact>
+    Public Sub FindsAFreeRoomPreferringTheBusiestInThatBlock()
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 40)
+        Assert.Equal(2, tkb.TimPhongTrong(0, 0, 3, 40, 40))
+        Assert.Equal(1, tkb.TimPhongTrong(2, 0, 3, 40, 40))
+        Assert.Equal(2, tkb.TimPhongTrong(2, 0, 3, 40, 40, "102"))
+        Assert.Equal(2, tkb.TimPhongTrong(2, 0, 3, 40, 40, "", New List(Of Integer) From {1}))
+        Assert.Equal(0, tkb.TimPhongTrong(2, 0, 3, 40, 40, "P9"))
+        Assert.Equal(0, tkb.TimPhongTrong(-1, 0, 3, 40, 40))
+        Assert.Equal(2, tkb.TimPhongTrong(0, 0, 3, #9/8/2025#, #9/12/2025#))
+    End Sub
+
+    <Fact>
+    Public Sub ShowsTheTimetableByClassAndAsAList()
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 40)
+        Dim dt As DataTable = tkb.LoadThoiKhoaBieu_SortByMon()
+        Assert.Equal("11,12", Col(dt, "ID_lop_bskt"))
+        Assert.Equal("Lý thuyết,Nhóm: 1", Col(dt, "Nhom_th"))
+        Assert.Equal(Sk(tkb, 1).LichHoc, dt.Rows(0)("Thu_0"))
+        Assert.Equal("1,", Col(dt, "Con_lai"))
+        Assert.Equal("CNPM", dt.Rows(0)("Bo_mon"))
+        Assert.Equal(2, tkb.mListAddedLopTinChi.Count)
+        Assert.Equal(0, tkb.LoadThoiKhoaBieu_SortByMon("1001").Rows.Count)
+        Assert.Equal("11", Col(tkb.LoadThoiKhoaBieu_SortByMon("1000,1001"), "ID_lop_bskt"))
+        Dim list As DataTable = tkb.LoadThoiKhoaBieu_List()
+        Assert.Equal("11,12", Col(list, "ID_lop_bskt"))
+        Assert.Equal("2|1 - 3|P101|1", list.Rows(0)("Thu") & "|" & list.Rows(0)("Tiet") & "|" & list.Rows(0)("Phong") & "|" & list.Rows(0)("STT"))
+        Assert.Equal("11", Col(tkb.LoadThoiKhoaBieu_List("1000"), "ID_lop_bskt"))
+    End Sub
+
+    <Fact>
+    Public Sub ShowsTheTimetableReports()
+        TestDb.Run("INSERT INTO BSKT_SuKien (ID, ID_lop_bskt, Thu, Tiet, So_tiet, ID_phong, ID_cb, Da_xep_lich, Tu_tuan, Den_tuan) VALUES (5, 11, 2, 0, 3, 2, 9, 1, 36, 44)")
+        Dim tkb As New ThoiKhoaBieu_SYVEREL()
+        Dim toan As DataTable = tkb.LoadThoiKhoaBieu_ToanTruong(5)
+        ' the two sessions of class 11 merge into one row; the group row names its theory class
+        Assert.Equal("11,12,13", Col(toan, "ID_lop_bskt"))
+        Assert.Equal("4,2|1,1", toan.Rows(0)("Thu") & "|" & toan.Rows(0)("Tiet"))
+        Assert.Equal("P102" & vbCrLf & "P101", toan.Rows(0)("So_phong"))
+        Assert.Equal("CTDL (N01)" & vbCrLf & "(Nhóm TH: 1)", toan.Rows(1)("Ten_lop_bskt"))
+        Assert.Equal("11,12,13", Col(tkb.LoadThoiKhoaBieu_BoMon(7, 5), "ID_lop_bskt"))
+        Assert.Equal("11,12", Col(tkb.LoadThoiKhoaBieu_Tuan(40, 5), "ID_lop_bskt"))
+        Assert.Equal("11,12,13", Col(tkb.LoadThoiKhoaBieu_Khoa(10, 5), "ID_lop_bskt"))
+        Assert.Equal(0, tkb.LoadThoiKhoaBieu_Khoa(20, 5).Rows.Count)
+        Assert.Equal("1,5,2,3", Col(tkb.LoadThoiKhoaBieu_ToanTruong_ChiTiet(5), "ID"))
+        Assert.Equal("11,12,13", Col(tkb.LoadThoiKhoaBieu_ToanTruong(1, "2025-2026"), "ID_lop_bskt"))
+        Dim all As DataTable = tkb.LoadThoiKhoaBieu(5)
+        Assert.Equal("11,12,13", Col(all, "ID_lop_bskt"))
+        Assert.Equal("P102" & vbCrLf & "P101", all.Rows(0)("So_phong"))
+    End Sub
+
+    <Fact>
+    Public Sub ShowsRoomAndTeacherBusyGrids()
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 2025, 2025, 36, 51, 40)
+        Dim mo As DataTable = tkb.LoadLichMoPhong()
+        Assert.Equal("P101,P102", Col(mo, "So_phong"))
+        Assert.Equal(vbCrLf & "CTDL (N01)" & vbCrLf & "GT (N01)", mo.Rows(0)("T.0.1"))
+        tkb.Ngay_bat_dau_tuan = #9/29/2025#
+        tkb.Ngay_ket_thuc_tuan = #10/5/2025#
+        Dim gv As DataTable = tkb.LichBanGiaoVien(40, "9")
+        Assert.Equal("9,8", Col(gv, "ID_cb"))
+        Assert.Equal("CTDL (N01)" & vbCrLf & "1-3", gv.Rows(0)("T.0"))
+        Assert.Equal("8,9", Col(tkb.LichBanGiaoVien(40, "8", 7), "ID_cb"))
+        Assert.Equal(0, tkb.LichBanGiaoVien(40, "9", 99).Rows.Count)
+        Dim ph As DataTable = tkb.LichBanPhongHoc(40, 2)
+        Assert.Equal("2,1", Col(ph, "ID_phong"))
+        Assert.Equal("Tuần 1-9" & vbCrLf & "CTDL (N01)" & vbCrLf & "1-3" & vbCrLf & "---Tuần 9-16" & vbCrLf & "GT (N01)" & vbCrLf & "1-3", ph.Rows(1)("T.0"))
+        Dim full As DataTable = tkb.LichBanPhongHocFullGiaiDoan(1, 36, 44)
+        Assert.Equal(28, full.Rows.Count)
+        Assert.Equal("x|x|", full.Rows(0)(".36") & "|" & full.Rows(0)(".44") & "|" & full.Rows(1)(".36").ToString())
+        Dim perTiet As DataTable = tkb.LichBanPhongHocFullGiaiDoan(1, 44, 51, 0, 5)
+        Assert.Equal("x|x|", perTiet.Rows(2)(".51") & "|" & perTiet.Rows(0)(".44") & "|" & perTiet.Rows(3)(".44").ToString())
+        Assert.Equal(0, tkb.LichBanPhongHocFullGiaiDoan(0, 36, 44).Rows.Count)
+        Dim theoNgay As DataTable = tkb.LichBanPhongHocFullGiaiDoan(1, #9/8/2025#, #9/12/2025#, 36, 44, 0, 2)
+        Assert.Equal("x", theoNgay.Rows(0)(".40"))
+        Dim ngay As DataTable = tkb.LichBanPhongHoc(#9/8/2025#, #9/12/2025#, 2)
+        Assert.Equal("2,2,2,2,1,1,1,1", Col(ngay, "ID_phong"))
+        Assert.Equal("Tuần 36-44" & vbCrLf & "CTDL (N01)", ngay.Rows(4)("T.0"))
+    End Sub
+
+    <Fact>
+    Public Sub CreatesMissingSessionsAndSavesPlacedOnes()
+        TestDb.Run("INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, STT_lop, Ten_lop_bskt, Tu_tuan, Den_tuan, So_tiet_tuan, ID_cb) VALUES (14, 2, 2, 'GT (N02)', 44, 51, 10, 8)")
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 45)
+        tkb.TaoSuKien()
+        Assert.Equal("5@44-51/-1/0,5@44-51/-1/0", Col(TestDb.Rows("SELECT So_tiet || '@' || Tu_tuan || '-' || Den_tuan || '/' || Thu || '/' || Da_xep_lich AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 14"), "s"))
+        Assert.Equal(6, tkb.listSuKien.Count)
+        tkb.TaoSuKien()
+        Assert.Equal("2", Cell("SELECT COUNT(*) FROM BSKT_SuKien WHERE ID_lop_bskt = 14"))
+        ' place the unplaced session 4 and a new one, then save
+        Dim sk4 As Su_kienModel = Sk(tkb, 4)
+        sk4.Thu = 3
+        sk4.Tiet = 5
+        sk4.isXep = True
+        tkb.listSuKien.Add(New Su_kienModel With {.ID_lop_bskt = 13, .Thu = 4, .Tiet = 0, .So_tiet = 3, .ID_phong = 2, .ID_cb = "9", .isXep = True, .Tu_tuan = 45, .Den_tuan = 51})
+        tkb.SaveChanges("5")
+        Assert.Equal("3/5/1", Cell("SELECT Thu || '/' || Tiet || '/' || Da_xep_lich FROM BSKT_SuKien WHERE ID = 4"))
+        Assert.Equal("1", Cell("SELECT COUNT(*) FROM BSKT_SuKien WHERE ID_lop_bskt = 13 AND Thu = 4"))
+    End Sub
+
+    <Fact>
+    Public Sub MergesWeekContinuousSessionsOfAClass()
+        TestDb.Run("INSERT INTO BSKT_SuKien (ID, ID_lop_bskt, Thu, Tiet, So_tiet, ID_phong, Da_xep_lich, Tu_tuan, Den_tuan) VALUES (6, 12, 1, 5, 3, 2, 1, 45, 48), (7, 12, 1, 5, 3, 2, 1, 49, 50), (8, 12, 1, 5, 2, 2, 1, 51, 51), (9, 11, 0, 0, 3, 1, 1, 45, 46)")
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, True)
+        tkb.ChuanHoaSuKienLopTinChi(12, 5)
+        Assert.Equal("2:36-50,8:51-51", Col(TestDb.Rows("SELECT ID || ':' || Tu_tuan || '-' || Den_tuan AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 12 ORDER BY ID"), "s"))
+        tkb.ChuanHoaSuKienAll("5")
+        Assert.Equal("4:36-46,1:36-44", Col(TestDb.Rows("SELECT ID || ':' || Tu_tuan || '-' || Den_tuan AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 11 ORDER BY Den_tuan DESC"), "s"))
+    End Sub
+
+    <Fact>
+    Public Sub ApprovesMakeUpTeaching()
+        TestDb.Run("INSERT INTO E_DangkyDayBu (ID, ID_lop_bskt, ID_cb, Ngay_day_bu, Hoc_ky, Nam_hoc, Status) VALUES (1, 11, 9, '2025-10-10', 1, '2025-2026', 0), (2, 13, 9, '2025-11-14', 1, '2025-2026', 0), (3, 13, 9, '2026-03-01', 2, '2025-2026', 0)")
+        Dim tkb As New ThoiKhoaBieu_SYVEREL()
+        Assert.Equal("1,2", Col(tkb.HienThi_DanhSach_DangKy_DayBu(0, 1, "2025-2026"), "ID"))
+        tkb.CapNhat_DangKy_DayBu(1, "Trưởng khoa", "", 1)
+        tkb.CapNhat_DangKy_DayBu(2, "Trưởng khoa", "Trùng lịch", 2)
+        Dim xong As DataTable = tkb.HienThi_DanhSach_DangKy_DayBu(1, 1, "2025-2026")
+        Assert.Equal("Đã duyệt,Không duyệt", Col(xong, "Trang_thai"))
+        Assert.Equal("Trùng lịch", xong.Rows(1)("Ly_do_khong_duyet"))
+        Assert.Equal(0, tkb.HienThi_DanhSach_DangKy_DayBu(0, 1, "2025-2026").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub MovesAClassToTheCourseRowWithTheMappedCredits()
+        TestDb.Run("INSERT INTO NCS_NganhXa_NganhGan VALUES (1, 1000, 3000, 2)", "INSERT INTO NCS_NganhXa_NganhGan_HocPhan VALUES (1, 50, 30, 15, 4)",
+                   "INSERT INTO BSKT_Mon (ID_mon_bskt, ID_dot_tuyen, ID_mon, Ky_hieu_lop, So_tin_chi) VALUES (3, 5, 50, 'CTDL4', 4)")
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5)
+        tkb.ChuanHoaMonTinChi(11)
+        Assert.Equal("3", Cell("SELECT ID_mon_bskt FROM BSKT_Lop WHERE ID_lop_bskt = 11"))
+        ' nothing to do when the credits already match
+        tkb.ChuanHoaMonTinChi(13)
+        Assert.Equal("2", Cell("SELECT ID_mon_bskt FROM BSKT_Lop WHERE ID_lop_bskt = 13"))
+    End Sub
+
+    <Fact>
+    Public Sub NormalisesTheTermsCourseRowsAndScopes()
+        TestDb.Run("INSERT INTO NCS_NganhXa_NganhGan VALUES (1, 1000, 3000, 2)", "INSERT INTO NCS_NganhXa_NganhGan_HocPhan VALUES (1, 50, 30, 15, 4)",
+                   "INSERT INTO BSKT_MonTinChi_TC (ID_mon_bskt, Ky_dang_ky, ID_mon, So_tin_chi, ID_co_so_dao_tao) VALUES (1, 5, 50, 3, 0), (2, 5, 50, 4, 0)",
+                   "INSERT INTO BSKT_LopTinChi_TC VALUES (21, 1, '1000', NULL), (22, 1, '70,71', NULL)",
+                   "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, ID_khoa, Khoa_hoc) VALUES (70, 'CH25A', 2, 10, 25), (71, 'CH25B', 2, 10, 25)")
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 2025, 2025, 36, 51)
+        tkb.ChuanHoaMonTinChi()
+        Assert.Equal("2,1", Col(TestDb.Rows("SELECT ID_mon_bskt FROM BSKT_LopTinChi_TC ORDER BY ID_lop_bskt"), "ID_mon_bskt"))
+        ' the course row gets the scope shared by the member classes
+        tkb.CapNhatPhamViDangKy(22, Nothing)
+        Assert.Equal("1|2|10|25", Cell("SELECT ID_mon_bskt || '|' || ID_he || '|' || ID_khoa || '|' || Khoa_hoc FROM BSKT_PhamViDangKy_TC"))
+        tkb.CapNhatPhamViDangKy(22, Nothing)
+        Assert.Equal("1|NamViet_1", Cell("SELECT ID_mon_bskt || '|' || Ghi_chu FROM BSKT_LopTinChi_TC WHERE ID_lop_bskt = 22"))
+    End Sub
+End Class
