@@ -14,7 +14,7 @@ Partial Public Class Diem_Bussines
     ''' previous regulation can carry over. With the default empty ThongTu_QuyChe, only the rows
     ''' shared by all versions match.
     ''' </summary>
-    Private Sub Doc_tham_so_he_thong(Optional ThongTu_QuyChe As String = "", Optional isNotRefesh As Boolean = False)
+    Friend Sub Doc_tham_so_he_thong(Optional ThongTu_QuyChe As String = "", Optional isNotRefesh As Boolean = False)
         Try
 
 

@@ -38,7 +38,7 @@ Public Class Scheduling_TC_Bussines
     ''' cannot be used on this instance.
     ''' </summary>
     Public Sub New()
-        Doc_tham_so_he_thong()
+        Call New Diem_Bussines().Doc_tham_so_he_thong()
 
     End Sub
 
@@ -49,7 +49,7 @@ Public Class Scheduling_TC_Bussines
     Public Sub New(ByVal ID_dot_tuyen As Integer)
 
         Try
-            Doc_tham_so_he_thong()
+            Call New Diem_Bussines().Doc_tham_so_he_thong()
 
             lps = New LopBSKT_Bussines(ID_dot_tuyen)
 
