@@ -250,6 +250,11 @@ Public Class ThoiKhoaBieuTests
         Assert.False(tkb.isSuKienTangCuong(sk4, lop11))
         sk4.Den_tuan = 40
         Assert.True(tkb.isSuKienTangCuong(sk4, lop11))
+        tkb.Book(sk4, New Buoi_hoc(2, 5, 1))
+        Assert.Equal("2|5|1|P101|True", sk4.Thu & "|" & sk4.Tiet & "|" & sk4.ID_phong & "|" & sk4.So_phong & "|" & sk4.isXep)
+        Dim buoi As List(Of Buoi_hoc) = tkb.BuoiHocPhuHop(50, 40)
+        Assert.Equal(28, buoi.Count)
+        Assert.True(buoi.All(Function(b) b.so_lop_hoc = 2))
         Assert.Equal(1, tkb.AddThu(5, 3))
         Assert.Equal(6, tkb.AddThu(5, 2))
         Assert.Equal(3, tkb.AddThu(1, 2))
