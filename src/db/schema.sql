@@ -519,7 +519,8 @@ CREATE TABLE dmMonHoc (ID_mon INT PRIMARY KEY, Ky_hieu NVARCHAR(20), Ten_mon NVA
 CREATE TABLE TS_DotTuyenSinh (ID_dot_tuyen INT PRIMARY KEY, ID_he INT, Nam_tuyen_sinh NVARCHAR(20));
 CREATE TABLE TS_HoSoThiSinh (
     ID_thi_sinh INT PRIMARY KEY, Ma_ho_so NVARCHAR(20), Ho_ten NVARCHAR(100), Ho_Dem NVARCHAR(100), Ten NVARCHAR(50),
-    Ngay_sinh DATETIME, ID_gioi_tinh INT, Noi_sinh NVARCHAR(100), TS_DotTuyenSinh_ID INT, IdChuyenNganhTotNghiep INT
+    Ngay_sinh DATETIME, ID_gioi_tinh INT, Noi_sinh NVARCHAR(100), TS_DotTuyenSinh_ID INT, IdChuyenNganhTotNghiep INT,
+    Ngoai_ngu NVARCHAR(10)
 );
 CREATE TABLE TS_HoSoThiSinh_ChuyenNganh (ID_thi_sinh INT, ID_chuyen_nganh INT, KhongDu_DKDT INT);
 CREATE TABLE NCS_NganhXa_NganhGan (ID_nganh_xa_gan INT PRIMARY KEY, ID_chuyen_nganh INT, ID_chuyen_nganh_xa_gan INT, ID_he INT);

@@ -10,8 +10,8 @@ Friend Module BsktData
                    "INSERT INTO dmBoMon VALUES (7, 'CNPM', 10)",
                    "INSERT INTO dmMonHoc (ID_mon, Ky_hieu, Ten_mon, ID_bm) VALUES (50, 'CS1', 'Cấu trúc dữ liệu', 7), (51, 'MA1', 'Giải tích', 7)",
                    "INSERT INTO TS_DotTuyenSinh VALUES (5, 2, '2025')",
-                   "INSERT INTO TS_HoSoThiSinh VALUES (1, 'HS1', 'Lê Văn An', 'Lê Văn', 'An', '2000-01-02', 0, 'Hà Nội', 5, 3000), " &
-                   "(2, 'HS2', 'Trần Thị Bình', 'Trần Thị', 'Bình', '2000-03-04', 1, 'Huế', 5, 1001), (3, 'HS3', 'Phạm Chi', 'Phạm', 'Chi', '2001-05-06', 1, 'Vinh', 5, 3000)",
+                   "INSERT INTO TS_HoSoThiSinh VALUES (1, 'HS1', 'Lê Văn An', 'Lê Văn', 'An', '2000-01-02', 0, 'Hà Nội', 5, 3000, 'A'), " &
+                   "(2, 'HS2', 'Trần Thị Bình', 'Trần Thị', 'Bình', '2000-03-04', 1, 'Huế', 5, 1001, 'N'), (3, 'HS3', 'Phạm Chi', 'Phạm', 'Chi', '2001-05-06', 1, 'Vinh', 5, 3000, 'A')",
                    "INSERT INTO TS_HoSoThiSinh_ChuyenNganh VALUES (1, 1000, 0), (2, 1000, 0), (3, 1000, 1)",
                    "INSERT INTO PLAN_PhongHoc VALUES (1, 'P101', 40, 1), (2, 'P102', 20, 2)",
                    "INSERT INTO PLAN_GiaoVien VALUES (9, 'GV9', 'Nguyễn Thầy', 7, 1), (8, 'GV8', 'Đỗ Cô', 7, 0)",
@@ -51,7 +51,24 @@ Public Class DanhSachLopTests
         ' the withdrawn/cancelled list of the class
         Assert.Equal("3", Col(New DanhSachLop_Bussines(0, 11, True).Danh_sach_sinh_vien(), "ID_thi_sinh"))
         Assert.Equal("Lê Văn An,Trần Thị Bình", Col(New DanhSachLop_Bussines(11).DanhSachSinhVien_ToChucThi(), "Ho_ten"))
-        Assert.Equal("Lê Văn An,Trần Thị Bình", Col(New DanhSachLop_Bussines(11).DanhSachSinhVien_ToChucThi(Nothing, "", ""), "Ho_ten"))
+    End Sub
+
+    <Fact>
+    Public Sub ListsAClassForExamOrganisation()
+        Dim bu As New DanhSachLop_Bussines(11)
+        Dim dt As DataTable = bu.DanhSachSinhVien_ToChucThi()
+        Assert.Equal("1,2", Col(dt, "ID_sv"))
+        Assert.Equal("HS1|CTDL (N01)|A", dt.Rows(0)("Ma_sv") & "|" & dt.Rows(0)("Ten_lop") & "|" & dt.Rows(0)("VanDau"))
+        Assert.Equal("1,2", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "", ""), "ID_sv"))
+        ' by language (full name or code) and by code; those already in the caller's view are left out
+        Assert.Equal("2", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "Tiếng Nga", ""), "ID_sv"))
+        Assert.Equal("1", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "A", "HS1"), "ID_sv"))
+        Assert.Equal("", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "N", "HS1"), "ID_sv"))
+        Assert.Equal("2", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "", "HS2"), "ID_sv"))
+        Dim daCo As DataTable = bu.DanhSachSinhVien_ToChucThi()
+        daCo.Rows.RemoveAt(1)
+        Assert.Equal("2", Col(bu.DanhSachSinhVien_ToChucThi(daCo.DefaultView, "", ""), "ID_sv"))
+        Assert.Equal("", Col(bu.DanhSachSinhVien_ToChucThi(daCo.DefaultView, "Tiếng Anh", ""), "ID_sv"))
     End Sub
 
     <Fact>
