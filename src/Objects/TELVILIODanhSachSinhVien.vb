@@ -1,5 +1,5 @@
 Namespace Global.TELVILIO.Objects
-    ''' <summary>A student of a class list with their language-certificate data, or a candidate in the list of a BSKT class.</summary>
+    ''' <summary>A student (or candidate) of a class list, with language-certificate data.</summary>
     Public Class TELVILIODanhSachSinhVien
         Public Property ID_sv As Integer
         Public Property ID_dt1 As Integer

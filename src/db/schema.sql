@@ -8,8 +8,7 @@ CREATE TABLE STU_Lop (
     Ra_truong BIT,
     Tinh_chat INT,
     Lop_chuyen_nganh INT,
-    Lop_hanh_chinh INT,
-    Thac_sy BIT
+    Lop_hanh_chinh INT
 );
 
 CREATE TABLE STU_HoSoSinhVien (
@@ -307,7 +306,6 @@ CREATE TABLE TS_ChiTieuNganh (ID_chi_tieu INTEGER PRIMARY KEY, ID_nganh INT, Nam
 CREATE TABLE TS_ChiTieuTuyenSinh (
     Id_chi_tieu INTEGER PRIMARY KEY, Thac_si BIT, Nam_tuyen_sinh INT, ID_nganh INT, Chi_tieu INT, Ghi_chu NVARCHAR(200)
 );
-CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100));
 CREATE TABLE STU_DanhSach (ID_sv INT, ID_lop INT);
 CREATE TABLE STU_GiayTo (ID_giay_to INTEGER PRIMARY KEY, Ma_giay_to NVARCHAR(20), Ten_giay_to NVARCHAR(200), Phai_nop BIT);
 CREATE TABLE STU_GiayToNamHe (
@@ -488,7 +486,8 @@ CREATE TABLE PLAN_MonTuongDuong (ID_dt INT, ID_mon INT, ID_mon_tuong_duong1 INT,
 CREATE TABLE PLAN_ChuongTrinhDaoTao (ID_dt INT PRIMARY KEY, Ten_chuong_trinh NVARCHAR(200), So_hoc_trinh INT, So_ky_hoc INT, So_ky_toi_da INT);
 CREATE TABLE PLAN_ChuongTrinhDaoTaoChiTiet (
     ID_dt INT, ID_mon INT, STT_mon INT, Ky_thu INT, So_hoc_trinh FLOAT, He_so_diem FLOAT, Kien_thuc INT,
-    Nhom_tu_chon INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
+    Nhom_tu_chon INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT,
+    ID_he INT, ID_khoa INT, ID_nganh INT, ID_chuyen_nganh INT, Khoa_hoc INT, Bat_buoc BIT
 );
 CREATE TABLE HT_ThamSoHeThong (ID_nhom NVARCHAR(10), ID_tham_so NVARCHAR(100), Gia_tri NVARCHAR(100), Active INT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_TongHopDiemKy (
@@ -500,15 +499,15 @@ CREATE TABLE MARK_DiemRenLuyen (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ton
 CREATE TABLE MARK_XepLoaiRenLuyen (Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Diem_thuong FLOAT);
 CREATE TABLE STU_KyLuat (ID_sv INT, Hoc_vu BIT, Muc_xu_ly INT, Ngay_ky_luat DATETIME);
 CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ky_dang_ky INT, So_tin_chi FLOAT);
-
 -- Lop_Bussines, DanhSachLop_Bussines, LopBSKT_Bussines, MonBSKT_Bussines, KeHoachMon_BLL, Scheduling_TC_Bussines
+CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100), Thac_sy BIT);
 CREATE TABLE dmKhoa (ID_khoa INT PRIMARY KEY, Ten_khoa NVARCHAR(100));
 CREATE TABLE dmNganh (ID_nganh INT PRIMARY KEY, Ten_nganh NVARCHAR(100));
 CREATE TABLE dmChuyenNganh (ID_chuyen_nganh INT PRIMARY KEY, Chuyen_nganh NVARCHAR(100), ID_nganh INT);
 CREATE VIEW STU_vLop AS
 SELECT l.ID_lop, l.Ten_lop, l.ID_he, l.ID_khoa, l.Khoa_hoc, l.ID_chuyen_nganh, cn.ID_nganh, h.Ten_he, k.Ten_khoa, cn.Chuyen_nganh, n.Ten_nganh,
     l.Nien_khoa, l.ID_dt, (SELECT COUNT(*) FROM STU_HoSoSinhVien sv WHERE sv.ID_lop = l.ID_lop) AS So_sv, l.Ra_truong, l.Tinh_chat,
-    l.Lop_chuyen_nganh, l.Lop_hanh_chinh, IFNULL(l.Thac_sy, 0) AS Thac_sy
+    l.Lop_chuyen_nganh, l.Lop_hanh_chinh, IFNULL(h.Thac_sy, 0) AS Thac_sy
 FROM STU_Lop l LEFT JOIN dmHe h ON h.ID_he = l.ID_he LEFT JOIN dmKhoa k ON k.ID_khoa = l.ID_khoa
 LEFT JOIN dmChuyenNganh cn ON cn.ID_chuyen_nganh = l.ID_chuyen_nganh LEFT JOIN dmNganh n ON n.ID_nganh = cn.ID_nganh;
 CREATE TABLE PLAN_DanhSachLopTinChi (ID_lop_tc INT, ID_sv INT);

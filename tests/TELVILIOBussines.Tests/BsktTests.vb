@@ -5,7 +5,7 @@ Imports TELVILIO.Objects
 Friend Module BsktData
     Friend Sub Seed()
         Dim db As New TestDb()
-        TestDb.Run("INSERT INTO dmHe VALUES (2, 'Thạc sĩ')", "INSERT INTO dmKhoa VALUES (10, 'CNTT')",
+        TestDb.Run("INSERT INTO dmHe VALUES (2, 'Thạc sĩ', 1)", "INSERT INTO dmKhoa VALUES (10, 'CNTT')",
                    "INSERT INTO dmChuyenNganh VALUES (1000, 'KHMT', 100), (1001, 'HTTT', 100), (3000, 'Toán', 300)",
                    "INSERT INTO dmBoMon VALUES (7, 'CNPM', 10)",
                    "INSERT INTO dmMonHoc (ID_mon, Ky_hieu, Ten_mon, ID_bm) VALUES (50, 'CS1', 'Cấu trúc dữ liệu', 7), (51, 'MA1', 'Giải tích', 7)",
@@ -24,10 +24,6 @@ Friend Module BsktData
                    "(13, 2, 0, 1, 0, 'GT', 'GT (N01)', 5, 40, '2025-11-01', '2025-12-20', 44, 51, 5, 1, 9, 0)",
                    "INSERT INTO BSKT_DanhSachLop (ID_lop_bskt, ID_thi_sinh, Duyet, Rut_huy, Huy_dang_ky, Nganh2) VALUES (11, 1, 0, 0, 0, 0), (11, 2, 0, 0, 0, 0), (11, 3, 0, 1, 0, 0), (13, 1, 0, 0, 0, 0)")
     End Sub
-
-    Friend Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return LopTests.Col(dt, name)
-    End Function
 
     Friend Function Cell(ByVal sql As String) As String
         Return TestDb.Rows(sql).Rows(0)(0).ToString()
@@ -417,8 +413,7 @@ Public Class MonBSKTTests
 
     <Fact>
     Public Sub LooksUpCurriculumTermRulesAndOtherPlans()
-        TestDb.Run("INSERT INTO dmNganh VALUES (100, 'Máy tính')", "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, ID_khoa, Khoa_hoc, ID_chuyen_nganh, ID_dt) VALUES (70, 'CH25A', 2, 10, 25, 1000, 3)",
-                   "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, Ky_thu, Kien_thuc, Tu_chon) VALUES (3, 50, 1, 1, 0), (3, 51, 2, 1, 1)",
+        TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_he, ID_khoa, ID_nganh, ID_chuyen_nganh, Khoa_hoc, ID_mon, Ky_thu, Kien_thuc, Bat_buoc) VALUES (2, 10, 100, 1000, 25, 50, 1, 1, 1), (2, 10, 100, 1000, 25, 51, 2, 1, 0)",
                    "INSERT INTO PLAN_HocKyDangKyQuyDinh VALUES (1, '2025-2026', 2, 10, 25)",
                    "INSERT INTO PLAN_KeHoachKhac (Hoc_ky, Nam_hoc, Ky_hieu, Tu_ngay, Den_ngay) VALUES (1, '2025-2026', 'T', '2025-11-03', '2025-11-10')",
                    "INSERT INTO PLAN_KeHoachKyHieu VALUES ('T', 'Thi'), ('H', 'Học')")

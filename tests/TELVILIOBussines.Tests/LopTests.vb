@@ -4,13 +4,13 @@ Imports TELVILIO.Objects
 Public Class LopTests
     Public Sub New()
         Dim db As New TestDb()
-        TestDb.Run("INSERT INTO dmHe VALUES (1, 'Chính quy'), (2, 'Thạc sĩ')",
+        TestDb.Run("INSERT INTO dmHe VALUES (1, 'Chính quy', 0), (2, 'Thạc sĩ', 1)",
                    "INSERT INTO dmKhoa VALUES (10, 'CNTT'), (20, 'Kinh tế')",
                    "INSERT INTO dmNganh VALUES (100, 'Máy tính'), (200, 'Kế toán')",
                    "INSERT INTO dmChuyenNganh VALUES (1000, 'KHMT', 100), (1001, 'HTTT', 100), (2000, 'KTDN', 200)",
                    "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, ID_khoa, Khoa_hoc, ID_chuyen_nganh, Nien_khoa, Ra_truong, Tinh_chat, Lop_chuyen_nganh, Lop_hanh_chinh) VALUES " &
                    "(1, 'K60A', 1, 10, 60, 1000, '2019-2023', 0, 1, 0, 1), (2, 'K60B', 1, 10, 60, 1001, '2019-2023', 1, 1, 0, 1), (3, 'K61A', 1, 10, 61, 1000, '2020-2024', 0, 1, 0, 1), " &
-                   "(4, 'KT60', 1, 20, 60, 2000, '2019-2023', 0, 2, 1, 0), (5, 'CH30', 2, 10, 30, 1000, '2023-2025', 0, 1, 0, 1)", "UPDATE STU_Lop SET Thac_sy = 1 WHERE ID_lop = 5",
+                   "(4, 'KT60', 1, 20, 60, 2000, '2019-2023', 0, 2, 1, 0), (5, 'CH30', 2, 10, 30, 1000, '2023-2025', 0, 1, 0, 1)",
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'SV10', 'An', 1), (11, 'SV11', 'Binh', 1), (12, 'SV12', 'Chi', 3)")
     End Sub
 
@@ -24,7 +24,7 @@ Public Class LopTests
         Assert.Equal("5,1,2,3", Col(New Lop_Bussines(1, 0, 1).Lop()))
         Assert.Equal("1,3", Col(New Lop_Bussines("1,3", -1, -1, -1).Lop()))
         Assert.Equal("2,4", Col(New Lop_Bussines("2,4").Lop()))
-        ' the master's query keeps master's classes only
+        ' the master's query keeps master's programme types only
         Assert.Equal("5", Col(New Lop_Bussines("1,5", -1, -1, -1, True).Lop()))
     End Sub
 
