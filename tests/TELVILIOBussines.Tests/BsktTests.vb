@@ -308,6 +308,15 @@ Public Class MonBSKTTests
     End Sub
 
     <Fact>
+    Public Sub SumsEachRoomsWeeklyHoursForAShift()
+        Dim bu As New MonBSKT_Bussines(5)
+        Dim sang As DataTable = bu.ThongKePhanPhongHoc(0)
+        Assert.Equal("1,2", Col(sang, "ID_phong"))
+        Assert.Equal("10|10|5|5|", sang.Rows(0)("T36") & "|" & sang.Rows(0)("T43") & "|" & sang.Rows(0)("T44") & "|" & sang.Rows(0)("T50") & "|" & sang.Rows(0)("T51").ToString())
+        Assert.Equal("5|", sang.Rows(1)("T36") & "|" & sang.Rows(1)("T44").ToString())
+    End Sub
+
+    <Fact>
     Public Sub CountsTheTermsWeeksAndDates()
         Dim bu As New MonBSKT_Bussines(5)
         Assert.Equal(1, bu.Lay_TuanDau(#9/1/2025#))
