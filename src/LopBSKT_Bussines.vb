@@ -211,9 +211,8 @@ Public Class LopBSKT_Bussines
                     r("Ten_lop_tc") = tb_lop.Rows(i)("Ky_hieu_lop_tc").ToString + " (N" + IIf(CInt("0" + tb_lop.Rows(i)("STT_lop").ToString) > 9, CInt("0" + tb_lop.Rows(i)("STT_lop").ToString).ToString, "0" + CInt("0" + tb_lop.Rows(i)("STT_lop").ToString).ToString) + ")"
                 Else
                     ' Sub-group names add a ".TH" part. For example, STT_lop 3 and STT_lop_lt
-                    ' 2 give "(N03.TH02)". The zero padding of the TH part depends on STT_lop,
-                    ' so STT_lop 12 and STT_lop_lt 1 give "(N12.TH1)".
-                    r("Ten_lop_tc") = tb_lop.Rows(i)("Ky_hieu_lop_tc").ToString + " (N" + IIf(CInt("0" + tb_lop.Rows(i)("STT_lop").ToString) > 9, CInt("0" + tb_lop.Rows(i)("STT_lop").ToString).ToString, "0" + CInt("0" + tb_lop.Rows(i)("STT_lop").ToString).ToString) + ".TH" + IIf(CInt("0" + tb_lop.Rows(i)("STT_lop").ToString) > 9, CInt("0" + tb_lop.Rows(i)("STT_lop_lt").ToString).ToString, "0" + CInt("0" + tb_lop.Rows(i)("STT_lop_lt").ToString).ToString) + ")"
+                    ' 2 give "(N03.TH02)", and STT_lop 12 and STT_lop_lt 1 give "(N12.TH01)".
+                    r("Ten_lop_tc") = tb_lop.Rows(i)("Ky_hieu_lop_tc").ToString + " (N" + IIf(CInt("0" + tb_lop.Rows(i)("STT_lop").ToString) > 9, CInt("0" + tb_lop.Rows(i)("STT_lop").ToString).ToString, "0" + CInt("0" + tb_lop.Rows(i)("STT_lop").ToString).ToString) + ".TH" + IIf(CInt("0" + tb_lop.Rows(i)("STT_lop_lt").ToString) > 9, CInt("0" + tb_lop.Rows(i)("STT_lop_lt").ToString).ToString, "0" + CInt("0" + tb_lop.Rows(i)("STT_lop_lt").ToString).ToString) + ")"
                 End If
                 r("ID_mon") = CInt("0" + tb_lop.Rows(i)("ID_mon").ToString)
                 r("Ky_hieu") = tb_lop.Rows(i)("Ky_hieu").ToString
@@ -265,7 +264,7 @@ Public Class LopBSKT_Bussines
         For i As Integer = 0 To aLops.Count - 1
             Dim lop As TELVILIOLopBSKT = aLops(i)
             If lop.ID_lop_bskt = ID_lop Then
-                Return lop.Ten_lop_tc
+                Return lop.Ten_lop_hp
             End If
         Next
         Return ""
@@ -276,7 +275,7 @@ Public Class LopBSKT_Bussines
     Public Function Tim_ID_lop(ByVal Ten_lop As String) As Integer
         For i As Integer = 0 To aLops.Count - 1
             Dim lop As TELVILIOLopBSKT = aLops(i)
-            If lop.Ten_lop_tc = Ten_lop Then
+            If lop.Ten_lop_hp = Ten_lop Then
                 Return lop.ID_lop_bskt
             End If
         Next

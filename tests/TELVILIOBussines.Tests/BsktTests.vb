@@ -184,6 +184,8 @@ Public Class LopBSKTTests
         Assert.Equal(2, bu.Tim_chi_so(13))
         Assert.Equal(-1, bu.Tim_chi_so(99))
         Assert.Equal(-1, bu.Tim_ID_lop("không có"))
+        Assert.Equal(13, bu.Tim_ID_lop("GT (N01)"))
+        Assert.Equal("CTDL (N01.TH01)", bu.Tim_Ten_lop(12))
         Assert.Equal(0, New LopBSKT_Bussines(6).Count)
     End Sub
 
@@ -202,8 +204,9 @@ Public Class LopBSKTTests
 
     <Fact>
     Public Sub NamesClassesAndGroupsInTheGrid()
+        TestDb.Run("INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, ID_lop_lt, STT_lop, STT_lop_lt, Ky_hieu_lop) VALUES (14, 1, 0, 12, 0, 'CTDL'), (15, 1, 14, 12, 1, 'CTDL')")
         Dim dt As DataTable = New LopBSKT_Bussines().DanhSachLopHocPhanTinChi(5)
-        Assert.Equal("CTDL (N01),CTDL (N01.TH01),GT (N01)", Col(dt, "Ten_lop_tc"))
+        Assert.Equal("CTDL (N01),CTDL (N01.TH01),GT (N01),CTDL (N12),CTDL (N12.TH01)", Col(dt, "Ten_lop_tc"))
         Assert.Equal("Sáng", dt.Rows(0)("Ten_ca"))
         Assert.Equal("Cấu trúc dữ liệu", dt.Rows(1)("Ten_mon"))
     End Sub
