@@ -313,7 +313,7 @@ Public Class MonBSKT_Bussines
             dr("So_tien") = objMonTC.So_tien
             dr("Kien_thuc") = objMonTC.Kien_thuc
             dr("Ky_hieu") = objMonTC.Ky_hieu
-            dr("So_lop_tc") = objMonTC.So_hoc_trinh
+            dr("So_lop_tc") = objMonTC.So_lop_tc
             dr("Locked") = objMonTC.Locked
 
             Dim j As Integer
@@ -1595,7 +1595,7 @@ Public Class MonBSKT_Bussines
             If drMonTinChi("He_so").ToString <> "" Then objMonTinChi.He_so = CDbl(drMonTinChi("He_so").ToString)
             If drMonTinChi("So_tien").ToString <> "" Then objMonTinChi.So_tien = CInt(drMonTinChi("So_tien").ToString)
             If drMonTinChi("Locked").ToString <> "" Then objMonTinChi.Locked = CInt(CBool(drMonTinChi("Locked").ToString))
-            If drMonTinChi("So_lop_tc").ToString <> "" Then objMonTinChi.So_hoc_trinh = CInt(drMonTinChi("So_lop_tc").ToString)
+            If drMonTinChi("So_lop_tc").ToString <> "" Then objMonTinChi.So_lop_tc = CInt(drMonTinChi("So_lop_tc").ToString)
             Return objMonTinChi
         Catch ex As System.Exception
             Throw (ex)

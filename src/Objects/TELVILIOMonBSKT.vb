@@ -9,6 +9,7 @@ Namespace Global.TELVILIO.Objects
         Public Property ID_mon As Integer
         Public Property ID_bm As Integer
         Public Property So_hoc_trinh As Double
+        Public Property So_lop_tc As Integer
         Public Property Ly_thuyet As Integer
         Public Property Thuc_hanh As Integer
         Public Property Bai_tap As Integer

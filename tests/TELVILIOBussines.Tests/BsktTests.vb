@@ -289,6 +289,8 @@ Public Class MonBSKTTests
         Assert.Equal("50,51", Col(bu.DanhSachHocPhan(), "ID_mon"))
         Dim mon As DataTable = bu.DanhSachMonTinChi()
         Assert.Equal("45,30", Col(mon, "So_tiet"))
+        Assert.Equal("3,2|2,1", Col(mon, "So_hoc_trinh") & "|" & Col(mon, "So_lop_tc"))
+        Assert.Equal(0, bu.Tim_idx("CS1", "CTDL", 3))
         Assert.Equal("Cấu trúc dữ liệu(CTDL),Giải tích(GT)", Col(bu.DanhSachMonTinChiTKB(), "Ten_mon"))
         Assert.Equal("11,12,13", Col(bu.DanhSachMonLopBSKT(), "ID_lop_bskt"))
         Assert.Equal("11,12,13", Col(bu.DanhSachMonLopTinChi_TCT(), "ID_lop_bskt"))
