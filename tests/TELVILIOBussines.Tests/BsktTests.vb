@@ -10,8 +10,8 @@ Friend Module BsktData
                    "INSERT INTO dmBoMon VALUES (7, 'CNPM', 10)",
                    "INSERT INTO dmMonHoc (ID_mon, Ky_hieu, Ten_mon, ID_bm) VALUES (50, 'CS1', 'Cấu trúc dữ liệu', 7), (51, 'MA1', 'Giải tích', 7)",
                    "INSERT INTO TS_DotTuyenSinh VALUES (5, 2, '2025')",
-                   "INSERT INTO TS_HoSoThiSinh VALUES (1, 'HS1', 'Lê Văn An', 'Lê Văn', 'An', '2000-01-02', 0, 'Hà Nội', 5, 3000), " &
-                   "(2, 'HS2', 'Trần Thị Bình', 'Trần Thị', 'Bình', '2000-03-04', 1, 'Huế', 5, 1001), (3, 'HS3', 'Phạm Chi', 'Phạm', 'Chi', '2001-05-06', 1, 'Vinh', 5, 3000)",
+                   "INSERT INTO TS_HoSoThiSinh VALUES (1, 'HS1', 'Lê Văn An', 'Lê Văn', 'An', '2000-01-02', 0, 'Hà Nội', 5, 3000, 'A'), " &
+                   "(2, 'HS2', 'Trần Thị Bình', 'Trần Thị', 'Bình', '2000-03-04', 1, 'Huế', 5, 1001, 'N'), (3, 'HS3', 'Phạm Chi', 'Phạm', 'Chi', '2001-05-06', 1, 'Vinh', 5, 3000, 'A')",
                    "INSERT INTO TS_HoSoThiSinh_ChuyenNganh VALUES (1, 1000, 0), (2, 1000, 0), (3, 1000, 1)",
                    "INSERT INTO PLAN_PhongHoc VALUES (1, 'P101', 40, 1), (2, 'P102', 20, 2)",
                    "INSERT INTO PLAN_GiaoVien VALUES (9, 'GV9', 'Nguyễn Thầy', 7, 1), (8, 'GV8', 'Đỗ Cô', 7, 0)",
@@ -47,6 +47,24 @@ Public Class DanhSachLopTests
         ' the withdrawn/cancelled list of the class
         Assert.Equal("3", Col(New DanhSachLop_Bussines(0, 11, True).Danh_sach_sinh_vien(), "ID_thi_sinh"))
         Assert.Equal("Lê Văn An,Trần Thị Bình", Col(New DanhSachLop_Bussines(11).DanhSachSinhVien_ToChucThi(), "Ho_ten"))
+    End Sub
+
+    <Fact>
+    Public Sub ListsAClassForExamOrganisation()
+        Dim bu As New DanhSachLop_Bussines(11)
+        Dim dt As DataTable = bu.DanhSachSinhVien_ToChucThi()
+        Assert.Equal("1,2", Col(dt, "ID_sv"))
+        Assert.Equal("HS1|CTDL (N01)|A", dt.Rows(0)("Ma_sv") & "|" & dt.Rows(0)("Ten_lop") & "|" & dt.Rows(0)("VanDau"))
+        Assert.Equal("1,2", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "", ""), "ID_sv"))
+        ' by language (full name or code) and by code; those already in the caller's view are left out
+        Assert.Equal("2", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "Tiếng Nga", ""), "ID_sv"))
+        Assert.Equal("1", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "A", "HS1"), "ID_sv"))
+        Assert.Equal("", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "N", "HS1"), "ID_sv"))
+        Assert.Equal("2", Col(bu.DanhSachSinhVien_ToChucThi(Nothing, "", "HS2"), "ID_sv"))
+        Dim daCo As DataTable = bu.DanhSachSinhVien_ToChucThi()
+        daCo.Rows.RemoveAt(1)
+        Assert.Equal("2", Col(bu.DanhSachSinhVien_ToChucThi(daCo.DefaultView, "", ""), "ID_sv"))
+        Assert.Equal("", Col(bu.DanhSachSinhVien_ToChucThi(daCo.DefaultView, "Tiếng Anh", ""), "ID_sv"))
     End Sub
 
     <Fact>
@@ -166,6 +184,8 @@ Public Class LopBSKTTests
         Assert.Equal(2, bu.Tim_chi_so(13))
         Assert.Equal(-1, bu.Tim_chi_so(99))
         Assert.Equal(-1, bu.Tim_ID_lop("không có"))
+        Assert.Equal(13, bu.Tim_ID_lop("GT (N01)"))
+        Assert.Equal("CTDL (N01.TH01)", bu.Tim_Ten_lop(12))
         Assert.Equal(0, New LopBSKT_Bussines(6).Count)
     End Sub
 
@@ -184,8 +204,9 @@ Public Class LopBSKTTests
 
     <Fact>
     Public Sub NamesClassesAndGroupsInTheGrid()
+        TestDb.Run("INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, ID_lop_lt, STT_lop, STT_lop_lt, Ky_hieu_lop) VALUES (14, 1, 0, 12, 0, 'CTDL'), (15, 1, 14, 12, 1, 'CTDL')")
         Dim dt As DataTable = New LopBSKT_Bussines().DanhSachLopHocPhanTinChi(5)
-        Assert.Equal("CTDL (N01),CTDL (N01.TH01),GT (N01)", Col(dt, "Ten_lop_tc"))
+        Assert.Equal("CTDL (N01),CTDL (N01.TH01),GT (N01),CTDL (N12),CTDL (N12.TH01)", Col(dt, "Ten_lop_tc"))
         Assert.Equal("Sáng", dt.Rows(0)("Ten_ca"))
         Assert.Equal("Cấu trúc dữ liệu", dt.Rows(1)("Ten_mon"))
     End Sub
@@ -268,6 +289,8 @@ Public Class MonBSKTTests
         Assert.Equal("50,51", Col(bu.DanhSachHocPhan(), "ID_mon"))
         Dim mon As DataTable = bu.DanhSachMonTinChi()
         Assert.Equal("45,30", Col(mon, "So_tiet"))
+        Assert.Equal("3,2|2,1", Col(mon, "So_hoc_trinh") & "|" & Col(mon, "So_lop_tc"))
+        Assert.Equal(0, bu.Tim_idx("CS1", "CTDL", 3))
         Assert.Equal("Cấu trúc dữ liệu(CTDL),Giải tích(GT)", Col(bu.DanhSachMonTinChiTKB(), "Ten_mon"))
         Assert.Equal("11,12,13", Col(bu.DanhSachMonLopBSKT(), "ID_lop_bskt"))
         Assert.Equal("11,12,13", Col(bu.DanhSachMonLopTinChi_TCT(), "ID_lop_bskt"))
@@ -287,6 +310,15 @@ Public Class MonBSKTTests
         Assert.Equal("Nguyễn Thầy,,Nguyễn Thầy", Col(gv, "Ho_ten"))
         Assert.Equal(0, bu.DanhSachPhanGiaoVien(8).Rows.Count)
         Assert.Equal("P101,P102,P101", Col(bu.DanhSachPhanPhongHoc().DefaultView.ToTable(), "Ten_phong"))
+    End Sub
+
+    <Fact>
+    Public Sub SumsEachRoomsWeeklyHoursForAShift()
+        Dim bu As New MonBSKT_Bussines(5)
+        Dim sang As DataTable = bu.ThongKePhanPhongHoc(0)
+        Assert.Equal("1,2", Col(sang, "ID_phong"))
+        Assert.Equal("10|10|5|5|", sang.Rows(0)("T36") & "|" & sang.Rows(0)("T43") & "|" & sang.Rows(0)("T44") & "|" & sang.Rows(0)("T50") & "|" & sang.Rows(0)("T51").ToString())
+        Assert.Equal("5|", sang.Rows(1)("T36") & "|" & sang.Rows(1)("T44").ToString())
     End Sub
 
     <Fact>
