@@ -304,7 +304,7 @@ Partial Public Class Diem_Bussines
                                     If Diem_chuyen_can_dat_Active AndAlso diem_thanh_phan < Diem_chuyen_can_dat Then
                                         Vang_thi_phep = True
                                         Dem_diem_qua_trinh_khong_dat += 1
-                                    ElseIf Diem_chuyen_can_phai_thi_lai_Active AndAlso diem_thanh_phan < Diem_chuyen_can_phai_thi_lai Then
+                                    ElseIf Diem_chuyen_can_phai_thi_lai_Active AndAlso diem_thanh_phan < Me.Diem_chuyen_can_phai_thi_lai Then
                                         Diem_chuyen_can_phai_thi_lai = True
 
                                     End If

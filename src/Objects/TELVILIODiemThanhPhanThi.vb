@@ -20,8 +20,8 @@ Namespace Global.TELVILIO.Objects
         Public Property Dat As Boolean
         Public Property Locked_thi As Boolean
         Public Property Locked_thi_kt As Boolean
-        ''' <summary>Read: loaded from the database; Modified: changed since.</summary>
-        Public Property Read As Boolean = True
+        ''' <summary>Read: read-only (kept from an earlier attempt); Modified: changed since loading.</summary>
+        Public Property Read As Boolean
         Public Property Modified As Boolean
 
         Default Public Property TELVILIODiemThanhPhanThi(ByVal i As Integer) As TELVILIODiemThanhPhanThi
