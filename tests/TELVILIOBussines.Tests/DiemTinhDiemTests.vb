@@ -167,6 +167,34 @@ Public Class DiemTinhDiemTests
         Assert.Equal(4, TestDb.Rows("SELECT * FROM MARK_DiemThi").Rows.Count)
     End Sub
 
+    Private Shared Function Lan(ByVal ID_diem As Integer, ByVal Lan_thi As Integer) As String
+        Dim r = TestDb.Rows("SELECT Diem_thi, TBCMH, Diem_chu FROM MARK_DiemThi WHERE ID_diem = " & ID_diem & " AND Lan_thi = " & Lan_thi).Rows(0)
+        Return CDbl(r(0)) & " " & CDbl(r(1)) & " " & r(2).ToString
+    End Function
+
+    <Fact>
+    Public Sub OlderSaveVariantsBlendTheGroupsWithTheExam()
+        Dim bs = Lop()
+        Dim binh As TELVILIODiem = bs(bs.Tim_idx("11", 5))
+        binh.dsDiemThi.Add(New TELVILIODiemThi With {.Lan_thi = 1, .Diem_thi = 5, .Hoc_ky_thi = 1, .Nam_hoc_thi = NH})
+        bs.LuuDiemThi(1, 1, NH, DanhSach().DefaultView, 0, False, False)
+        ' (20 + 3.5*30 + 5*60) / 100 = 4.25 -> 4.3; An (90 + 219 + 6.6*60) / 100 = 7.05 -> 7.1
+        Assert.Equal("5 4.3 D", Lan(101, 1))
+        Assert.Equal("6.6 7.1 B", Lan(100, 1))
+        ' an improvement sitting of Chi in the course's own term: (100 + 255 + 9*60) / 100 = 8.95 -> 9
+        Dim chi As TELVILIODiem = bs(bs.Tim_idx("12", 5))
+        chi.dsDiemThi(chi.dsDiemThi.idx_diem_thi(1, NH, 2, 0)).Diem_thi = 9
+        bs.LuuDiemThi_CaiThien(2, DanhSach().DefaultView, 0, False)
+        Assert.Equal("9 9 A", Lan(102, 2))
+        ' after an import Binh's exam reads 8: (125 + 480) / 100 = 6.05 -> 6.1
+        binh.dsDiemThi(binh.dsDiemThi.idx_diem_thi(1, NH, 1, 0)).Diem_thi = 8
+        bs.LuuDiemThi_ImportExcel(1, 1, NH, 0)
+        Assert.Equal("8 6.1 C", Lan(101, 1))
+        ' the partner save is an empty stub
+        bs.LuuDiemThi_Pro_LienKet(1, 1, NH, DanhSach().DefaultView, 0, False, False, 0, False)
+        Assert.Equal("8 6.1 C", Lan(101, 1))
+    End Sub
+
     <Fact>
     Public Sub FirstAttemptSheetMarksBarredAndResitStudents()
         ThamSo("Diem_chuyen_can_dat", "4", "Diem_chuyen_can_phai_thi_lai", "9.5")
@@ -197,11 +225,16 @@ Public Class DiemTinhDiemTests
             r("OrderBy") = 20 - r("ID_sv")
             r("ID_bien_lai") = If(r("ID_sv") = "12", "0", "5")
         Next
+        TestDb.Run("UPDATE MARK_DiemThi SET So_bao_danh = 'SBD01', So_phach = 'P01' WHERE ID_diem_thi = 200")
         Dim bs As New Diem_Bussines("DV", 1, NH, 5, "1", ds)
         ' unpaid fees (receipt 0) are shown on the partner sheet
         Assert.Equal("Nợ HP", Hang(bs.DanhSachDiemThiLan1_LienKet(5, 1, NH, False), "12")("Ghi_chu_thi"))
+        Assert.Equal("Nợ HP", Hang(bs.DanhSachDiemThanhPhan_LienKet(5, 1, NH, False, 0), "12")("Ly_do"))
         Dim kt = bs.DanhSachDiemThiLan1_KhaoThi1(5, 1, NH)
         Assert.Equal(7.0, CDbl(Hang(kt, "10")("TBCMH")))
+        ' the exam office sheet shows candidate number and anonymous code
+        Assert.Equal("SBD01", Hang(kt, "10")("So_bao_danh1"))
+        Assert.Equal("P01", Hang(kt, "10")("So_phach1"))
         ' the exam-organisation sheet follows OrderBy
         Assert.Equal("12,11,10", Ids(bs.DanhSachDiemThiLan1_ToChucThi(5, 1, NH, 0)))
     End Sub
@@ -225,17 +258,24 @@ Public Class DiemTinhDiemTests
 
     <Fact>
     Public Sub CourseworkSheetGivesTheWarnings()
-        ThamSo("So_diem_kiem_tra_khong_dat", "2", "Diem_kiem_tra_bo_phan_dat", "5")
-        Dim dt = Lop().DanhSachDiemThanhPhan(5, 1, NH, False, 0)
+        ThamSo("So_diem_kiem_tra_khong_dat", "2", "Diem_kiem_tra_bo_phan_dat", "5", "Diem_chuyen_can_phai_thi_lai", "9.5")
+        TestDb.Run("INSERT INTO MARK_DiemKyHieuThanhPhan (Id, GhiChu) VALUES (1, 'HL'), (2, 'TL')")
+        Dim bs = Lop()
+        bs.HienThi_TELVILIODiemKyHieuThanhPhan_DanhSach()
+        Dim dt = bs.DanhSachDiemThanhPhan(5, 1, NH, False, 0)
         Dim an = Hang(dt, "10")
         Assert.Equal("7.5", an("KT2"))
         Assert.Equal(7.3, an("Nhom2"))
         Assert.Equal("7.7", an("TBCBP"))
-        Assert.Equal("", an("Ly_do"))
-        ' Binh failed both tests (3 and 4 under 5)
+        ' CC 9 under 9.5: a resit (TL) reason
+        Assert.Equal("Điểm CC không đạt TL", an("Ly_do"))
+        Assert.Equal(2, an("GhiChuNhapDiemId"))
+        ' Binh failed both tests (3 and 4 under 5): repeat the course (HL), no TL reason then
         Assert.Equal(" Có 2 bài KT không đạt phải HL", Hang(dt, "11")("Ly_do"))
+        Assert.Equal(1, Hang(dt, "11")("GhiChuNhapDiemId"))
         Assert.Equal("3.1", Hang(dt, "11")("TBCBP"))
-        Assert.Equal(7.3, Hang(Lop().DanhSachDiemThanhPhan_LienKet(5, 1, NH, False, 0), "10")("Nhom2"))
+        Assert.Equal("", Hang(dt, "12")("Ly_do"))
+        Assert.Equal(7.3, Hang(bs.DanhSachDiemThanhPhan_LienKet(5, 1, NH, False, 0), "10")("Nhom2"))
     End Sub
 
     <Fact>
