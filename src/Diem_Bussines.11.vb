@@ -267,11 +267,9 @@ Partial Public Class Diem_Bussines
                     rDiemMon("Ty_le_so_tiet_nghi") = 0
                     rDiemMon("Ghi_chu") = rDiem.dsDiemThi.Ghi_chu_lan(1, Hoc_ky, Nam_hoc, Ky_dang_ky)
                 End If
-                ' Ghi_chu is written again here from the component thresholds and the stored note.
+                ' A failed component threshold also gives K.
                 If (Diem_chuyen_can_dat_Active And chkDiemchuyencants) Or (Diem_kiem_tra_bo_phan_dat_Active And chkDiemKTBP) Then
                     rDiemMon("Ghi_chu") = "K"
-                Else
-                    rDiemMon("Ghi_chu") = rDiem.dsDiemThi.Ghi_chu_lan(1, Hoc_ky, Nam_hoc, Ky_dang_ky)
                 End If
                 rDiemMon("Locked") = rDiem.dsDiemThi.Diem_thi_lan_Locked(1, Hoc_ky, Nam_hoc, Ky_dang_ky)
                 rDiemMon("Locked_kt") = rDiem.dsDiemThi.Diem_thi_lan_Locked_kt(1, Hoc_ky, Nam_hoc, Ky_dang_ky)

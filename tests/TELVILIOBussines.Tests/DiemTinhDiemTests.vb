@@ -197,8 +197,12 @@ Public Class DiemTinhDiemTests
 
     <Fact>
     Public Sub FirstAttemptSheetMarksBarredAndResitStudents()
-        ThamSo("Diem_chuyen_can_dat", "4", "Diem_chuyen_can_phai_thi_lai", "9.5")
-        Dim dt = Lop().DanhSachDiemThiLan1(5, 1, NH, False)
+        ThamSo("Diem_chuyen_can_dat", "4", "Diem_chuyen_can_phai_thi_lai", "9.5", "Nghi_qua_so_tiet", "20")
+        ' Chi missed 12 of the subject's 45 periods: 26.7% is over the 20% limit
+        TestDb.Run("UPDATE MARK_MonHoc SET Ly_thuyet = 30, Thuc_hanh = 15",
+                   "INSERT INTO MARK_DiemDanh (ID_diem, Hoc_ky, Nam_hoc, Ky_phu, So_tiet_nghi) VALUES (102, 1, '" & NH & "', 0, 12)")
+        Dim bs = Lop()
+        Dim dt = bs.DanhSachDiemThiLan1(5, 1, NH, False)
         Assert.Equal("10,11,12", Ids(dt))
         Dim an = Hang(dt, "10")
         Assert.Equal(7.3, an("Nhom2"))
@@ -212,8 +216,14 @@ Public Class DiemTinhDiemTests
         ' CC 9 is under the resit mark 9.5, CC 2 under the pass mark 4
         Assert.Equal("K1", an("Ghi_chu"))
         Assert.Equal("K", Hang(dt, "11")("Ghi_chu"))
-        Assert.Equal("", Hang(dt, "12")("Ghi_chu"))
+        Assert.Equal("K", Hang(dt, "12")("Ghi_chu"))
+        Assert.Equal(12, Hang(dt, "12")("So_tiet_nghi"))
         Assert.Equal("3", dt.Rows(2)("Tong_SV"))
+        ' the exam-office sheet bars for absence too, and for CC under 4, but has no resit note
+        Dim kt = bs.DanhSachDiemThiLan1_KhaoThi1(5, 1, NH)
+        Assert.Equal("K", Hang(kt, "12")("Ghi_chu"))
+        Assert.Equal("K", Hang(kt, "11")("Ghi_chu"))
+        Assert.Equal("", Hang(kt, "10")("Ghi_chu"))
     End Sub
 
     <Fact>
