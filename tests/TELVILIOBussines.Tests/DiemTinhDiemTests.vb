@@ -252,6 +252,7 @@ Public Class DiemTinhDiemTests
     <Fact>
     Public Sub ResitSheetKeepsOnlyAdmittedStudents()
         ' rule 1 admits F, D and C; Chi (D, and marked at attempt 2) stays, An (B) and Binh (no exam) go
+        TestDb.Run("UPDATE MARK_ThanhPhanThi SET DiemDatTu = 7 WHERE ID_thanh_phan_thi = 1")
         Dim bs = Lop()
         Dim dt = bs.DanhSachDiemThiLan(2, 5, 1, 1, NH, False)
         Assert.Equal("12", Ids(dt))
@@ -260,8 +261,16 @@ Public Class DiemTinhDiemTests
         Assert.Equal("B", dt.Rows(0)("Diem_chu"))
         Assert.Equal("12", Ids(bs.DanhSachDiemThiLan_LienKet(2, 5, 1, 1, NH, False)))
         Assert.Equal("12", Ids(bs.DanhSachDiemThiLan_KhaoThi1(2, 5, 1, 1, NH)))
-        ' rule 0 admits B as well
-        Assert.Equal("10,12", Ids(bs.DanhSachDiemThiLan(2, 5, 0, 1, NH, False)))
+        ' rule 0 admits B as well; An's passed exam part (VD 8) is kept read-only, VIET 6 is
+        ' under its pass mark 7 and is sat again, which also opens the improvement
+        Dim l0 = bs.DanhSachDiemThiLan(2, 5, 0, 1, NH, False)
+        Assert.Equal("10,12", Ids(l0))
+        Dim an = Hang(l0, "10")
+        Assert.Equal("8", an("VD"))
+        Assert.Equal(True, an("ReadOnly_VD"))
+        Assert.Equal("", an("VIET").ToString)
+        Assert.Equal(False, an("ReadOnly_VIET"))
+        Assert.Equal(True, an("Duoc_cai_thien"))
         ' attempt-2 scores of the improvement list
         Assert.Equal(7.8, Hang(bs.DanhSachDiemThiCaiThien(5, 0), "12")("TBCMH"))
     End Sub
