@@ -20,7 +20,7 @@ Namespace Global.TELVILIO.Objects
         Public Property Dat As Boolean
         Public Property Locked_thi As Boolean
         Public Property Locked_thi_kt As Boolean
-        ''' <summary>Read: read-only (kept from an earlier attempt); Modified: changed since loading.</summary>
+        ''' <summary>Read: taken as stored (nothing to write back); Modified: changed since. A part is written on save unless Read and not Modified.</summary>
         Public Property Read As Boolean
         Public Property Modified As Boolean
 
