@@ -4,17 +4,13 @@ Imports TELVILIO.Objects
 Public Class GiayToTests
     Public Sub New()
         Dim db As New TestDb()
-        TestDb.Run("INSERT INTO dmHe VALUES (1, 'Chinh quy'), (2, 'Lien thong')",
+        TestDb.Run("INSERT INTO dmHe (ID_he, Ten_he) VALUES (1, 'Chinh quy'), (2, 'Lien thong')",
                    "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he) VALUES (1, 'K66A', 1), (2, 'K66B', 1)",
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, Ngay_sinh, ID_lop, Nam_nhap_hoc, ID_doi_tuong_TS) VALUES (10, 'SV10', 'An', '2007-01-02', 1, 2025, 1), (11, 'SV11', 'Binh', NULL, 1, 2025, 2), (12, 'SV12', 'Chi', NULL, 2, 2025, 1)",
                    "INSERT INTO STU_DanhSach VALUES (10, 1), (11, 1)",
                    "INSERT INTO STU_GiayTo VALUES (1, 'GT01', 'Giay khai sinh', 1), (2, 'GT02', 'Hoc ba', 1), (3, 'GT03', 'Anh 3x4', 0), (4, 'GT04', 'Giay khac', 0)",
                    "INSERT INTO STU_GiayToNamHe VALUES (1, 2025, 1, 1), (2, 2025, 1, 1), (3, 2025, 1, 1), (1, 2025, 1, 2), (2, 2024, 1, 1)")
     End Sub
-
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
 
     Private Shared Sub Nop(ByVal ID_sv As Integer, ByVal ID_giay_to As Integer, Optional ByVal Ban_chinh As Boolean = True, Optional ByVal Ghi_chu As String = Nothing)
         Call New GiayToNop_Bussines().Insert_GiayToNop(New TELVILIOHoSoNop With {.ID_sv = ID_sv, .ID_giay_to = ID_giay_to, .Ban_chinh = Ban_chinh, .Ban_sao = Not Ban_chinh, .Ghi_chu_nop = Ghi_chu})

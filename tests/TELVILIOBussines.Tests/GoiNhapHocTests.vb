@@ -4,7 +4,7 @@ Imports TELVILIO.Objects
 Public Class GoiNhapHocTests
     Public Sub New()
         Dim db As New TestDb()
-        TestDb.Run("INSERT INTO dmHe VALUES (1, 'Chinh quy'), (2, 'Lien thong')",
+        TestDb.Run("INSERT INTO dmHe (ID_he, Ten_he) VALUES (1, 'Chinh quy'), (2, 'Lien thong')",
                    "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he) VALUES (1, 'K66A', 1), (2, 'K66B', 1), (3, 'K65A', 1)",
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, Nam_nhap_hoc, ID_he, Noi_tinh, Dien_thoai, Email, Facebook, Ngay_nhap_hoc) VALUES " &
                    "(10, 'SV10', 'An', 2025, 1, 1, '0901', '', NULL, '2025-09-05'), (11, 'SV11', 'Binh', 2025, 1, 0, NULL, 'b@x.vn', NULL, NULL), " &
@@ -14,10 +14,6 @@ Public Class GoiNhapHocTests
                    "INSERT INTO STU_GiayTo VALUES (1, 'GT01', 'Giay khai sinh', 1), (2, 'GT02', 'Hoc ba', 1), (3, 'GT03', 'Anh 3x4', 0)",
                    "INSERT INTO STU_GiayToNamHe VALUES (1, 2025, 1, 1), (3, 2025, 1, 1), (2, 2025, 1, 2), (1, 2025, 2, 1), (2, 2024, 1, 1)")
     End Sub
-
-    Private Shared Function Col(ByVal dt As DataTable, ByVal name As String) As String
-        Return String.Join(",", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name).ToString()))
-    End Function
 
     <Fact>
     Public Sub ListsTheIntakesAdmittedAndEnrolledStudents()
