@@ -113,6 +113,7 @@ Partial Public Class Diem_Bussines
             '_______________________________________________________
 
             TBCTL = 0
+            TBCHT_Ky_Truoc = 0 : TBCTL_Ky_Truoc = 0
             TongDiem = 0
             TongTC = 0
             TongDiem_tmp = 0
@@ -431,13 +432,13 @@ Partial Public Class Diem_Bussines
                 drSinhVien("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT_Cty)
 
                 drSinhVien("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_Cty)
-                drSinhVien("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_Cty)
+                drSinhVien("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT_Cty)
             Else
                 drSinhVien("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(TBCHT_Cty)
                 drSinhVien("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT_Cty)
 
                 drSinhVien("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_Cty)
-                drSinhVien("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_Cty)
+                drSinhVien("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT_Cty)
             End If
 
             drSinhVien("So_TCTL") = TongTC
