@@ -474,6 +474,7 @@ CREATE TABLE MARK_DiemQuyDoi (
 CREATE TABLE MARK_XepLoaiHocTap (ID_xep_loai INT, Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Thang_diem INT,
     ThongTu_QuyChe NVARCHAR(20)
 );
+    ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_XepLoaiChungChi (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_XepHangHocLuc (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT);
 CREATE TABLE MARK_XepHangNamDaoTao (ID_xep_hang INT, Nam_thu INT, Tu_tin_chi FLOAT, Den_tin_chi FLOAT);
@@ -511,6 +512,10 @@ CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chu
 -- Diem_Bussines summaries (issue 11): shared elective-group quotas (Kiem_tra_diem_mon_nhom_tu_chon), whole-course bonus.
 CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChonChung (ID_dt INT, Nhom_tu_chon_chung INT, So_nhom_tu_chon INT, So_nhom_tu_chon_dang_ky INT, So_tin_chi_nhom FLOAT);
 CREATE TABLE MARK_DiemThuong_ToanKhoa (ID_sv INT, Diem_thuong FLOAT);
+-- Diem_Bussines academic standing, promotion, thesis eligibility, second major (issue 12)
+CREATE TABLE MARK_QuyetDinhThoiHoc (ID_qd INTEGER PRIMARY KEY, Loai_qd INT, Hoc_ky INT, Nam_hoc NVARCHAR(20));
+CREATE TABLE MARK_QuyetDinhThoiHocChiTiet (ID_qd INT, ID_sv INT);
+CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChonChung (ID_dt INT, Nhom_tu_chon_chung INT, So_nhom_tu_chon INT, So_nhom_tu_chon_dang_ky INT, So_tin_chi_nhom FLOAT);
 -- Lop_Bussines, DanhSachLop_Bussines, LopBSKT_Bussines, MonBSKT_Bussines, KeHoachMon_BLL, Scheduling_TC_Bussines
 CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100), Thac_sy BIT);
 CREATE TABLE dmKhoa (ID_khoa INT PRIMARY KEY, Ten_khoa NVARCHAR(100));
@@ -530,7 +535,8 @@ CREATE TABLE dmMonHoc (ID_mon INT PRIMARY KEY, Ky_hieu NVARCHAR(20), Ten_mon NVA
 CREATE TABLE TS_DotTuyenSinh (ID_dot_tuyen INT PRIMARY KEY, ID_he INT, Nam_tuyen_sinh NVARCHAR(20));
 CREATE TABLE TS_HoSoThiSinh (
     ID_thi_sinh INT PRIMARY KEY, Ma_ho_so NVARCHAR(20), Ho_ten NVARCHAR(100), Ho_Dem NVARCHAR(100), Ten NVARCHAR(50),
-    Ngay_sinh DATETIME, ID_gioi_tinh INT, Noi_sinh NVARCHAR(100), TS_DotTuyenSinh_ID INT, IdChuyenNganhTotNghiep INT
+    Ngay_sinh DATETIME, ID_gioi_tinh INT, Noi_sinh NVARCHAR(100), TS_DotTuyenSinh_ID INT, IdChuyenNganhTotNghiep INT,
+    Ngoai_ngu NVARCHAR(10)
 );
 CREATE TABLE TS_HoSoThiSinh_ChuyenNganh (ID_thi_sinh INT, ID_chuyen_nganh INT, KhongDu_DKDT INT);
 CREATE TABLE NCS_NganhXa_NganhGan (ID_nganh_xa_gan INT PRIMARY KEY, ID_chuyen_nganh INT, ID_chuyen_nganh_xa_gan INT, ID_he INT);
