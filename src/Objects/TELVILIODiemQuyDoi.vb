@@ -63,11 +63,5 @@ Namespace Global.TELVILIO.Objects
             Dim b = mList.Where(If(Cua(ThongTu_QuyChe), Function(x) True)).OrderBy(Function(x) x.Tu_diem).FirstOrDefault()
             Return If(b Is Nothing, "", b.Diem_chu)
         End Function
-        ''' <summary>TichLuy of a letter grade (a numeric text is read as a score).</summary>
-        Public Function TichLuy(ByVal Diem_chu As String, Optional ByVal ThongTu_QuyChe As String = "") As Boolean
-            If IsNumeric(Diem_chu) Then Return TichLuy(CDbl(Diem_chu), ThongTu_QuyChe)
-            Dim b = mList.Where(If(Cua(ThongTu_QuyChe), Function(x) True)).FirstOrDefault(Function(x) x.Diem_chu = Diem_chu)
-            Return b IsNot Nothing AndAlso b.Tich_luy
-        End Function
     End Class
 End Namespace

@@ -472,8 +472,6 @@ CREATE TABLE MARK_DiemQuyDoi (
     Tich_luy BIT, Diem_so FLOAT, ThongTu_QuyChe NVARCHAR(20)
 );
 CREATE TABLE MARK_XepLoaiHocTap (ID_xep_loai INT, Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Thang_diem INT,
-    ThongTu_QuyChe NVARCHAR(20)
-);
     ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_XepLoaiChungChi (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_XepHangHocLuc (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT);
@@ -509,8 +507,7 @@ CREATE TABLE MARK_XetTotNghiepDangKy (ID_sv INT, Dot_xet NVARCHAR(50));
 CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT);
 CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chuyen INT, ID_diem_chuyen INT);
 
--- Diem_Bussines summaries (issue 11): shared elective-group quotas (Kiem_tra_diem_mon_nhom_tu_chon), whole-course bonus.
-CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChonChung (ID_dt INT, Nhom_tu_chon_chung INT, So_nhom_tu_chon INT, So_nhom_tu_chon_dang_ky INT, So_tin_chi_nhom FLOAT);
+-- Diem_Bussines summaries (issue 11): whole-course bonus.
 CREATE TABLE MARK_DiemThuong_ToanKhoa (ID_sv INT, Diem_thuong FLOAT);
 -- Diem_Bussines academic standing, promotion, thesis eligibility, second major (issue 12)
 CREATE TABLE MARK_QuyetDinhThoiHoc (ID_qd INTEGER PRIMARY KEY, Loai_qd INT, Hoc_ky INT, Nam_hoc NVARCHAR(20));
