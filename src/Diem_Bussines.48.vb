@@ -324,7 +324,7 @@ Partial Public Class Diem_Bussines
 
                                 If Diem_ThiLan_max >= 1 And Diem_TBCMH >= 0 And Diem_hs10_chu = "" And Diem_hs4_chu = "" And Ket_qua_chu <> "F" And Ket_qua_chu <> "F+" And Not Mon_nhom_tu_chon Then
                                     Tong_diem_tich_luy_HS4 += Diem_ThiLan_max * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
-                                    Tong_diem_HS4 += Diem_TBCMH * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i), TELVILIOMonHoc).He_so_diem
+                                    Tong_diem_HS4 += Diem_TBCMH * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                                     Tong_hoc_trinh_tich_luy_ht += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                                     Tong_hoc_trinh_HS4 += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                                 End If

@@ -298,4 +298,10 @@ Public Class DiemTongHopTests
             If t.Columns.Contains("TBCHT_lan1") Then Assert.Equal("3", V(t, "10", "TBCHT_lan1"))
         Next
     End Sub
+    <Fact>
+    Public Sub TermSummaryOfOneStudentWeighsOrdinaryCoursesByCreditsOnly()
+        ' a weight factor of 2 on TOAN counts only for graduation courses: TBCTL10 stays (7.4*3 + 9*2)/5
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET He_so_diem = 2 WHERE ID_mon = 100")
+        Assert.Equal("8.04|8.04|3.4", Hang(New Diem_Bussines("DV", "10", 5).TongHopDiemTheoKy("10", 5, 1, NH), "TBCHT10", "TBCTL10", "TBCHT4"))
+    End Sub
 End Class
