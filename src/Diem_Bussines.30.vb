@@ -95,10 +95,10 @@ Partial Public Class Diem_Bussines
         If Not dt_result.Columns.Contains("TBCHT10_lan1") Then
             dt_result.Columns.Add("TBCHT10_lan1", GetType(Double))
         End If
-        If Not dt_result.Columns.Contains("So_hoc_trinh") Then
+        If Not dt_result.Columns.Contains("So_hoc_trinh_lan1") Then
             dt_result.Columns.Add("So_hoc_trinh_lan1", GetType(Double))
         End If
-        If Not dt_result.Columns.Contains("So_hoc_trinh_tl") Then
+        If Not dt_result.Columns.Contains("So_hoc_trinh_tl_lan1") Then
             dt_result.Columns.Add("So_hoc_trinh_tl_lan1", GetType(Double))
         End If
 

@@ -92,10 +92,10 @@ Partial Public Class Diem_Bussines
         If dt.Columns.Contains("TBCHT10_lan1") = False Then
             dt.Columns.Add("TBCHT10_lan1", GetType(Double))
         End If
-        If dt.Columns.Contains("So_hoc_trinh") = False Then
+        If dt.Columns.Contains("So_hoc_trinh_lan1") = False Then
             dt.Columns.Add("So_hoc_trinh_lan1", GetType(Double))
         End If
-        If dt.Columns.Contains("So_hoc_trinh_tl") = False Then
+        If dt.Columns.Contains("So_hoc_trinh_tl_lan1") = False Then
             dt.Columns.Add("So_hoc_trinh_tl_lan1", GetType(Double))
         End If
 

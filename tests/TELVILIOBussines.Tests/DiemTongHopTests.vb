@@ -304,4 +304,14 @@ Public Class DiemTongHopTests
         TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET He_so_diem = 2 WHERE ID_mon = 100")
         Assert.Equal("8.04|8.04|3.4", Hang(New Diem_Bussines("DV", "10", 5).TongHopDiemTheoKy("10", 5, 1, NH), "TBCHT10", "TBCTL10", "TBCHT4"))
     End Sub
+    <Fact>
+    Public Sub ImprovementTranscriptsTakeAListThatAlreadyHasCreditColumns()
+        Dim sv = SinhVien(10, 11)
+        sv.Columns.Add("So_hoc_trinh", GetType(Double)) : sv.Columns.Add("So_hoc_trinh_tl", GetType(Double))
+        Dim d As New Diem_Bussines("DV", 0, 0, NH, "1", 5, sv)
+        For Each t In {d.TongHopDiemTinChiTichLuy_ThangDiem10_CaiThien(1, True), d.TongHopDiemTinChiTichLuy_ThangDiem4_CaiThien(1, True)}
+            ' SV11 first attempt: 5 credits sat, 2 accumulated (LY)
+            Assert.Equal("5|2|1.6", V(t, "11", "So_hoc_trinh_lan1") & "|" & V(t, "11", "So_hoc_trinh_tl_lan1") & "|" & V(t, "11", "TBCHT"))
+        Next
+    End Sub
 End Class
