@@ -3,6 +3,7 @@ Imports TELVILIO.DataAccess
 ''' <summary>Conduct (rèn luyện) marks of a student: per term, per year and whole course, with class and bonus.</summary>
 Public Class DiemRenLuyen_Bussines
     Private mID_sv As String = ""
+    Private mdsID_lop As String = ""
 
     Public Sub New()
     End Sub
@@ -11,8 +12,14 @@ Public Class DiemRenLuyen_Bussines
         mID_sv = ID_sv
     End Sub
 
+    ''' <summary>The students of a comma list of classes (ThongTu: the classes' regulation).</summary>
+    Public Sub New(ByVal dsID_lop As String, Optional ByVal ThongTu As String = "")
+        mdsID_lop = dsID_lop
+    End Sub
+
     ''' <summary>Rows ID_sv, Tong_diem, Xep_loai, Diem_thuong (Hoc_ky 0: whole year, Nam_hoc "": whole course).</summary>
-    Public Function TongHop_DiemRenLuyenKy(ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As DataTable
+    Public Function TongHop_DiemRenLuyenKy(ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, Optional ByVal ThongTu As String = "") As DataTable
+        If mdsID_lop <> "" Then Return (New DiemRenLuyen_DataAccess).TongHop_DiemRenLuyen_Lop(mdsID_lop, Hoc_ky, Nam_hoc)
         Return (New DiemRenLuyen_DataAccess).TongHop_DiemRenLuyen(mID_sv, Hoc_ky, Nam_hoc)
     End Function
 

@@ -21,7 +21,8 @@ CREATE TABLE STU_HoSoSinhVien (
     Dien_thoai NVARCHAR(20),
     Email NVARCHAR(100),
     Facebook NVARCHAR(100),
-    Ngay_nhap_hoc DATETIME
+    Ngay_nhap_hoc DATETIME,
+    Ho_dem NVARCHAR(80), Ten NVARCHAR(30), Trang_thai_hoc NVARCHAR(50)
 );
 
 CREATE TABLE STU_BaoHiem (
@@ -41,13 +42,15 @@ CREATE TABLE MARK_Diem (
     ID_diem INTEGER PRIMARY KEY AUTOINCREMENT,
     ID_dv NVARCHAR(10), ID_sv INT, ID_mon INT, ID_dt INT, ID_he INT,
     Hoc_ky INT, Nam_hoc NVARCHAR(20), Tinh_tich_luy BIT, Duyet BIT, ThongTu_QuyChe NVARCHAR(20),
-    Diem_thi FLOAT, Diem_so FLOAT, Diem_chu NVARCHAR(5)
+    Diem_thi FLOAT, Diem_so FLOAT, Diem_chu NVARCHAR(5),
+    TBCMH FLOAT
 );
 CREATE TABLE MARK_DiemThi (
     ID_diem_thi INTEGER PRIMARY KEY AUTOINCREMENT,
     ID_diem INT, Lan_thi INT, Diem_thi FLOAT, TBCMH FLOAT, Diem_chu NVARCHAR(5), Diem_so FLOAT,
     Ghi_chu NVARCHAR(20), Ghi_chu_thi NVARCHAR(50), Locked BIT, Locked_kt BIT,
-    Hoc_ky_thi INT, Nam_hoc_thi NVARCHAR(20), Ky_phu_thi INT, So_bao_danh NVARCHAR(20), So_phach NVARCHAR(20)
+    Hoc_ky_thi INT, Nam_hoc_thi NVARCHAR(20), Ky_phu_thi INT, So_bao_danh NVARCHAR(20), So_phach NVARCHAR(20),
+    ID_dot_thi INT
 );
 CREATE TABLE MARK_DiemThanhPhan (
     ID_diem_tp INTEGER PRIMARY KEY AUTOINCREMENT,
@@ -110,7 +113,8 @@ CREATE TABLE MARK_TongHopDiemKy (
 CREATE TABLE MARK_TongHopDiemNam (ID_sv INT, Nam_hoc NVARCHAR(20), ID_xep_loai INT, TBCHT_KY1 FLOAT, TBCHT_KY_Max FLOAT);
 CREATE TABLE MARK_XetLenLop (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Lan_canh_bao INT, Lan_canh_bao_hd INT, Thoi_hoc BIT, Ly_do NVARCHAR(500));
 CREATE TABLE MARK_DiemRenLuyen (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Tong_diem FLOAT);
-CREATE TABLE MARK_XepLoaiRenLuyen (Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Diem_thuong FLOAT);
+CREATE TABLE MARK_XepLoaiRenLuyen (Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Diem_thuong FLOAT,
+    ID_xep_loai INT);
 CREATE TABLE STU_KyLuat (ID_sv INT, Hoc_vu BIT, Muc_xu_ly INT, Ngay_ky_luat DATETIME);
 CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ky_dang_ky INT, So_tin_chi FLOAT);
 -- PhanLoaiHocBong_Bussines, XetTotNghiep_LanXet_Bussines, DanhSachTraBangTotNghiep_Bussines
@@ -496,3 +500,6 @@ CREATE TABLE STU_SinhVienNgoaiNgu (ID_sv INT PRIMARY KEY, Ma_sv_doi_tac NVARCHAR
     Ngay_nop_chung_chi DATETIME, Ghichu_Diem_Ielts NVARCHAR(200), Noi_cap_chung_chi NVARCHAR(200), Don_vi_cap_chung_chi NVARCHAR(200));
 CREATE TABLE STU_DiemNgoaiNgu (ID_sv INT, ID_loai_ngoai_ngu INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Nghe FLOAT, Doc FLOAT, Viet FLOAT, Noi FLOAT, Toan_hoc FLOAT, Tong_diem FLOAT,
     Xep_loai NVARCHAR(20), Ghi_chu NVARCHAR(200), UNIQUE (ID_sv, ID_loai_ngoai_ngu, Hoc_ky, Nam_hoc));
+
+-- TongHopDiem_Bussines
+CREATE TABLE MARK_TongHopDiemToanKhoa (ID_sv INT, ID_dt INT, Ky_thus NVARCHAR(50), ID_xep_loai INT, TBCHT_KY1 FLOAT, TBCHT_KY_Max FLOAT, So_hoc_trinh_tl FLOAT);

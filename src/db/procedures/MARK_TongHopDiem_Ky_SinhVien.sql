@@ -1,0 +1,10 @@
+DELETE FROM MARK_TongHopDiemKy WHERE ID_sv = @ID_sv AND Hoc_ky = @Hoc_ky AND Nam_hoc = @Nam_hoc AND IFNULL(Ky_dang_ky, 0) = 0;
+WITH t AS (SELECT t.*, ct.So_hoc_trinh AS TC FROM MARK_Diem d JOIN PLAN_ChuongTrinhDaoTaoChiTiet ct ON ct.ID_dt = d.ID_dt AND ct.ID_mon = d.ID_mon
+           JOIN MARK_DiemThi t ON t.ID_diem = d.ID_diem AND t.Hoc_ky_thi = @Hoc_ky AND t.Nam_hoc_thi = @Nam_hoc AND (@Ky_phu OR IFNULL(t.Ky_phu_thi, 0) = 0)
+           WHERE d.ID_sv = @ID_sv AND d.ID_dt = @ID_dt AND IFNULL(ct.Khong_tinh_TBCHT, 0) = 0
+             AND (@KhongTinhDiemHocLaiLan1 = 0 OR (d.Hoc_ky = @Hoc_ky AND d.Nam_hoc = @Nam_hoc))),
+m AS (SELECT ID_diem, MAX(TC) AS TC, MAX(Diem_so) AS DMax, (SELECT Diem_so FROM t t1 WHERE t1.ID_diem = t.ID_diem ORDER BY Lan_thi, ID_diem_thi LIMIT 1) AS D1 FROM t GROUP BY ID_diem),
+a AS (SELECT ROUND(SUM(D1 * TC) / SUM(TC), 2) AS K1, ROUND(SUM(DMax * TC) / SUM(TC), 2) AS KMax, SUM(CASE WHEN DMax > 0 THEN TC ELSE 0 END) AS TL FROM m HAVING COUNT(*) > 0)
+INSERT INTO MARK_TongHopDiemKy (ID_sv, Hoc_ky, Nam_hoc, Ky_dang_ky, ID_xep_loai, TBCHT_KY1, TBCHT_KY_Max, So_hoc_trinh_tl)
+SELECT @ID_sv, @Hoc_ky, @Nam_hoc, 0, (SELECT x.ID_xep_loai FROM MARK_XepLoaiHocTap x WHERE x.Thang_diem = 4 AND a.KMax >= x.Tu_diem ORDER BY x.Tu_diem DESC LIMIT 1), K1, KMax, TL FROM a;
+SELECT changes();
