@@ -64,6 +64,7 @@ Public Class HocBong
         ' Loaded once per instance. Its row order sets the priority in Get_ID_hoc_bong, because
         ' the first matching category wins.
         mdtXepLoaiHocBong = Connect.SelectTable("Select * FROM STU_XepLoaiHocBong")
+        mdtRangBuoc = dal.LoadRangBuoc()
     End Sub
 
     Public Function LoadDanhSachSinhVien(ByVal ID_he As Integer, ByVal ID_khoa As Integer, ByVal Khoa_hoc As Integer, ByVal ID_chuyen_nganh As Integer, ByVal ID_lop As Integer) As DataTable
@@ -222,10 +223,11 @@ Public Class HocBong
 
     Public Function SinhVien_TBCHK10_Query(ByVal ID_sv As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As DataTable
 
-        Dim prms(1) As SqlParameter
+        Dim prms(2) As SqlParameter
 
         prms(0) = New SqlParameter("@ID_sv", ID_sv)
         prms(1) = New SqlParameter("@Nam_hoc", Nam_hoc)
+        prms(2) = New SqlParameter("@Hoc_ky", Hoc_ky)
 
         Return Connect.SelectTableSP("MARK_Diem_Select_TBCHK_10", prms)
     End Function

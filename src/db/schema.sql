@@ -120,7 +120,7 @@ CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, N
 -- PhanLoaiHocBong_Bussines, XetTotNghiep_LanXet_Bussines, DanhSachTraBangTotNghiep_Bussines
 CREATE TABLE STU_XepLoaiHocBong (
     ID_xep_loai_hb INT PRIMARY KEY,
-    Xep_loai NVARCHAR(50)
+    Ten_xep_loai NVARCHAR(50)
 );
 
 CREATE TABLE STU_DoiTuongHocBong (
@@ -503,3 +503,7 @@ CREATE TABLE STU_DiemNgoaiNgu (ID_sv INT, ID_loai_ngoai_ngu INT, Hoc_ky INT, Nam
 
 -- TongHopDiem_Bussines
 CREATE TABLE MARK_TongHopDiemToanKhoa (ID_sv INT, ID_dt INT, Ky_thus NVARCHAR(50), ID_xep_loai INT, TBCHT_KY1 FLOAT, TBCHT_KY_Max FLOAT, So_hoc_trinh_tl FLOAT);
+
+-- HocBong
+CREATE TABLE STU_XepLoaiHocBong_RangBuoc (ID_xep_loai INT, FieldName NVARCHAR(50), Value FLOAT, ID_toan_tu INT);
+CREATE TABLE STU_DinhMucTienHocBong (PhanLoai INT, ID INT, ID_xep_loai_hb INT, Nam_hoc NVARCHAR(20), Hoc_ky INT, ID_khoa INT, So_tien INT);
