@@ -83,7 +83,7 @@ CREATE TABLE MARK_ThanhPhanThi (
 );
 CREATE TABLE MARK_ThanhPhanThi_Lop (
     ID_dv NVARCHAR(10), Hoc_ky INT, Nam_hoc NVARCHAR(20), ID_lop INT, ID_lop_tc INT, ID_mon INT, Ky_dang_ky INT,
-    ID_thanh_phan_thi INT, Ty_le FLOAT, Nhom INT, Ty_le_nhom FLOAT
+    ID_thanh_phan_thi INT, Ty_le FLOAT, Nhom INT, Ty_le_nhom FLOAT, Diem_toi_da FLOAT, DiemDatTu FLOAT, ThiLai_KeThuaDiemDat BIT
 );
 CREATE TABLE MARK_DiemQuyDoi (
     ID_xep_loai INT, Xep_loai NVARCHAR(50), Diem_chu NVARCHAR(5), Tu_diem FLOAT, Den_diem FLOAT,
@@ -104,14 +104,14 @@ CREATE TABLE PLAN_MonTuongDuong (ID_dt INT, ID_mon INT, ID_mon_tuong_duong1 INT,
 CREATE TABLE PLAN_ChuongTrinhDaoTao (ID_dt INT PRIMARY KEY, Ten_chuong_trinh NVARCHAR(200), So_hoc_trinh INT, So_ky_hoc INT, So_ky_toi_da INT);
 CREATE TABLE PLAN_ChuongTrinhDaoTaoChiTiet (
     ID_dt INT, ID_mon INT, STT_mon INT, Ky_thu INT, So_hoc_trinh FLOAT, He_so_diem FLOAT, Kien_thuc INT,
-    Nhom_tu_chon INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
+    Nhom_tu_chon INT, Nhom_tu_chon_chung INT, Tu_chon BIT, Khong_tinh_TBCHT BIT, Mon_tot_nghiep BIT, Mon_chuan_dau_ra BIT, ID_bm INT
 );
 CREATE TABLE HT_ThamSoHeThong (ID_nhom NVARCHAR(10), ID_tham_so NVARCHAR(100), Gia_tri NVARCHAR(100), Active INT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_TongHopDiemKy (
     ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ky_dang_ky INT, ID_xep_loai INT, TBCHT_KY1 FLOAT, TBCHT_KY_Max FLOAT, So_hoc_trinh_tl FLOAT
 );
 CREATE TABLE MARK_TongHopDiemNam (ID_sv INT, Nam_hoc NVARCHAR(20), ID_xep_loai INT, TBCHT_KY1 FLOAT, TBCHT_KY_Max FLOAT);
-CREATE TABLE MARK_XetLenLop (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Lan_canh_bao INT, Lan_canh_bao_hd INT, Thoi_hoc BIT, Ly_do NVARCHAR(500));
+CREATE TABLE MARK_XetLenLop (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Muc_canh_bao_ky INT, Lan_canh_bao INT, Lan_canh_bao_hd INT, Thoi_hoc BIT, Ly_do NVARCHAR(500));
 CREATE TABLE MARK_DiemRenLuyen (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Tong_diem FLOAT);
 CREATE TABLE MARK_XepLoaiRenLuyen (Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Diem_thuong FLOAT,
     ID_xep_loai INT);
@@ -507,3 +507,10 @@ CREATE TABLE MARK_TongHopDiemToanKhoa (ID_sv INT, ID_dt INT, Ky_thus NVARCHAR(50
 -- HocBong
 CREATE TABLE STU_XepLoaiHocBong_RangBuoc (ID_xep_loai INT, FieldName NVARCHAR(50), Value FLOAT, ID_toan_tu INT);
 CREATE TABLE STU_DinhMucTienHocBong (PhanLoai INT, ID INT, ID_xep_loai_hb INT, Nam_hoc NVARCHAR(20), Hoc_ky INT, ID_khoa INT, So_tien INT);
+CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ky_dang_ky INT, So_tin_chi FLOAT, No_hoc_phi BIT);
+CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChon (ID_dt INT, Nhom_tu_chon INT, So_mon_tu_chon INT, So_mon_dang_ky INT, So_tin_chi_tu_chon FLOAT);
+CREATE TABLE PLAN_MonThayThe (ID_dt INT, ID_mon INT, ID_mon_thay_the INT);
+CREATE TABLE Mark_HocPhanMien (ID_sv INT, ID_mon INT, ID_dt INT);
+CREATE TABLE MARK_XetTotNghiepDangKy (ID_sv INT, Dot_xet NVARCHAR(50));
+CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT);
+CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chuyen INT, ID_diem_chuyen INT);
