@@ -22,7 +22,8 @@ CREATE TABLE STU_HoSoSinhVien (
     Email NVARCHAR(100),
     Facebook NVARCHAR(100),
     Ngay_nhap_hoc DATETIME,
-    Ho_dem NVARCHAR(80), Ten NVARCHAR(30), Trang_thai_hoc NVARCHAR(50)
+    Ho_dem NVARCHAR(80), Ten NVARCHAR(30), Trang_thai_hoc NVARCHAR(50),
+    ID_gioi_tinh INT, Dan_toc NVARCHAR(50), Ma_tinh NVARCHAR(10)
 );
 
 CREATE TABLE STU_BaoHiem (
@@ -93,7 +94,7 @@ CREATE TABLE MARK_XepLoaiHocTap (ID_xep_loai INT, Xep_loai NVARCHAR(50), Tu_diem
 CREATE TABLE MARK_XepLoaiChungChi (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_XepHangHocLuc (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT);
 CREATE TABLE MARK_XepHangNamDaoTao (ID_xep_hang INT, Nam_thu INT, Tu_tin_chi FLOAT, Den_tin_chi FLOAT);
-CREATE TABLE MARK_XepHangTotNghiep (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Thang_diem INT);
+CREATE TABLE MARK_XepHangTotNghiep (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Thang_diem INT, Xep_hang_En NVARCHAR(50));
 CREATE TABLE MARK_DiemKyHieu (Ky_hieu NVARCHAR(10), Ten_ky_hieu NVARCHAR(100), Diem_thuong FLOAT);
 CREATE TABLE MARK_DiemKyHieuThanhPhan (Id INT, GhiChu NVARCHAR(200));
 CREATE TABLE MARK_MonHoc (
@@ -156,7 +157,11 @@ CREATE TABLE MARK_XetTotNghiep (
     ID_sv INT,
     ID_he INT,
     Nam_hoc NVARCHAR(20),
-    Lan_xet INT
+    Lan_xet INT,
+    Lock BIT DEFAULT 0, So_bang NVARCHAR(20), TBCHT FLOAT, TBCHT10 FLOAT, PhanTram_ThiLai FLOAT, ID_xep_loai INT, Xep_hang NVARCHAR(50),
+    So_hieu NVARCHAR(50), So_vao_so NVARCHAR(50), So_QD NVARCHAR(50), Ngay_QD DATETIME, No_GDTC NVARCHAR(5), No_GDQP NVARCHAR(5), No_TH NVARCHAR(5), No_NN NVARCHAR(5),
+    Tin_chi_bat_buoc FLOAT, Tin_chi_tu_chon_thieu FLOAT, Tin_chi_da_tich_luy FLOAT, Thong_tin_tin_chi_hoc_phan NVARCHAR(1000), Ky_thieu_tin_chi_tu_chon NVARCHAR(200),
+    Ly_do NVARCHAR(2000), Ly_do_chi_tiet NVARCHAR(4000), Dat_tot_nghiep BIT
 );
 
 -- DanhSachHoiDong, DanhSachHoiDongDeCuong, DanhSachHoiDongPhanBien, DanhSachHoiThaoCapKhoa, DanhSachHoiThaoCapTruong,
@@ -383,7 +388,7 @@ CREATE TABLE TS_ChiTieuNganh (ID_chi_tieu INTEGER PRIMARY KEY, ID_nganh INT, Nam
 CREATE TABLE TS_ChiTieuTuyenSinh (
     Id_chi_tieu INTEGER PRIMARY KEY, Thac_si BIT, Nam_tuyen_sinh INT, ID_nganh INT, Chi_tieu INT, Ghi_chu NVARCHAR(200)
 );
-CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100));
+CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100), Ten_he_En NVARCHAR(100));
 CREATE TABLE STU_DanhSach (ID_sv INT, ID_lop INT);
 CREATE TABLE STU_GiayTo (ID_giay_to INTEGER PRIMARY KEY, Ma_giay_to NVARCHAR(20), Ten_giay_to NVARCHAR(200), Phai_nop BIT);
 CREATE TABLE STU_GiayToNamHe (
@@ -413,7 +418,7 @@ CREATE TABLE STU_HoiThao (ID_hoi_thao INTEGER PRIMARY KEY, ID_sv INT, Ten_hoi_th
 CREATE TABLE STU_TongHopDiemBaoVeDeTai (ID_sv INT, ID_dt INT, Loai NVARCHAR(10), So_danh_gia INT, Diem FLOAT);
 CREATE TABLE STU_XetBaoVeCoSo_TongHop (ID_sv INT, ID_dt INT, Loai NVARCHAR(10), Diem FLOAT, UNIQUE (ID_sv, Loai));
 -- DanhSachThiSinh_Bussines (entrance-exam candidates and exam organisation)
-CREATE TABLE STU_ChuyenNganh (ID_chuyen_nganh INT PRIMARY KEY, Chuyen_nganh NVARCHAR(200));
+CREATE TABLE STU_ChuyenNganh (ID_chuyen_nganh INT PRIMARY KEY, Chuyen_nganh NVARCHAR(200), Chuyen_nganh_En NVARCHAR(200), ID_nganh INT);
 CREATE TABLE STU_Tinh (Ma_tinh NVARCHAR(10) PRIMARY KEY, Ten_tinh NVARCHAR(100));
 CREATE TABLE STU_Huyen (Ma_huyen NVARCHAR(10) PRIMARY KEY, Ten_huyen NVARCHAR(100));
 CREATE TABLE TS_DiaDiemThi (ID_dia_diem_thi INT PRIMARY KEY, Ten_dia_diem_thi NVARCHAR(200));
@@ -513,3 +518,17 @@ CREATE TABLE Mark_HocPhanMien (ID_sv INT, ID_mon INT, ID_dt INT);
 CREATE TABLE MARK_XetTotNghiepDangKy (ID_sv INT, Dot_xet NVARCHAR(50));
 CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT);
 CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chuyen INT, ID_diem_chuyen INT);
+
+-- DanhSachXetTotNghiep_Bussines
+CREATE TABLE MARK_XetTotNghiep_Nganh2 (ID_sv INT, ID_he INT, Nam_hoc NVARCHAR(20), Lan_xet INT,
+    Lock BIT DEFAULT 0, So_bang NVARCHAR(20), TBCHT FLOAT, TBCHT10 FLOAT, PhanTram_ThiLai FLOAT, ID_xep_loai INT, Xep_hang NVARCHAR(50),
+    So_hieu NVARCHAR(50), So_vao_so NVARCHAR(50), So_QD NVARCHAR(50), Ngay_QD DATETIME, No_GDTC NVARCHAR(5), No_GDQP NVARCHAR(5), No_TH NVARCHAR(5), No_NN NVARCHAR(5),
+    Tin_chi_bat_buoc FLOAT, Tin_chi_tu_chon_thieu FLOAT, Tin_chi_da_tich_luy FLOAT, Thong_tin_tin_chi_hoc_phan NVARCHAR(1000), Ky_thieu_tin_chi_tu_chon NVARCHAR(200),
+    Ly_do NVARCHAR(2000), Ly_do_chi_tiet NVARCHAR(4000), Dat_tot_nghiep BIT
+);
+CREATE TABLE STU_Khoa (ID_khoa INT PRIMARY KEY, Ten_khoa NVARCHAR(200));
+CREATE TABLE STU_Nganh (ID_nganh INT PRIMARY KEY, Ten_nganh NVARCHAR(200), Ten_nganh_En NVARCHAR(200));
+CREATE TABLE dmLoaiChungChiSinhVien (ID_chung_chi INT PRIMARY KEY, Loai_chung_chi NVARCHAR(100));
+CREATE TABLE PLAN_ChungChiChuongTrinh (ID_dt INT, ID_chung_chi INT);
+CREATE TABLE STU_ChungChiSinhVien (ID_sv INT, ID_chung_chi INT);
+CREATE TABLE STU_NoKhac (ID_sv INT, Ly_do NVARCHAR(500));
