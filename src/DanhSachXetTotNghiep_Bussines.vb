@@ -383,10 +383,10 @@ Public Class DanhSachXetTotNghiep_Bussines
             Dim No_NN As String = "0"
             Dim No_CC As String = "0"
 
-            ' A student found in this table gets the "Không ĐK xét TN" reason, and no match adds
-            ' nothing. The filter wraps ID_sv in single quotes, so the match is done as text.
+            ' A student missing from this table (not registered) gets the "Không ĐK xét TN" reason, and a registered
+            ' student gets nothing. The filter wraps ID_sv in single quotes, so the match is done as text.
             dtDK_XetTotNghiep.DefaultView.RowFilter = "ID_SV='" & dtTinChiTichLuy.Rows(i)("ID_sv").ToString & "'"
-            If dtDK_XetTotNghiep.DefaultView.Count > 0 Then
+            If dtDK_XetTotNghiep.DefaultView.Count = 0 Then
                 If LyDo_chitiet = "" Then
                     LyDo_chitiet = "Không ĐK xét TN"
                 Else
@@ -519,8 +519,8 @@ Public Class DanhSachXetTotNghiep_Bussines
             ObjTELVILIODanhSachXetTotNghiep.No_NN = No_NN
             ObjTELVILIODanhSachXetTotNghiep.Tin_chi_bat_buoc = IIf(dtTinChiTichLuy.Rows(i)("Tin_chi_bat_buoc").ToString = "", 0, dtTinChiTichLuy.Rows(i)("Tin_chi_bat_buoc"))
             ObjTELVILIODanhSachXetTotNghiep.Tin_chi_tu_chon_thieu = IIf(dtTinChiTichLuy.Rows(i)("Tin_chi_tu_chon_thieu").ToString = "", 0, dtTinChiTichLuy.Rows(i)("Tin_chi_tu_chon_thieu"))
-            ' Accumulated credits come from So_hoc_trinh, and an empty value is stored as 0.
-            ObjTELVILIODanhSachXetTotNghiep.Tin_chi_da_tich_luy = IIf(dtTinChiTichLuy.Rows(i)("So_hoc_trinh").ToString = "", 0, dtTinChiTichLuy.Rows(i)("So_hoc_trinh"))
+            ' Accumulated credits come from So_hoc_trinh_tl, and an empty value is stored as 0.
+            ObjTELVILIODanhSachXetTotNghiep.Tin_chi_da_tich_luy = IIf(dtTinChiTichLuy.Rows(i)("So_hoc_trinh_tl").ToString = "", 0, dtTinChiTichLuy.Rows(i)("So_hoc_trinh_tl"))
             ObjTELVILIODanhSachXetTotNghiep.Thong_tin_tin_chi_hoc_phan = dtTinChiTichLuy.Rows(i)("Thong_tin_tin_chi_hoc_phan").ToString
             ObjTELVILIODanhSachXetTotNghiep.Ky_thieu_tin_chi_tu_chon = dtTinChiTichLuy.Rows(i)("Ky_thieu_tin_chi_tu_chon").ToString
 
@@ -590,7 +590,7 @@ Public Class DanhSachXetTotNghiep_Bussines
             Dim No_CC As String = "0"
 
             dtDK_XetTotNghiep.DefaultView.RowFilter = "ID_SV='" & dtTinChiTichLuy.Rows(i)("ID_sv").ToString & "'"
-            If dtDK_XetTotNghiep.DefaultView.Count > 0 Then
+            If dtDK_XetTotNghiep.DefaultView.Count = 0 Then
                 If LyDo_chitiet = "" Then
                     LyDo_chitiet = "Không ĐK xét TN"
                 Else
@@ -752,40 +752,38 @@ Public Class DanhSachXetTotNghiep_Bussines
     End Sub
     ''' <summary>
     ''' Gives consecutive diploma numbers starting at Tu_so, where row i gets Tu_so + i. For
-    ''' example, Tu_so 120 with three rows writes 120, 121 and 122. Rows are read from dv.Table by
-    ''' position, so numbering follows the table's row order, while dv.Count sets how many rows are
-    ''' numbered.
+    ''' example, Tu_so 120 with three rows writes 120, 121 and 122, in the view's order.
     ''' </summary>
     Public Sub CapNhat_TELVILIOSoVB(ByVal dv As DataView, ByVal Tu_so As Integer)
         For i = 0 To dv.Count - 1
             Dim objDanhSachXetTotNghiep As New TELVILIODanhSachXetTotNghiep
-            objDanhSachXetTotNghiep.ID_sv = dv.Table.Rows(i)("ID_sv")
-            objDanhSachXetTotNghiep.Lan_thu = dv.Table.Rows(i)("Lan_thu")
+            objDanhSachXetTotNghiep.ID_sv = dv(i)("ID_sv")
+            objDanhSachXetTotNghiep.Lan_thu = dv(i)("Lan_thu")
             objDanhSachXetTotNghiep.So_bang = i + Tu_so
-            objDanhSachXetTotNghiep.TBCHT = dv.Table.Rows(i)("TBCHT")
-            objDanhSachXetTotNghiep.ID_xep_loai = dv.Table.Rows(i)("ID_xep_loai")
-            objDanhSachXetTotNghiep.Nam_hoc = dv.Table.Rows(i)("Nam_hoc")
+            objDanhSachXetTotNghiep.TBCHT = dv(i)("TBCHT")
+            objDanhSachXetTotNghiep.ID_xep_loai = dv(i)("ID_xep_loai")
+            objDanhSachXetTotNghiep.Nam_hoc = dv(i)("Nam_hoc")
 
             ' Only ID_sv, Lan_thu, So_bang, TBCHT, ID_xep_loai and Nam_hoc are filled. Other
             ' fields keep the defaults of a new TELVILIODanhSachXetTotNghiep.
-            CapNhat_TELVILIODanhSachXetTotNghiep(objDanhSachXetTotNghiep, dv.Table.Rows(i)("ID_SV"))
+            CapNhat_TELVILIODanhSachXetTotNghiep(objDanhSachXetTotNghiep, dv(i)("ID_SV"))
         Next
     End Sub
     ''' <summary>
     ''' Lists ID_sv, So_bang and Nam_hoc for the loaded records of one academic year. So_bang is
-    ''' kept as text.
+    ''' a number (0 when not yet numbered), so getDenSo_VB can compare it with numbers.
     ''' </summary>
     Private Function dtTELVILIODanhSachXetTotNghiep_lapVB(ByVal Nam_hoc As String) As DataTable
         Dim dtLapVB As New DataTable
         dtLapVB.Columns.Add("ID_sv", GetType(String))
-        dtLapVB.Columns.Add("So_bang", GetType(String))
+        dtLapVB.Columns.Add("So_bang", GetType(Integer))
         dtLapVB.Columns.Add("Nam_hoc", GetType(String))
         For i As Integer = 0 To arrDanhSachXetTotNghiep.Count - 1
             If CType(arrDanhSachXetTotNghiep(i), TELVILIODanhSachXetTotNghiep).Nam_hoc = Nam_hoc Then
                 Dim drTELVILIODanhSachXetTotNghiep As DataRow
                 drTELVILIODanhSachXetTotNghiep = dtLapVB.NewRow()
                 drTELVILIODanhSachXetTotNghiep("ID_sv") = CType(arrDanhSachXetTotNghiep(i), TELVILIODanhSachXetTotNghiep).ID_sv
-                drTELVILIODanhSachXetTotNghiep("So_bang") = CType(arrDanhSachXetTotNghiep(i), TELVILIODanhSachXetTotNghiep).So_bang
+                drTELVILIODanhSachXetTotNghiep("So_bang") = Val(CType(arrDanhSachXetTotNghiep(i), TELVILIODanhSachXetTotNghiep).So_bang)
                 drTELVILIODanhSachXetTotNghiep("Nam_hoc") = CType(arrDanhSachXetTotNghiep(i), TELVILIODanhSachXetTotNghiep).Nam_hoc
                 dtLapVB.Rows.Add(drTELVILIODanhSachXetTotNghiep)
             End If
@@ -939,13 +937,12 @@ Public Class DanhSachXetTotNghiep_Bussines
         Return dv
     End Function
     ''' <summary>
-    ''' Returns Den_so = Tu_so + dv_main.Count, or -1 when any loaded record of Nam_hoc already
-    ''' holds a number from Tu_so to Den_so inclusive. For example, Tu_so 100 with 5 rows gives 105
-    ''' and checks 100 to 105. That is one wider than the 100 to 104 that CapNhat_TELVILIOSoVB would
-    ''' assign.
+    ''' Returns Den_so = Tu_so + dv_main.Count - 1, or -1 when any loaded record of Nam_hoc already
+    ''' holds a number from Tu_so to Den_so inclusive. For example, Tu_so 100 with 5 rows gives 104,
+    ''' the last number CapNhat_TELVILIOSoVB would assign.
     ''' </summary>
     Public Function getDenSo_VB(Tu_so As Integer, dv_main As DataView, Nam_hoc As String) As Integer
-        Dim Den_so As Integer = Tu_so + dv_main.Count
+        Dim Den_so As Integer = Tu_so + dv_main.Count - 1
         ' The check sees only the records loaded by the constructor, so numbers saved after that
         ' point are not counted.
         Dim dv As DataView = dtTELVILIODanhSachXetTotNghiep_lapVB(Nam_hoc).DefaultView
@@ -957,19 +954,19 @@ Public Class DanhSachXetTotNghiep_Bussines
         End If
     End Function
     ''' <summary>
-    ''' Numbers rows the same way as CapNhat_TELVILIOSoVB: row i of dv.Table gets Tu_so + i.
+    ''' Numbers rows the same way as CapNhat_TELVILIOSoVB: row i of the view gets Tu_so + i.
     ''' </summary>
     Public Sub CapNhat_TELVILIOSoVB1(ByVal dv As DataView, ByVal Tu_so As Integer)
         For i = 0 To dv.Count - 1
             Dim objDanhSachXetTotNghiep As New TELVILIODanhSachXetTotNghiep
-            objDanhSachXetTotNghiep.ID_sv = dv.Table.Rows(i)("ID_sv")
-            objDanhSachXetTotNghiep.Lan_thu = dv.Table.Rows(i)("Lan_thu")
+            objDanhSachXetTotNghiep.ID_sv = dv(i)("ID_sv")
+            objDanhSachXetTotNghiep.Lan_thu = dv(i)("Lan_thu")
             objDanhSachXetTotNghiep.So_bang = i + Tu_so
-            objDanhSachXetTotNghiep.TBCHT = dv.Table.Rows(i)("TBCHT")
-            objDanhSachXetTotNghiep.ID_xep_loai = dv.Table.Rows(i)("ID_xep_loai")
-            objDanhSachXetTotNghiep.Nam_hoc = dv.Table.Rows(i)("Nam_hoc")
+            objDanhSachXetTotNghiep.TBCHT = dv(i)("TBCHT")
+            objDanhSachXetTotNghiep.ID_xep_loai = dv(i)("ID_xep_loai")
+            objDanhSachXetTotNghiep.Nam_hoc = dv(i)("Nam_hoc")
 
-            CapNhat_TELVILIODanhSachXetTotNghiep(objDanhSachXetTotNghiep, dv.Table.Rows(i)("ID_SV"))
+            CapNhat_TELVILIODanhSachXetTotNghiep(objDanhSachXetTotNghiep, dv(i)("ID_SV"))
 
         Next
     End Sub
@@ -1405,14 +1402,14 @@ Public Class DanhSachXetTotNghiep_Bussines
     Public Sub CapNhat_TELVILIOSoVB_Nganh2(ByVal dv As DataView, ByVal Tu_so As Integer)
         For i = 0 To dv.Count - 1
             Dim objDanhSachXetTotNghiep As New TELVILIODanhSachXetTotNghiep
-            objDanhSachXetTotNghiep.ID_sv = dv.Table.Rows(i)("ID_sv")
-            objDanhSachXetTotNghiep.Lan_thu = dv.Table.Rows(i)("Lan_thu")
+            objDanhSachXetTotNghiep.ID_sv = dv(i)("ID_sv")
+            objDanhSachXetTotNghiep.Lan_thu = dv(i)("Lan_thu")
             objDanhSachXetTotNghiep.So_bang = i + Tu_so
-            objDanhSachXetTotNghiep.TBCHT = dv.Table.Rows(i)("TBCHT")
-            objDanhSachXetTotNghiep.ID_xep_loai = dv.Table.Rows(i)("ID_xep_loai")
-            objDanhSachXetTotNghiep.Nam_hoc = dv.Table.Rows(i)("Nam_hoc")
+            objDanhSachXetTotNghiep.TBCHT = dv(i)("TBCHT")
+            objDanhSachXetTotNghiep.ID_xep_loai = dv(i)("ID_xep_loai")
+            objDanhSachXetTotNghiep.Nam_hoc = dv(i)("Nam_hoc")
 
-            CapNhat_TELVILIODanhSachXetTotNghiep_Nganh2(objDanhSachXetTotNghiep, dv.Table.Rows(i)("ID_SV"))
+            CapNhat_TELVILIODanhSachXetTotNghiep_Nganh2(objDanhSachXetTotNghiep, dv(i)("ID_SV"))
         Next
     End Sub
     Private Function CapNhat_TELVILIODanhSachXetTotNghiep_Nganh2(ByVal objDanhSachXetTotNghiep As TELVILIODanhSachXetTotNghiep, ByVal ID_sv As String) As Integer

@@ -133,7 +133,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function ThemMoi_DanhSachXetTotNghiep_Import(ByVal obj As TELVILIODanhSachXetTotNghiep) As Integer
-            Return Connect.ExecuteSP("MARK_XetTotNghiep_Import", P_TotNghiep(obj, obj.ID_sv))
+            Return CInt(Connect.SelectTableSP("MARK_XetTotNghiep_Import", P_TotNghiep(obj, obj.ID_sv)).Rows(0)(0))
         End Function
 
         Public Function CapNhat_DanhSachXetTotNghiep(ByVal obj As TELVILIODanhSachXetTotNghiep, ByVal ID_sv As String) As Integer
