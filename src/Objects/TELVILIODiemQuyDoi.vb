@@ -58,5 +58,10 @@ Namespace Global.TELVILIO.Objects
             Dim b = mList.Where(If(Cua(ThongTu_QuyChe), Function(x) True)).OrderBy(Function(x) x.Tu_diem).FirstOrDefault()
             Return If(b Is Nothing, "", b.Diem_chu)
         End Function
+
+        ''' <summary>Whether a letter grade (e.g. B+) is an accumulating band.</summary>
+        Public Function TichLuy(ByVal Diem_chu As String, Optional ByVal ThongTu_QuyChe As String = "") As Boolean
+            Return mList.Where(If(Cua(ThongTu_QuyChe), Function(x) True)).Any(Function(x) x.Diem_chu = Diem_chu.Trim AndAlso x.Tich_luy)
+        End Function
     End Class
 End Namespace

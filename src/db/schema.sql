@@ -516,7 +516,8 @@ CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChon (ID_dt INT, Nhom_tu_chon INT, So_m
 CREATE TABLE PLAN_MonThayThe (ID_dt INT, ID_mon INT, ID_mon_thay_the INT);
 CREATE TABLE Mark_HocPhanMien (ID_sv INT, ID_mon INT, ID_dt INT);
 CREATE TABLE MARK_XetTotNghiepDangKy (ID_sv INT, Dot_xet NVARCHAR(50));
-CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT);
+CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT,
+    ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chuyen INT, ID_diem_chuyen INT);
 
 -- DanhSachXetTotNghiep_Bussines
