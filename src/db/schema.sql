@@ -308,7 +308,7 @@ CREATE TABLE TS_ChiTieuNganh (ID_chi_tieu INTEGER PRIMARY KEY, ID_nganh INT, Nam
 CREATE TABLE TS_ChiTieuTuyenSinh (
     Id_chi_tieu INTEGER PRIMARY KEY, Thac_si BIT, Nam_tuyen_sinh INT, ID_nganh INT, Chi_tieu INT, Ghi_chu NVARCHAR(200)
 );
-CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100), Ten_he_En NVARCHAR(100));
+CREATE TABLE dmHe (ID_he INT PRIMARY KEY, Ten_he NVARCHAR(100));
 CREATE TABLE STU_DanhSach (ID_sv INT, ID_lop INT);
 CREATE TABLE STU_GiayTo (ID_giay_to INTEGER PRIMARY KEY, Ma_giay_to NVARCHAR(20), Ten_giay_to NVARCHAR(200), Phai_nop BIT);
 CREATE TABLE STU_GiayToNamHe (
@@ -338,7 +338,7 @@ CREATE TABLE STU_HoiThao (ID_hoi_thao INTEGER PRIMARY KEY, ID_sv INT, Ten_hoi_th
 CREATE TABLE STU_TongHopDiemBaoVeDeTai (ID_sv INT, ID_dt INT, Loai NVARCHAR(10), So_danh_gia INT, Diem FLOAT);
 CREATE TABLE STU_XetBaoVeCoSo_TongHop (ID_sv INT, ID_dt INT, Loai NVARCHAR(10), Diem FLOAT, UNIQUE (ID_sv, Loai));
 -- DanhSachThiSinh_Bussines (entrance-exam candidates and exam organisation)
-CREATE TABLE STU_ChuyenNganh (ID_chuyen_nganh INT PRIMARY KEY, Chuyen_nganh NVARCHAR(200), Chuyen_nganh_En NVARCHAR(200), ID_nganh INT);
+CREATE TABLE STU_ChuyenNganh (ID_chuyen_nganh INT PRIMARY KEY, Chuyen_nganh NVARCHAR(200));
 CREATE TABLE STU_Tinh (Ma_tinh NVARCHAR(10) PRIMARY KEY, Ten_tinh NVARCHAR(100));
 CREATE TABLE STU_Huyen (Ma_huyen NVARCHAR(10) PRIMARY KEY, Ten_huyen NVARCHAR(100));
 CREATE TABLE TS_DiaDiemThi (ID_dia_diem_thi INT PRIMARY KEY, Ten_dia_diem_thi NVARCHAR(200));
@@ -529,6 +529,8 @@ CREATE TABLE MARK_XetTotNghiep_Nganh2 (ID_sv INT, ID_he INT, Nam_hoc NVARCHAR(20
 );
 CREATE TABLE STU_Khoa (ID_khoa INT PRIMARY KEY, Ten_khoa NVARCHAR(200));
 CREATE TABLE STU_Nganh (ID_nganh INT PRIMARY KEY, Ten_nganh NVARCHAR(200), Ten_nganh_En NVARCHAR(200));
+CREATE TABLE STU_ChuyenNganh_Nganh (ID_chuyen_nganh INT PRIMARY KEY, ID_nganh INT, Chuyen_nganh_En NVARCHAR(200));
+CREATE TABLE dmHe_TiengAnh (ID_he INT PRIMARY KEY, Ten_he_En NVARCHAR(100));
 CREATE TABLE dmLoaiChungChiSinhVien (ID_chung_chi INT PRIMARY KEY, Loai_chung_chi NVARCHAR(100));
 CREATE TABLE PLAN_ChungChiChuongTrinh (ID_dt INT, ID_chung_chi INT);
 CREATE TABLE STU_ChungChiSinhVien (ID_sv INT, ID_chung_chi INT);

@@ -7,7 +7,7 @@ Public Class DanhSachThiSinhTests
         Dim db As New TestDb()
         Dim cols As String = "ID_thi_sinh, Ma_ho_so, Ho_ten, Ho_dem, Ten, Ngay_sinh, ID_gioi_tinh, ID_chuyen_nganh, ID_dot_tuyen, Nhom_nganh_thi, KhongDu_DKDT, Ly_do_KhongDuDieuKien_DuThi, Ma_tinh_tt, ID_dia_diem_thi"
         TestDb.Run("INSERT INTO TS_DotTuyen VALUES (1, 2026, 2, 1)",
-                   "INSERT INTO STU_ChuyenNganh (ID_chuyen_nganh, Chuyen_nganh) VALUES (7, 'Toan ung dung'), (8, 'Tin hoc')",
+                   "INSERT INTO STU_ChuyenNganh VALUES (7, 'Toan ung dung'), (8, 'Tin hoc')",
                    "INSERT INTO STU_Tinh VALUES ('01', 'Ha Noi')", "INSERT INTO TS_DiaDiemThi VALUES (3, 'Co so 1')",
                    "INSERT INTO TS_DanhSachThiSinh (" & cols & ") VALUES " &
                    "(101, 'HS9', 'Vu Van Binh', 'Vu Van', 'Binh', '2000-01-02', 0, 7, 1, 1, 0, NULL, '01', 3), " &

@@ -4,7 +4,7 @@ Imports TELVILIO.Objects
 Public Class GiayToTests
     Public Sub New()
         Dim db As New TestDb()
-        TestDb.Run("INSERT INTO dmHe (ID_he, Ten_he) VALUES (1, 'Chinh quy'), (2, 'Lien thong')",
+        TestDb.Run("INSERT INTO dmHe VALUES (1, 'Chinh quy'), (2, 'Lien thong')",
                    "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he) VALUES (1, 'K66A', 1), (2, 'K66B', 1)",
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, Ngay_sinh, ID_lop, Nam_nhap_hoc, ID_doi_tuong_TS) VALUES (10, 'SV10', 'An', '2007-01-02', 1, 2025, 1), (11, 'SV11', 'Binh', NULL, 1, 2025, 2), (12, 'SV12', 'Chi', NULL, 2, 2025, 1)",
                    "INSERT INTO STU_DanhSach VALUES (10, 1), (11, 1)",

@@ -4,7 +4,7 @@ Imports TELVILIO.Objects
 Public Class GoiNhapHocTests
     Public Sub New()
         Dim db As New TestDb()
-        TestDb.Run("INSERT INTO dmHe (ID_he, Ten_he) VALUES (1, 'Chinh quy'), (2, 'Lien thong')",
+        TestDb.Run("INSERT INTO dmHe VALUES (1, 'Chinh quy'), (2, 'Lien thong')",
                    "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he) VALUES (1, 'K66A', 1), (2, 'K66B', 1), (3, 'K65A', 1)",
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, Nam_nhap_hoc, ID_he, Noi_tinh, Dien_thoai, Email, Facebook, Ngay_nhap_hoc) VALUES " &
                    "(10, 'SV10', 'An', 2025, 1, 1, '0901', '', NULL, '2025-09-05'), (11, 'SV11', 'Binh', 2025, 1, 0, NULL, 'b@x.vn', NULL, NULL), " &

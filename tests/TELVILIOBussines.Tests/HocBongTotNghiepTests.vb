@@ -4,7 +4,7 @@ Imports TELVILIO.Objects
 Public Class PhanLoaiHocBongTests
     Public Sub New()
         Dim db As New TestDb()
-        TestDb.Run("INSERT INTO dmHe (ID_he, Ten_he) VALUES (1, 'Dai hoc'), (2, 'Cao dang')",
+        TestDb.Run("INSERT INTO dmHe VALUES (1, 'Dai hoc'), (2, 'Cao dang')",
                    "INSERT INTO STU_XepLoaiHocBong VALUES (1, 'Xuat sac'), (2, 'Gioi')",
                    "INSERT INTO STU_DoiTuongHocBong VALUES (1, 'HSPT', 'Hoc sinh pho thong')")
     End Sub
