@@ -3,8 +3,7 @@ Imports TELVILIO.Objects
 
 Public Class TongHopDiem_Bussines
     ''' <summary>
-    ''' Entries are appended and never removed, and Tim_idx returns the first match, so the earliest
-    ''' entry for a student and subject is the one used.
+    ''' Holds the records of the last TongHop_MonChuaDat_SinhVien call; Tim_idx returns the first match.
     ''' </summary>
     Dim arrDiem As New ArrayList
     Sub New()
@@ -129,6 +128,7 @@ Public Class TongHopDiem_Bussines
                 dtSinhVien = dtSinhVien.DefaultView.ToTable()
             End If
             ' This must run before the loop because Tim_idx searches arrDiem.
+            arrDiem.Clear()
             addArrayDiemTongHopThieuDiem(dt)
             Dim dt2 As New DataTable
             dt2.Columns.Add("SL") : dt2.Columns.Add("Loai")

@@ -83,4 +83,12 @@ Public Class TongHopDiemTests
         dt = New TongHopDiem_Bussines().TongHop_MonChuaDat_SinhVien(2, NH, True, dtTongHop, "1", "0")
         Assert.Equal("1:12", J(dt, Function(r) r("ID_sv") & ":" & r("ID_mon")))
     End Sub
+
+    <Fact>
+    Public Sub ASecondCallOnTheSameObjectUsesItsOwnTerm()
+        Dim bus As New TongHopDiem_Bussines, dtTongHop As DataTable = Nothing
+        ' up to term 1 Binh has only the sitting noted L for subject 12; up to term 2 also the resit
+        Assert.Equal("Học lại", bus.TongHop_MonChuaDat_SinhVien(1, NH, False, dtTongHop, "1", "1").Select("ID_sv = 2 AND ID_mon = 12")(0)("Ghi_chu_no"))
+        Assert.Equal("Thi lần 2 sau HL lần 1", bus.TongHop_MonChuaDat_SinhVien(2, NH, False, dtTongHop, "1", "1").Select("ID_sv = 2 AND ID_mon = 12")(0)("Ghi_chu_no"))
+    End Sub
 End Class
