@@ -15,7 +15,7 @@ Public Class TongHopDiemTests
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, Ho_dem, Ten, ID_lop, Trang_thai_hoc) VALUES (1, 'SV1', 'Le An', 'Le', 'An', 1, 'Đang học'), (2, 'SV2', 'Vu Binh', 'Vu', 'Binh', 1, 'Bảo lưu')",
                    "INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (10, 'M10', 'Toan'), (11, 'M11', 'Ly'), (12, 'M12', 'Hoa')",
                    "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Kien_thuc) VALUES (5, 10, 1, 1, 3, 1), (5, 11, 2, 1, 2, 1), (5, 12, 1, 2, 4, 2)",
-                   "INSERT INTO MARK_XepLoaiHocTap VALUES (1, 'Gioi', 3.2, 3.6, 4), (2, 'Kha', 2.5, 3.2, 4), (3, 'Yeu', 0, 2.5, 4)",
+                   "INSERT INTO MARK_XepLoaiHocTap (ID_xep_loai, Xep_loai, Tu_diem, Den_diem, Thang_diem) VALUES (1, 'Gioi', 3.2, 3.6, 4), (2, 'Kha', 2.5, 3.2, 4), (3, 'Yeu', 0, 2.5, 4)",
                    "INSERT INTO MARK_Diem (ID_diem, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc) VALUES (1, 1, 10, 5, 1, '" & NH & "'), (2, 1, 11, 5, 1, '" & NH & "'), (3, 1, 12, 5, 2, '" & NH & "'), (4, 2, 10, 5, 1, '" & NH & "'), (5, 2, 12, 5, 1, '" & NH & "')",
                    "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Ghi_chu, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi, ID_dot_thi) VALUES " &
                    "(1, 1, 3, 3.5, 'F', 0, '', 1, '" & NH & "', 0, 6), (1, 2, 7, 7.2, 'B', 3, '', 1, '" & NH & "', 0, 7), (2, 1, 9, 9, 'A', 4, '', 1, '" & NH & "', 0, 6), " &

@@ -8,27 +8,27 @@ Friend Module TotNghiepData
     Friend Sub Tao()
         TestDb.Run("INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_dt, ID_he, ID_khoa, Khoa_hoc, ID_chuyen_nganh, Nien_khoa, ThongTu_QuyChe) VALUES (1, 'K60A', 7, 1, 2, 60, 3, '2024-2028', '')",
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, Ten, ID_lop, Ngay_sinh, ID_gioi_tinh, Dan_toc, Ma_tinh) VALUES (10, 'SV10', 'Trần Văn An', 'An', 1, '2006-03-05', 0, 'Kinh', 'HN'), (11, 'SV11', 'Lê Thị Bình', 'Bình', 1, '2006-11-20', 1, 'Tay', 'HN')",
-                   "INSERT INTO dmHe (ID_he, Ten_he) VALUES (1, 'Chính quy')", "INSERT INTO dmHe_TiengAnh VALUES (1, 'Full-time')", "INSERT INTO STU_Khoa VALUES (2, 'Khoa Toán')", "INSERT INTO STU_Tinh VALUES ('HN', 'Hà Nội')",
+                   "INSERT INTO dmHe (ID_he, Ten_he) VALUES (1, 'Chính quy')", "INSERT INTO dmHe_TiengAnh VALUES (1, 'Full-time')", "INSERT INTO STU_Khoa VALUES (2, 'Khoa Toán')", "INSERT INTO STU_Tinh (Ma_tinh, Ten_tinh) VALUES ('HN', 'Hà Nội')",
                    "INSERT INTO STU_Nganh VALUES (4, 'Toán học', 'Mathematics')", "INSERT INTO STU_ChuyenNganh (ID_chuyen_nganh, Chuyen_nganh) VALUES (3, 'Toán ứng dụng')", "INSERT INTO STU_ChuyenNganh_Nganh VALUES (3, 4, 'Applied mathematics')",
                    "INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (5, 'TOAN', 'Toan'), (6, 'LY', 'Ly')",
-                   "INSERT INTO PLAN_ChuongTrinhDaoTao VALUES (7, 'Toan', 5, 8, 12)",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, Ten_chuong_trinh, So_hoc_trinh, So_ky_hoc, So_ky_toi_da) VALUES (7, 'Toan', 5, 8, 12)",
                    "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Tu_chon) VALUES (7, 5, 1, 1, 3, 0), (7, 6, 2, 2, 2, 0)",
-                   "INSERT INTO MARK_XepHangTotNghiep VALUES (1, 'Xuất sắc', 3.6, 4.01, 4, 'Excellent'), (2, 'Giỏi', 3.2, 3.6, 4, 'Very good'), (3, 'Khá', 2.5, 3.2, 4, 'Good'), (4, 'Trung bình', 2, 2.5, 4, 'Average'), (5, 'Xuất sắc', 9, 10.01, 10, 'Excellent'), (6, 'Giỏi', 8, 9, 10, 'Very good')",
+                   "INSERT INTO MARK_XepHangTotNghiep (ID_xep_hang, Xep_hang, Tu_diem, Den_diem, Thang_diem, Xep_hang_En) VALUES (1, 'Xuất sắc', 3.6, 4.01, 4, 'Excellent'), (2, 'Giỏi', 3.2, 3.6, 4, 'Very good'), (3, 'Khá', 2.5, 3.2, 4, 'Good'), (4, 'Trung bình', 2, 2.5, 4, 'Average'), (5, 'Xuất sắc', 9, 10.01, 10, 'Excellent'), (6, 'Giỏi', 8, 9, 10, 'Very good')",
                    "INSERT INTO MARK_XepLoaiRenLuyen (Xep_loai, Tu_diem, Den_diem, Diem_thuong, ID_xep_loai) VALUES ('Tốt', 80, 90, 0, 2), ('Khá', 65, 80, 0, 3)",
-                   "INSERT INTO MARK_DiemRenLuyen VALUES (10, 1, '2024-2025', 85), (11, 1, '2024-2025', 70)",
+                   "INSERT INTO MARK_DiemRenLuyen (ID_sv, Hoc_ky, Nam_hoc, Tong_diem) VALUES (10, 1, '2024-2025', 85), (11, 1, '2024-2025', 70)",
                    "INSERT INTO HT_ThamSoHeThong (ID_nhom, ID_tham_so, Gia_tri, Active, ThongTu_QuyChe) VALUES ('12', 'LamTron_Diem_TongHop', '2', 1, ''), ('12', 'Lam_tron_TBCMH', '1', 1, ''), ('12', 'So_lan_thi_lai', '1', 1, '')",
-                   "INSERT INTO MARK_XetTotNghiepDangKy VALUES (10, '1'), (11, '1')",
+                   "INSERT INTO MARK_XetTotNghiepDangKy (ID_sv, Dot_xet) VALUES (10, '1'), (11, '1')",
                    "INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc, ThongTu_QuyChe) VALUES (1, 'P1', 10, 5, 7, 1, '2024-2025', ''), (2, 'P1', 10, 6, 7, 2, '2024-2025', ''), (3, 'P1', 11, 5, 7, 1, '2024-2025', ''), (4, 'P1', 11, 6, 7, 2, '2024-2025', '')",
                    "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES " &
                    "(1, 1, 9, 9, 'A', 4, 1, '2024-2025', 0), (2, 1, 8, 8, 'B+', 3.5, 2, '2024-2025', 0), (3, 1, 4.5, 4.5, 'D', 1, 1, '2024-2025', 0), (4, 1, 4.2, 4.2, 'D', 1, 2, '2024-2025', 0)")
         TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon, Ly_thuyet, Thuc_hanh) VALUES (8, 'GDTC1', 'The chat 1', 15, 15)",
                    "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Tu_chon, Khong_tinh_TBCHT) VALUES (7, 8, 3, 1, 1, 0, 1)",
-                   "INSERT INTO MARK_ChungChiMon VALUES (1, 8, '')",
+                   "INSERT INTO MARK_ChungChiMon (ID_chung_chi, ID_mon, ThongTu_QuyChe) VALUES (1, 8, '')",
                    "INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc, ThongTu_QuyChe) VALUES (7, 'P1', 10, 8, 7, 1, '2024-2025', ''), (8, 'P1', 11, 8, 7, 1, '2024-2025', '')",
                    "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES (7, 1, 8, 8, 'B+', 3.5, 1, '2024-2025', 0), (8, 1, 3, 3, 'F', 0, 1, '2024-2025', 0)",
-                   "INSERT INTO MARK_DiemQuyDoi VALUES (1, 'Kem', 'F', 0, 3.9, 0, 0, ''), (2, 'TB', 'D', 4, 5.4, 1, 1, ''), (3, 'Kha', 'B+', 5.5, 8.4, 1, 3.5, ''), (4, 'Gioi', 'A', 8.5, 10, 1, 4, '')",
-                   "INSERT INTO MARK_XepLoaiHocTap VALUES (1, 'Xuat sac', 3.6, 4.01, 4), (2, 'Gioi', 3.2, 3.6, 4), (3, 'Kha', 2.5, 3.2, 4), (4, 'Yeu', 0, 2.5, 4)",
-                   "INSERT INTO MARK_XepLoaiChungChi VALUES (1, 'Gioi', 8, 10.01, ''), (2, 'Kha', 6.5, 8, ''), (3, 'TB', 5, 6.5, '')")
+                   "INSERT INTO MARK_DiemQuyDoi (ID_xep_loai, Xep_loai, Diem_chu, Tu_diem, Den_diem, Tich_luy, Diem_so, ThongTu_QuyChe) VALUES (1, 'Kem', 'F', 0, 3.9, 0, 0, ''), (2, 'TB', 'D', 4, 5.4, 1, 1, ''), (3, 'Kha', 'B+', 5.5, 8.4, 1, 3.5, ''), (4, 'Gioi', 'A', 8.5, 10, 1, 4, '')",
+                   "INSERT INTO MARK_XepLoaiHocTap (ID_xep_loai, Xep_loai, Tu_diem, Den_diem, Thang_diem) VALUES (1, 'Xuat sac', 3.6, 4.01, 4), (2, 'Gioi', 3.2, 3.6, 4), (3, 'Kha', 2.5, 3.2, 4), (4, 'Yeu', 0, 2.5, 4)",
+                   "INSERT INTO MARK_XepLoaiChungChi (ID_xep_hang, Xep_hang, Tu_diem, Den_diem, ThongTu_QuyChe) VALUES (1, 'Gioi', 8, 10.01, ''), (2, 'Kha', 6.5, 8, ''), (3, 'TB', 5, 6.5, '')")
     End Sub
 
     ''' <summary>The class list a screen passes: selection, student, class and programme columns.</summary>
@@ -167,7 +167,7 @@ Public Class DanhSachXetTotNghiepTests
         End With
         Assert.Equal(0.0, CDbl(b.Mark_XetTotNghiep_ThongKe(1, 60, NH, 2).Rows(0)("PT_TN_lop")))
         Assert.Equal(2L, CLng(b.Mark_XetTotNghiep_ThongKe().Rows(0)("So_sv_lop")))
-        TestDb.Run("INSERT INTO MARK_XepHangTotNghiep VALUES (9, 'Giỏi', 8, 9, 10, 'Very good')")
+        TestDb.Run("INSERT INTO MARK_XepHangTotNghiep (ID_xep_hang, Xep_hang, Tu_diem, Den_diem, Thang_diem, Xep_hang_En) VALUES (9, 'Giỏi', 8, 9, 10, 'Very good')")
         Dim nc As DataTable = b.Mark_XetTotNghiep_ThongKe_NienChe(1, 60, NH, 1)
         Assert.Equal({50.0, 0, 0}, {CDbl(nc.Rows(0)("PT_TN_lop")), CDbl(nc.Rows(0)("SL6")), CDbl(nc.Rows(0)("SL9"))})
     End Sub
