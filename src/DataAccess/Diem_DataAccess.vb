@@ -24,15 +24,15 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_TELVILIODiem_TuongDuong(ByVal ID_sv As String) As DataTable
-            Return Connect.SelectTableSP("MARK_DiemTuongDuong_SinhVien", P("@ID_sv", ID_sv))
+            Return Connect.SelectTableSP("MARK_DiemTuongDuong", P("@ID_sv", ID_sv, "@dsID_lop", "", "@Hoc_ky", 0, "@Nam_hoc", ""))
         End Function
 
         Public Function HienThi_TELVILIODiem_TuongDuong(ByVal dsID_lop As String, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As DataTable
-            Return Connect.SelectTableSP("MARK_DiemTuongDuong_Lop", P("@dsID_lop", dsID_lop, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
+            Return Connect.SelectTableSP("MARK_DiemTuongDuong", P("@ID_sv", "", "@dsID_lop", dsID_lop, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
         End Function
 
         Public Function HienThi_TELVILIODiem_TongHop_DanhSach_ToChuThi(ByVal ID_dv As String, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, ByVal dsID_sv As String, ByVal ID_mon As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_Diem_DanhSachToChucThi", P("@ID_dv", ID_dv, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc, "@dsID_sv", dsID_sv, "@ID_mon", ID_mon))
+            Return TONGHOPDIEM_HIENTHI(ID_dv, "", Hoc_ky, Nam_hoc, dsID_sv, ID_mon, 0, False)
         End Function
 
         Public Function HienThi_TELVILIODiem_TongHopTinChi_DanhSach(ByVal ID_dv As String, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, ByVal ID_mon As Integer, ByVal ID_lop_tc As Integer, ByVal ID_mon_tc As Integer) As DataTable
@@ -358,7 +358,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_Diem_TongHop_NganhHoc2(ByVal ID_dv As String, ByVal ID_dt As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, ByVal ID_mon As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_Diem_NganhHoc2", P("@ID_dv", ID_dv, "@ID_dt", ID_dt, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc, "@ID_mon", ID_mon))
+            Return TONGHOPDIEM_HIENTHI(ID_dv, "", Hoc_ky, Nam_hoc, "", ID_mon, ID_dt, False)
         End Function
 
         Public Function HienThi_ChiTietBangDiemSinhVien(ByVal ID_dv As String, ByVal ID_sv As String, ByVal ID_dt As Integer) As DataTable

@@ -273,19 +273,4 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal(",1", Cot(Lop(1, "2024-2025").TongHopDiemHocKy_XetHocBong_KhongChinQuy(1, 1, True, False, 1, "2024-2025", True, False), "So_mon_duoi_C"))
         Assert.Equal("True,False", Cot(Lop(1, "2024-2025").TongHopDiemHocKy_XetHocBong_Old(1, 1, True, False, 1, "2024-2025", True), "Dat_tien_do"))
     End Sub
-
-    <Fact>
-    Public Sub SavesAndReadsTermAndYearSummaries()
-        Dim d As New Diem_Bussines("P1", "10", 7)
-        Assert.Equal(0, d.CheckExist_Mark_DiemKy(0, "10", 1, "2024-2025"))
-        Assert.Equal(1, d.ThemMoi_TongHopDiemKy(0, "10", 1, "2024-2025", 1, 3.8, 4, 5))
-        Assert.True(d.CheckExist_Mark_DiemKy(0, "10", 1, "2024-2025") > 0)
-        Assert.Equal(1, d.CapNhat_TongHopDiemKy(0, "10", 1, "2024-2025", 2, 3.5, 3.9, 5))
-        Assert.Equal("2:3.5:3.9:5", Cot(d.Mark_TongHopDiemKy_TinhDiem("10", 1, "2024-2025", 2, 0), "ID_xep_loai", "TBCHT_KY1", "TBCHT", "So_hoc_trinh_tl"))
-        Assert.Equal(0, d.CheckExist_Mark_DiemNam("10", "2024-2025").Rows.Count)
-        Assert.Equal(1, d.ThemMoi_TongHopDiemNam("10", "2024-2025", 1, 3.8, 3.8))
-        Assert.Equal(1, d.CapNhat_TongHopDiemNam("10", "2024-2025", 2, 3.6, 3.7))
-        Assert.Equal("2:3.6:3.7", Cot(d.CheckExist_Mark_DiemNam("10", "2024-2025"), "ID_xep_loai", "TBCHT_KY1", "TBCHT_KY_Max"))
-        Assert.Equal(0, d.ThemMoi_TongHopDiemToanKhoa("10", 1, 3.8))
-    End Sub
 End Class

@@ -10,5 +10,5 @@ LEFT JOIN MARK_MonHoc m2 ON m2.ID_mon = td.ID_mon_tuong_duong2
 JOIN STU_HoSoSinhVien sv JOIN STU_Lop l ON l.ID_lop = sv.ID_lop AND l.ID_dt = td.ID_dt
 JOIN MARK_Diem d ON d.ID_sv = sv.ID_sv AND d.ID_mon IN (td.ID_mon_tuong_duong1, td.ID_mon_tuong_duong2)
 JOIN MARK_DiemThi t ON t.ID_diem = d.ID_diem
-WHERE sv.ID_sv = @ID_sv
+WHERE CASE WHEN @ID_sv <> '' THEN sv.ID_sv = @ID_sv ELSE ',' || REPLACE(@dsID_lop, ' ', '') || ',' LIKE '%,' || sv.ID_lop || ',%' END AND (@Hoc_ky = 0 OR t.Hoc_ky_thi = @Hoc_ky) AND (@Nam_hoc = '' OR t.Nam_hoc_thi = @Nam_hoc)
 ORDER BY sv.ID_sv, ct.ID_mon, t.Nam_hoc_thi, t.Hoc_ky_thi, t.Lan_thi;
