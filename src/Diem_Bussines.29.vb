@@ -217,14 +217,14 @@ Partial Public Class Diem_Bussines
                         sDiem_chu_Hien_thi = ds.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
 
                         If (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(Y).Mon_tot_nghiep) Then
-                            dDiem_TBCMH_HP_1_lan_2 = Math.Round(ds.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            dDiem_TBCMH_HP_1_lan_2 = Math.Round(ds.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
                             ' The 0.00001 nudge makes a value stored just below a rounding
                             ' midpoint round up. With one digit, 6.4499999 becomes 6.4500099 and
                             ' then 6.5. Graduation courses round with Lam_tron_TBCMH_TotNghiep,
                             ' all others with Lam_tron_TBCMH.
                             dDiem_TBCMH_100 = Math.Round(ds.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(sGhi_chu_diem, sGhi_chu_thi, sLanChamThi, 0, "", False, "") + 0.00001, Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                         Else
-                            dDiem_TBCMH_HP_1_lan_2 = Math.Round(ds.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            dDiem_TBCMH_HP_1_lan_2 = Math.Round(ds.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
                             dDiem_TBCMH_100 = Math.Round(ds.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(sGhi_chu_diem, sGhi_chu_thi, sLanChamThi, 0, "", False, "") + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         End If
                         sGhi_chu_diem_so = ds.dsDiemThi.Ghi_chu_lan1
@@ -258,7 +258,7 @@ Partial Public Class Diem_Bussines
                         Next
                         If mon_tuong_duong_chuong_trinh_hoc = True Then
                             iSoLanThi = ds.dsDiemThi.Count
-                            dDiem_so_lan1 = Math.Round(ds.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            dDiem_so_lan1 = Math.Round(ds.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
                             sDiem_chu_so = ds.dsDiemThi.Diem_chu_lan1
                             dDiem_max_CKTT = Math.Round(ds.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             sDiem_chu_Hien_thi = ds.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -482,7 +482,7 @@ Partial Public Class Diem_Bussines
                     Else
                         'Neu la mon bat buoc
                         iSoLanThi = ds.dsDiemThi.Count
-                        dDiem_so_lan1 = Math.Round(ds.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                        dDiem_so_lan1 = Math.Round(ds.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
                         sDiem_chu_so = ds.dsDiemThi.Diem_chu_lan1
                         dDiem_max_CKTT = Math.Round(ds.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         sDiem_chu_Hien_thi = ds.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)

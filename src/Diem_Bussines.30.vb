@@ -311,7 +311,7 @@ Partial Public Class Diem_Bussines
                         Diem_chu_max = d.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
                         'tính điểm hệ 10 cho điểm tốt nghiệp: tổng kết/ tồng kết lần 1: bằng điểm thi tốt nghiệp
                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(mh).Mon_tot_nghiep Then
-                            DiemHe10_chuanhoa_lan1 = Math.Round(d.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            DiemHe10_chuanhoa_lan1 = Math.Round(d.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
                             ' The 0.00001 nudge lifts values that floating-point arithmetic left
                             ' just under a rounding boundary. Example: 6.8449999 becomes 6.8450099
                             ' and rounds to 6.85 at two digits rather than 6.84. Graduation
@@ -319,7 +319,7 @@ Partial Public Class Diem_Bussines
                             ' Lam_tron_TBCMH.
                             DiemHe10_chuanhoa_max = Math.Round(d.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Thi_cai_thien, Thanh_pham_thi, Di_thi_lan, 0, "", False, "") + 0.00001, Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                         Else
-                            DiemHe10_chuanhoa_lan1 = Math.Round(d.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            DiemHe10_chuanhoa_lan1 = Math.Round(d.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
                             DiemHe10_chuanhoa_max = Math.Round(d.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Thi_cai_thien, Thanh_pham_thi, Di_thi_lan, 0, "", False, "") + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         End If
                         Ghi_chu_lan1 = d.dsDiemThi.Ghi_chu_lan1
@@ -357,7 +357,7 @@ Partial Public Class Diem_Bussines
                         ' display cells.
                         If flag Then
                             SoLanThi_Max = d.dsDiemThi.Count
-                            Diem_so_lan1 = Math.Round(d.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            Diem_so_lan1 = Math.Round(d.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
                             Diem_chu_lan1 = d.dsDiemThi.Diem_chu_lan1
                             Diem_so_max = Math.Round(d.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_max = d.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)

@@ -286,14 +286,14 @@ Partial Public Class Diem_Bussines
                             Diem_so_max = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_max = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
                             If DirectCast(dsMonHoc(j), TELVILIOMonHoc).Mon_tot_nghiep Then
-                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
                                 ' 0.00001 is added before rounding so that a value stored just
                                 ' below a midpoint still rounds up. For example, 6.45 held as
                                 ' 6.4499999 would round to 6.4 at one decimal, but 6.4500099
                                 ' rounds to 6.5.
                                 TBCMH_max = Math.Round((.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(str_ky, str_nam_hoc, str_lan_thi, 0, "", False, "") + 0.00001), Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                             Else
-                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
                                 TBCMH_max = Math.Round((.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(str_ky, str_nam_hoc, str_lan_thi, 0, "", False, "") + 0.00001), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             End If
                             Ghi_chu_lan1 = .dsDiemThi.Ghi_chu_lan1
@@ -333,7 +333,7 @@ Partial Public Class Diem_Bussines
                             If bLayDiemTichLuy Then
                                 demmonHK = .dsDiemThi.Count
 
-                                Diem_so_lan1 = Math.Round(.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                Diem_so_lan1 = Math.Round(.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
                                 Diem_chu_lan1 = .dsDiemThi.Diem_chu_lan1
                                 Diem_so_max = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 Diem_chu_max = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)

@@ -316,7 +316,7 @@ Partial Public Class Diem_Bussines
                         Diem_so = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), CType(Lam_tron_TBCMH, Integer), MidpointRounding.AwayFromZero)
                         sDiem_chu = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_monhoc).Mon_tot_nghiep = True Then
-                            TBCMH_lan1 = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            TBCMH_lan1 = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
                             ' The 0.00001 nudge makes an average that should sit on a midpoint
                             ' round up even when its binary value is just under it. 1.005 is
                             ' stored as about 1.0049999999999999 and rounds to 1.00 at two digits,
@@ -325,7 +325,7 @@ Partial Public Class Diem_Bussines
                             ' Lam_tron_TBCMH_TotNghiep digits, others Lam_tron_TBCMH.
                             TBCMH = Math.Round(oDiem.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(sKy_dang_ky, sHP_HocBu, sHP_No_mon, 0, "", False, "") + 0.00001, CType(Lam_tron_TBCMH_TotNghiep, Integer), MidpointRounding.AwayFromZero)
                         Else
-                            TBCMH_lan1 = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            TBCMH_lan1 = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
                             TBCMH = Math.Round(oDiem.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(sKy_dang_ky, sHP_HocBu, sHP_No_mon, 0, "", False, "") + 0.00001, CType(Lam_tron_TBCMH, Integer), MidpointRounding.AwayFromZero)
                         End If
 
@@ -372,7 +372,7 @@ Partial Public Class Diem_Bussines
                             ' totals and cells for an elective.
                             So_lan_thi = oDiem.dsDiemThi.Count
                             'Tính toán kết quả cho lần thi 1 
-                            Diem_so_lan1 = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            Diem_so_lan1 = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
                             sDiem_chu_lan1 = oDiem.dsDiemThi.Diem_chu_lan1()
                             Diem_so = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), CType(Lam_tron_TBCMH, Integer), MidpointRounding.AwayFromZero)
                             sDiem_chu = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)

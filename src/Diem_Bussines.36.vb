@@ -140,14 +140,14 @@ Partial Public Class Diem_Bussines
                         M2 = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
                         '13.06.2022 them doan nay
                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).Mon_tot_nghiep = True Then
-                            TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
                             ' Adding 0.00001 before rounding lifts values stored just below a
                             ' midpoint. With one digit, 6.8499999 becomes 6.8500099 and rounds to
                             ' 6.9, not 6.8. Mon_tot_nghiep courses round to
                             ' Lam_tron_TBCMH_TotNghiep digits, all others to Lam_tron_TBCMH.
                             Diem = Math.Round(oDiem.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(ChiTietMonThi, ChiTietThanhPhan, ChiTietKhac, 0, "", False, "") + 0.00001, Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                         Else
-                            TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
                             Diem = Math.Round(oDiem.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(ChiTietMonThi, ChiTietThanhPhan, ChiTietKhac, 0, "", False, "") + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         End If
                         ghichu_lan1 = oDiem.dsDiemThi.Ghi_chu_lan1()
@@ -172,7 +172,10 @@ Partial Public Class Diem_Bussines
                         If bCheck = True Then
                             '---Lay diem thi trong bang diem thi
                             So_lan_thi = oDiem.dsDiemThi.Count
-                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            ' With no digits argument, Math.Round returns a whole number, so
+                            ' Diem10nl carries no decimals (2.5 becomes 3) while Diem10 keeps
+                            ' Lam_tron_TBCMH digits.
+                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
                             M1 = oDiem.dsDiemThi.Diem_chu_lan1()
                             Diem10 = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             M2 = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -190,7 +193,8 @@ Partial Public Class Diem_Bussines
                             If ghichu <> "M" Then
                                 If So_lan_thi > 1 Then
                                     Diem_cu = Math.Round(oDiem.dsDiemThi.TBCMH_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                    Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                    ' Diem10_cu is rounded to a whole number here, as Diem10nl is.
+                                    Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), MidpointRounding.AwayFromZero)
                                     M_cuoi = oDiem.dsDiemThi.Diem_chu_lan_cuoi()
                                     ghichu_cuoi = oDiem.dsDiemThi.Ghi_chu_lan_cuoi(0, "")
                                     If Diem >= 0 And TBCnl >= 0 Then
@@ -198,7 +202,7 @@ Partial Public Class Diem_Bussines
                                         ' comparing and display.
                                         If ghichu_lan1 = "P" Then
                                             TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), MidpointRounding.AwayFromZero)
                                             M1 = oDiem.dsDiemThi.Diem_chu_lan_2Sau_P
                                             ghichu_lan1 = oDiem.dsDiemThi.Ghi_chu_lan_2Sau_P
                                         End If
@@ -432,7 +436,7 @@ Partial Public Class Diem_Bussines
                         End If
                     Else
                         So_lan_thi = oDiem.dsDiemThi.Count
-                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
                         M1 = oDiem.dsDiemThi.Diem_chu_lan1()
                         Diem10 = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         M2 = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -448,13 +452,13 @@ Partial Public Class Diem_Bussines
                         If ghichu <> "M" Then
                             If So_lan_thi > 1 Then
                                 Diem_cu = Math.Round(oDiem.dsDiemThi.TBCMH_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), MidpointRounding.AwayFromZero)
                                 M_cuoi = oDiem.dsDiemThi.Diem_chu_lan_cuoi()
                                 ghichu_cuoi = oDiem.dsDiemThi.Ghi_chu_lan_cuoi(0, "")
                                 If Diem >= 0 And TBCnl >= 0 Then
                                     If ghichu_lan1 = "P" Then
                                         TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), MidpointRounding.AwayFromZero)
                                         M1 = oDiem.dsDiemThi.Diem_chu_lan_2Sau_P
                                         ghichu_lan1 = oDiem.dsDiemThi.Ghi_chu_lan_2Sau_P
                                     End If

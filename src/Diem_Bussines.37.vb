@@ -205,7 +205,7 @@ Partial Public Class Diem_Bussines
 
                         'Neu la mon tot nghiep thi lam tron theo quy dinh thi tot nghiep
                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(c).Mon_tot_nghiep Then
-                            Diem_TBC_lan1 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            Diem_TBC_lan1 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
                             ' The 0.00001 is added before rounding so that a binary value stored
                             ' just under a midpoint still rounds up. For example, with 1 digit,
                             ' 6.8499999 becomes 6.8500099 and rounds to 6.9 instead of 6.8.
@@ -213,7 +213,7 @@ Partial Public Class Diem_Bussines
                             ' subjects use Lam_tron_TBCMH.
                             Diem_Max_TBCMH = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Ten_mon_duoc_cat_theo_gioi_han_hoc_ky, Ghichu_cat1, Ghichu_cat2, 0, "", False, "") + 0.00001, CInt(Lam_tron_TBCMH_TotNghiep), MidpointRounding.AwayFromZero)
                         Else
-                            Diem_TBC_lan1 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            Diem_TBC_lan1 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
                             Diem_Max_TBCMH = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Ten_mon_duoc_cat_theo_gioi_han_hoc_ky, Ghichu_cat1, Ghichu_cat2, 0, "", False, "") + 0.00001, CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                         End If
 
@@ -246,7 +246,7 @@ Partial Public Class Diem_Bussines
                         ' totals below.
                         If isTuongDuong Then
                             So_lan_thi = objDiemMonHoc.dsDiemThi.Count
-                            Diem_pt1 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            Diem_pt1 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
                             DiemChu_lan1 = objDiemMonHoc.dsDiemThi.Diem_chu_lan1
 
                             Diem_Max = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_max_TongHop(0), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
@@ -275,31 +275,31 @@ Partial Public Class Diem_Bussines
                             ' Attempts are read by position starting at 0, so attempt n comes from
                             ' index n - 1. Only the first five are kept separately.
                             If So_lan_thi >= 1 Then
-                                Diem_pt1 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                Diem_pt1 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(0), MidpointRounding.AwayFromZero)
                                 DiemChu_lan1 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(0)
                                 Diem_TBC_lan1 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(0), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu1 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(0)
                             End If
                             If So_lan_thi >= 2 Then
-                                Diem_pt2 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(1), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                Diem_pt2 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(1), MidpointRounding.AwayFromZero)
                                 DiemChu_lan2 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(1)
                                 Diem_TBC_lan2 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(1), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu2 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(1)
                             End If
                             If So_lan_thi >= 3 Then
-                                Diemso_lan3 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(2), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                Diemso_lan3 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(2), MidpointRounding.AwayFromZero)
                                 DiemChu_lan3 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(2)
                                 Diem_TBC_lan3 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(2), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu3 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(2)
                             End If
                             If So_lan_thi >= 4 Then
-                                Diemso_lan4 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(3), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                Diemso_lan4 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(3), MidpointRounding.AwayFromZero)
                                 DiemChu_lan4 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(3)
                                 Diem_TBC_lan4 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(3), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu4 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(3)
                             End If
                             If So_lan_thi >= 5 Then
-                                Diemso_lan5 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(4), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                Diemso_lan5 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(4), MidpointRounding.AwayFromZero)
                                 DiemChu_lan5 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(4)
                                 Diem_TBC_lan5 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(4), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu5 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(4)
@@ -524,7 +524,7 @@ Partial Public Class Diem_Bussines
                         End If
                     Else
                         So_lan_thi = objDiemMonHoc.dsDiemThi.Count
-                        Diem_pt1 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                        Diem_pt1 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
                         DiemChu_lan1 = objDiemMonHoc.dsDiemThi.Diem_chu_lan1
 
                         Diem_Max = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_max_TongHop(0), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)

@@ -260,7 +260,7 @@ Partial Public Class Diem_Bussines
                         End If
                     End If
                 Else
-                    Ly_do = IIf(Ly_do.Trim <> "", Ly_do & ", ", "") & "TBC tích luỹ là 0"
+                    Ly_do = "TBC tích luỹ là 0"
                 End If
                 ' When the weighted sum is 0 the average stays 0, so no division by zero
                 ' occurs when no credits were counted.

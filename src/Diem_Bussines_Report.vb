@@ -168,7 +168,7 @@ Partial Public Class Diem_Bussines
                             DiemMax = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             DiemChuMax = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
                             If Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(q).Mon_tot_nghiep Then
-                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
                                 ' The 0.00001 is added before rounding so that a value stored
                                 ' just below a midpoint still rounds up. For example, 6.845
                                 ' held as 6.8449999 would round to 6.84 at two digits without
@@ -176,7 +176,7 @@ Partial Public Class Diem_Bussines
                                 ' Lam_tron_TBCMH_TotNghiep digits instead of Lam_tron_TBCMH.
                                 TBCMH_max = Math.Round(.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Thanh_phan_nhom, Ky_hieu_mon_nhom, Ghi_chu_nhom, 0, "", False, "") + 0.00001, Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                             Else
-                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
                                 TBCMH_max = Math.Round(.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Thanh_phan_nhom, Ky_hieu_mon_nhom, Ghi_chu_nhom, 0, "", False, "") + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             End If
                             GhiChuLanCuoi = .dsDiemThi.Ghi_chu_lan1
@@ -204,7 +204,7 @@ Partial Public Class Diem_Bussines
                             Next
                             If bCo_rem_nhom Then
                                 nSoLanThi = .dsDiemThi.Count
-                                DiemSoLanCuoi = Math.Round(.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                DiemSoLanCuoi = Math.Round(.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
                                 DiemChuLanCuoi = .dsDiemThi.Diem_chu_lan1
                                 DiemMax = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 DiemChuMax = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -229,31 +229,31 @@ Partial Public Class Diem_Bussines
                                 ' 0 fills the first-attempt fields and index 1 fills the
                                 ' second-attempt fields.
                                 If nSoLanThi >= 1 Then
-                                    DiemSoLanCuoi = Math.Round(.dsDiemThi.Diem_so_lan_idx(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                    DiemSoLanCuoi = Math.Round(.dsDiemThi.Diem_so_lan_idx(0), MidpointRounding.AwayFromZero)
                                     DiemChuLanCuoi = .dsDiemThi.Diem_chu_lan_idx(0)
                                     TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan_idx(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanCuoi = .dsDiemThi.Ghi_chu_lan_idx(0)
                                 End If
                                 If nSoLanThi >= 2 Then
-                                    DiemMax_sau = Math.Round(.dsDiemThi.Diem_so_lan_idx(1), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                    DiemMax_sau = Math.Round(.dsDiemThi.Diem_so_lan_idx(1), MidpointRounding.AwayFromZero)
                                     DiemChuMax_sau = .dsDiemThi.Diem_chu_lan_idx(1)
                                     TBCMH_sau = Math.Round(.dsDiemThi.TBCMH_lan_idx(1), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanThi2 = .dsDiemThi.Ghi_chu_lan_idx(1)
                                 End If
                                 If nSoLanThi >= 3 Then
-                                    DiemLanThi3 = Math.Round(.dsDiemThi.Diem_so_lan_idx(2), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                    DiemLanThi3 = Math.Round(.dsDiemThi.Diem_so_lan_idx(2), MidpointRounding.AwayFromZero)
                                     DiemChuLanThi3 = .dsDiemThi.Diem_chu_lan_idx(2)
                                     TBCMH_lan3 = Math.Round(.dsDiemThi.TBCMH_lan_idx(2), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanThi3 = .dsDiemThi.Ghi_chu_lan_idx(2)
                                 End If
                                 If nSoLanThi >= 4 Then
-                                    DiemLanThi4 = Math.Round(.dsDiemThi.Diem_so_lan_idx(3), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                    DiemLanThi4 = Math.Round(.dsDiemThi.Diem_so_lan_idx(3), MidpointRounding.AwayFromZero)
                                     DiemChuLanThi4 = .dsDiemThi.Diem_chu_lan_idx(3)
                                     TBCMH_lan4 = Math.Round(.dsDiemThi.TBCMH_lan_idx(3), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanThi4 = .dsDiemThi.Ghi_chu_lan_idx(3)
                                 End If
                                 If nSoLanThi >= 5 Then
-                                    DiemLanThi5 = Math.Round(.dsDiemThi.Diem_so_lan_idx(4), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                                    DiemLanThi5 = Math.Round(.dsDiemThi.Diem_so_lan_idx(4), MidpointRounding.AwayFromZero)
                                     DiemChuLanThi5 = .dsDiemThi.Diem_chu_lan_idx(4)
                                     TBCMH_lan5 = Math.Round(.dsDiemThi.TBCMH_lan_idx(4), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanThi5 = .dsDiemThi.Ghi_chu_lan_idx(4)
@@ -445,7 +445,7 @@ Partial Public Class Diem_Bussines
                             ' Non-elective subjects always use their own attempts, with no
                             ' equivalent-subject lookup.
                             nSoLanThi = .dsDiemThi.Count
-                            DiemSoLanCuoi = Math.Round(.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            DiemSoLanCuoi = Math.Round(.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
                             DiemChuLanCuoi = .dsDiemThi.Diem_chu_lan1
                             DiemMax = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             DiemChuMax = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)

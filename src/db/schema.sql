@@ -513,7 +513,7 @@ CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, N
 CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChon (ID_dt INT, Nhom_tu_chon INT, So_mon_tu_chon INT, So_mon_dang_ky INT, So_tin_chi_tu_chon FLOAT);
 CREATE TABLE PLAN_MonThayThe (ID_dt INT, ID_mon INT, ID_mon_thay_the INT);
 CREATE TABLE Mark_HocPhanMien (ID_sv INT, ID_mon INT, ID_dt INT);
-CREATE TABLE MARK_XetTotNghiepDangKy (ID_sv INT, Dot_xet NVARCHAR(50));
+CREATE TABLE MARK_XetTotNghiepDangKy (ID_sv INT);
 CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT,
     ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chuyen INT, ID_diem_chuyen INT);

@@ -17,7 +17,7 @@ Friend Module TotNghiepData
                    "INSERT INTO MARK_XepLoaiRenLuyen (Xep_loai, Tu_diem, Den_diem, Diem_thuong, ID_xep_loai) VALUES ('Tốt', 80, 90, 0, 2), ('Khá', 65, 80, 0, 3)",
                    "INSERT INTO MARK_DiemRenLuyen (ID_sv, Hoc_ky, Nam_hoc, Tong_diem) VALUES (10, 1, '2024-2025', 85), (11, 1, '2024-2025', 70)",
                    "INSERT INTO HT_ThamSoHeThong (ID_nhom, ID_tham_so, Gia_tri, Active, ThongTu_QuyChe) VALUES ('12', 'LamTron_Diem_TongHop', '2', 1, ''), ('12', 'Lam_tron_TBCMH', '1', 1, ''), ('12', 'So_lan_thi_lai', '1', 1, '')",
-                   "INSERT INTO MARK_XetTotNghiepDangKy (ID_sv, Dot_xet) VALUES (10, '1'), (11, '1')",
+                   "INSERT INTO MARK_XetTotNghiepDangKy (ID_sv) VALUES (10), (11)",
                    "INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc, ThongTu_QuyChe) VALUES (1, 'P1', 10, 5, 7, 1, '2024-2025', ''), (2, 'P1', 10, 6, 7, 2, '2024-2025', ''), (3, 'P1', 11, 5, 7, 1, '2024-2025', ''), (4, 'P1', 11, 6, 7, 2, '2024-2025', '')",
                    "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES " &
                    "(1, 1, 9, 9, 'A', 4, 1, '2024-2025', 0), (2, 1, 8, 8, 'B+', 3.5, 2, '2024-2025', 0), (3, 1, 4.5, 4.5, 'D', 1, 1, '2024-2025', 0), (4, 1, 4.2, 4.2, 'D', 1, 2, '2024-2025', 0)")

@@ -1,1 +1,1 @@
-SELECT x.ID_sv, sv.Ma_sv, sv.Ho_ten, l.Ten_lop, x.Dot_xet FROM MARK_XetTotNghiepDangKy x JOIN STU_HoSoSinhVien sv ON sv.ID_sv = x.ID_sv LEFT JOIN STU_Lop l ON l.ID_lop = sv.ID_lop WHERE ',' || REPLACE(@ID_lops, ' ', '') || ',' LIKE '%,' || sv.ID_lop || ',%' ORDER BY sv.Ma_sv;
+SELECT sv.ID_sv, sv.Ma_sv, sv.Ho_ten, l.Ten_lop FROM STU_HoSoSinhVien sv LEFT JOIN STU_Lop l ON l.ID_lop = sv.ID_lop WHERE ',' || REPLACE(@ID_lops, ' ', '') || ',' LIKE '%,' || sv.ID_lop || ',%' AND NOT EXISTS (SELECT 1 FROM MARK_XetTotNghiepDangKy x WHERE x.ID_sv = sv.ID_sv) ORDER BY sv.Ma_sv;
