@@ -308,7 +308,9 @@ Partial Public Class Diem_Bussines
                     End If
                 End If
             Else
-                Ghi_chu = IIf(Ghi_chu.Trim <> "", Ghi_chu & ", ", "") & "TBC tích luỹ là 0"
+                ' This assignment replaces any reasons already collected for registration, maximum
+                ' semesters or semester averages.
+                Ghi_chu = "TBC tích luỹ là 0"
             End If
             ' So_TCHT_KyTruoc is positive whenever Tong_Diem_HT is, so this division cannot be by
             ' zero.

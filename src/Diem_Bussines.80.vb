@@ -241,7 +241,8 @@ Partial Public Class Diem_Bussines
                     End If
                 End If
             Else
-                sLyDo = IIf(sLyDo.Trim <> "", sLyDo & ", ", "") & "TBC tích luỹ là 0"
+                ' This replaces any reasons already collected for the student.
+                sLyDo = "TBC tích luỹ là 0"
             End If
 
             If Diem_TBCHT > 0 Then

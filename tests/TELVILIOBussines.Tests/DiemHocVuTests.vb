@@ -252,9 +252,9 @@ Public Class DiemHocVuTests
         Dim sv As DataTable = HocVu()
         Dim Xet = Function(v As String) CType(CallByName(New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv), v, CallType.Method, 1, NH), DataTable)
         Dim LyDo = Function(t As DataTable) String.Join("|", t.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do").ToString.Replace(vbCrLf, "")))
-        ' older regulation and the summary review: first term and year-1 rules; "TBC tích luỹ là 0" joins Chi's reasons
-        Assert.Equal("|HK đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|HK đầu khoá học có TBCHT kỳ 0 < 0.8, TBC tích luỹ là 0", LyDo(Xet("XetLenLop_QuyCheCu")))
-        Assert.Equal("|Học kỳ đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|Học kỳ đầu khoá học có TBCHT kỳ 0 < 0.8, TBC tích luỹ là 0", LyDo(Xet("XetLenLop_TongHop")))
+        ' older regulation and the summary review: first term and year-1 rules; "TBC tích luỹ là 0" replaces Chi's reasons
+        Assert.Equal("|HK đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|TBC tích luỹ là 0", LyDo(Xet("XetLenLop_QuyCheCu")))
+        Assert.Equal("|Học kỳ đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|TBC tích luỹ là 0", LyDo(Xet("XetLenLop_TongHop")))
         ' 2021 and shared regulations: only the first-term rule counts in the first term
         For Each v In {"XetLenLop_V2021", "XetLenLop_QCChung_IXLAVIO"}
             Dim x As DataTable = Xet(v)
