@@ -29,20 +29,15 @@ Public Class HocBongTests
     End Function
 
     <Fact>
-    Public Sub ShortlistsScholarshipsInTheCreditSystem()
+    Public Sub ShortlistsScholarships()
         ' An 8.6 (9*3 + 8*2)/5 and conduct 85: Gioi; Binh 5.4 with a retake and Cuong's conduct 60 fall out
         Dim dt As DataTable = HB().DanhSach(0, 0, 0, 0, 1)
         Assert.Equal("10:8.6:85:Tot:2:Gioi", TongHopDiemTests.J(dt, Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Tong_diem_rl") & ":" & r("Xep_loai_rl") & ":" & r("ID_xep_loai_hb") & ":" & r("Xep_loai_hb")))
         Dim all As DataTable = HB().DanhSach_Diem(0, 0, 0, 0, 1)
         Assert.Equal("SV10:3.8:8.6:,SV11:1.8:5.4:1,SV12:4:9.3:", TongHopDiemTests.J(all, Function(r) r("Ma_sv") & ":" & r("TBCHT") & ":" & r("TBCHT10") & ":" & r("So_mon_thi_lai").ToString))
-    End Sub
-
-    <Fact>
-    Public Sub ShortlistsScholarshipsInTheAnnualSystem()
-        Dim dt As DataTable = HB().DanhSachNienChe(0, 0, 0, 0, 1)
-        Assert.Equal("10:8.6:Gioi:Gioi", TongHopDiemTests.J(dt, Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Xep_loai") & ":" & r("Xep_loai_hb")))
-        Dim all As DataTable = HB().DanhSachNienChe_Diem(0, 0, 0, 0, 1)
-        Assert.Equal("8.6:0,5.4:1,9.3:0", TongHopDiemTests.J(all, Function(r) r("TBCHT10") & ":" & r("So_mon_thi_lai")))
+        ' the annual-system variants give the same shortlist and scores
+        Assert.Equal("10:8.6:Gioi:Gioi", TongHopDiemTests.J(HB().DanhSachNienChe(0, 0, 0, 0, 1), Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Xep_loai") & ":" & r("Xep_loai_hb")))
+        Assert.Equal("8.6:0,5.4:1,9.3:0", TongHopDiemTests.J(HB().DanhSachNienChe_Diem(0, 0, 0, 0, 1), Function(r) r("TBCHT10") & ":" & r("So_mon_thi_lai")))
     End Sub
 
     <Fact>
