@@ -222,7 +222,7 @@ Public Class DanhSachLop_Bussines
     ''' <summary>
     ''' Builds one list entry from a row. Every column read here must exist in the result set, or
     ''' the row indexer throws ArgumentException. DBNull becomes "" through ToString: text fields
-    ''' receive "", while the four guarded fields keep the object's default.
+    ''' receive "", while the three guarded fields keep the object's default.
     ''' </summary>
     Private Overloads Function Mapping(ByVal drDanhSachSinhVien As DataRow) As TELVILIODanhSachSinhVien
         Try
@@ -242,7 +242,7 @@ Public Class DanhSachLop_Bussines
             objDanhSachSinhVien.Noi_sinh = drDanhSachSinhVien("Noi_sinh").ToString
             objDanhSachSinhVien.Chuyen_nganh = drDanhSachSinhVien("Chuyen_nganh").ToString
             objDanhSachSinhVien.Ten_lop_hp = drDanhSachSinhVien("Ten_lop_hp").ToString
-            If drDanhSachSinhVien("ID_sv").ToString <> "" Then objDanhSachSinhVien.ID_sv = drDanhSachSinhVien("ID_sv").ToString
+            objDanhSachSinhVien.ID_sv = drDanhSachSinhVien("ID_sv").ToString
             objDanhSachSinhVien.Ma_sv = drDanhSachSinhVien("Ma_sv").ToString
             objDanhSachSinhVien.Ten_lop = drDanhSachSinhVien("Ten_lop").ToString
             objDanhSachSinhVien.VanDau = drDanhSachSinhVien("VanDau").ToString
