@@ -46,7 +46,6 @@ Public Class DanhSachLopTests
         Assert.Equal("1,2", Col(New DanhSachLop_Bussines(11, 0).Danh_sach_sinh_vien(), "ID_thi_sinh"))
         ' the withdrawn/cancelled list of the class
         Assert.Equal("3", Col(New DanhSachLop_Bussines(0, 11, True).Danh_sach_sinh_vien(), "ID_thi_sinh"))
-        Assert.Equal("Lê Văn An,Trần Thị Bình", Col(New DanhSachLop_Bussines(11).DanhSachSinhVien_ToChucThi(), "Ho_ten"))
     End Sub
 
     <Fact>

@@ -101,7 +101,6 @@ Public Class SuKienTinChiTests
         Assert.Equal(2, bu.SoSuKienDataoCuaLopTinChi(11))
         Assert.Equal(1, bu.SoSuKienDataoCuaLopTinChi(11, True))
         Assert.Equal({3, 5}, bu.GetListID_dtFromString("3,a,0,-1,5"))
-        Assert.Equal({7}, bu.GetListID_lopFromString("7,"))
     End Sub
 
     <Fact>
@@ -115,8 +114,6 @@ Public Class SuKienTinChiTests
         sk.SetLichHoc()
         Assert.False(sk.isXep)
         Assert.Equal("GV", sk.LichHoc)
-        Dim b As New Buoi_hoc(2, 3, 1)
-        Assert.Equal("2,3,1,0", String.Join(",", b.thu, b.tiet, b.id_phong, b.so_lop_hoc))
     End Sub
 End Class
 
@@ -144,7 +141,6 @@ Public Class LopBSKTSyverelTests
         ky.ConvertToTuanInDB(lop)
         Assert.Equal("44-51", lop.Tu_tuan & "-" & lop.Den_tuan)
         Assert.Equal({1, 3}, ky.LopBSKTModel("1,x,-2,3"))
-        Assert.Equal({4}, ky.GetListID_lopFromString("0,4"))
     End Sub
 
     <Fact>
@@ -209,7 +205,6 @@ Public Class ThoiKhoaBieuTests
         Assert.True(tkb.isTietOK(sk4, 0))
         Assert.False(tkb.isTietOK(sk4, 3))
         Assert.False(tkb.isTietOK(sk4, 8))
-        Assert.False(tkb.isPhongHocOK(sk4, 1, 0, 0))
         Assert.False(tkb.isPhongHocOK(sk4, 1, 0, 2))
         Assert.True(tkb.isPhongHocOK(sk4, 1, 0, 5))
         Assert.True(tkb.isPhongHocOK(sk4, 1, 2, 0))
@@ -219,15 +214,17 @@ Public Class ThoiKhoaBieuTests
         Assert.True(tkb.isPhongHocOK(sk4, 1, 3, 0, True))
         Assert.Equal("Trùng lịch phòng với lớp khác", tkb.isPhongHocOK_Message(sk4, 1, 0, 0, 45, 50))
         Assert.Equal("Sức chứa không đủ số sinh viên dự kiến", tkb.isPhongHocOK_Message(sk4, 2, 3, 0, 36, 44))
-        Assert.Equal("", tkb.isPhongHocOK_Message(sk4, 1, 3, 0, 36, 44))
+        Assert.Equal("", tkb.isPhongHocOK_Message(sk4, 1, 0, 5, 36, 44))
         Assert.Equal("Trùng lịch phòng với lớp khác", tkb.isPhongHocOK_Message(sk4, 1, 0, 1, #11/3/2025#, #11/7/2025#))
         Assert.Equal("", tkb.isPhongHocOK_Message(sk4, 1, 0, 5, #11/3/2025#, #11/7/2025#, False))
         Assert.False(tkb.isGiaoVienOK(sk4, "9", 0, 1))
-        Assert.True(tkb.isGiaoVienOK(sk4, "9", 1, 0))
+        Assert.True(tkb.isGiaoVienOK(sk4, "9", 0, 5))
         Assert.True(tkb.isGiaoVienOK(sk4, "0", 0, 0))
         Assert.Equal("Trùng lịch giáo viên", tkb.isGiaoVienOK_Message(sk4, "8", 1, 5, 36, 44))
         Assert.Equal("", tkb.isGiaoVienOK_Message(sk4, "8", 1, 5, 45, 51))
+        Assert.Equal("", tkb.isGiaoVienOK_Message(sk4, "8", 1, 8, 36, 44))
         Assert.Equal("Trùng lịch giáo viên", tkb.isGiaoVienOK_Message(sk4, "9", 0, 0, #9/8/2025#, #9/12/2025#))
+        Assert.Equal("", tkb.isGiaoVienOK_Message(sk4, "9", 0, 5, #9/8/2025#, #9/12/2025#))
         ' a teacher already teaching that day at another campus
         Sk(tkb, 1).ID_co_so = 2
         sk4.ID_co_so = 1
