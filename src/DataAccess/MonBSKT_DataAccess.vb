@@ -1,57 +1,48 @@
-Imports System.Data.SqlClient
 Imports TELVILIO.Objects
 Imports TELVILIOConnect
 
 Namespace Global.TELVILIO.DataAccess
     ''' <summary>BSKT subjects of an intake (Ky_dang_ky / Hoc_ky_dk are the intake), their classes and registration scopes.</summary>
     Public Class MonBSKT_DataAccess
-        Private Shared Function P(ByVal ParamArray nv() As Object) As SqlParameter()
-            Dim prms(nv.Length \ 2 - 1) As SqlParameter
-            For i As Integer = 0 To prms.Length - 1
-                prms(i) = New SqlParameter(CStr(nv(2 * i)), If(nv(2 * i + 1), DBNull.Value))
-            Next
-            Return prms
-        End Function
-
         Private Shared Function Co(ByVal sp As String, ByVal ParamArray nv() As Object) As Boolean
-            Return Connect.SelectTableSP(sp, P(nv)).Rows.Count > 0
+            Return Connect.SelectTableSP(sp, ThamSoCap(nv)).Rows.Count > 0
         End Function
 
         Private Shared Function Moi(ByVal sp As String, ByVal ParamArray nv() As Object) As Integer
-            Dim dt As DataTable = Connect.SelectTableSP(sp, P(nv))
+            Dim dt As DataTable = Connect.SelectTableSP(sp, ThamSoCap(nv))
             Return If(dt.Rows.Count > 0, CInt(dt.Rows(0)(0)), 0)
         End Function
 
         Public Function HienThi_TELVILIOMonBSKT_DanhSach(ByVal Ky_dang_ky As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_Mon_DanhSach", P("@ID_dot_tuyen", Ky_dang_ky))
+            Return Connect.SelectTableSP("BSKT_Mon_DanhSach", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky))
         End Function
 
         Public Function HienThi_TELVILIOMonBSKT_PhanQuyen_DanhSach(ByVal ID_dot_tuyen As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_Mon_DanhSach", P("@ID_dot_tuyen", ID_dot_tuyen))
+            Return Connect.SelectTableSP("BSKT_Mon_DanhSach", ThamSoCap("@ID_dot_tuyen", ID_dot_tuyen))
         End Function
 
         Public Function HienThi_TELVILIOLopBSKT_DanhSach(ByVal ID_dot_tuyen As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_Lop_DanhSach_TKB", P("@ID_dot_tuyen", ID_dot_tuyen, "@Tu_tuan", 0, "@Den_tuan", 0, "@Ca_huy", 1))
+            Return Connect.SelectTableSP("BSKT_Lop_DanhSach_TKB", ThamSoCap("@ID_dot_tuyen", ID_dot_tuyen, "@Tu_tuan", 0, "@Den_tuan", 0, "@Ca_huy", 1))
         End Function
 
         Public Function HienThi_TELVILIOPhamViDangKy_DanhSach(ByVal Ky_dang_ky As Integer, ByVal ID_he As Integer, ByVal ID_khoa As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_PhamViDangKy_DanhSach", P("@ID_dot_tuyen", Ky_dang_ky, "@ID_mon_bskt", 0, "@ID_he", ID_he, "@ID_khoa", ID_khoa))
+            Return Connect.SelectTableSP("BSKT_PhamViDangKy_DanhSach", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@ID_mon_bskt", 0, "@ID_he", ID_he, "@ID_khoa", ID_khoa))
         End Function
 
         Public Function HienThi_PhamViDangKyTheoMonTinChi(ByVal ID_mon_bskt As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_PhamViDangKy_DanhSach", P("@ID_dot_tuyen", 0, "@ID_mon_bskt", ID_mon_bskt, "@ID_he", 0, "@ID_khoa", 0))
+            Return Connect.SelectTableSP("BSKT_PhamViDangKy_DanhSach", ThamSoCap("@ID_dot_tuyen", 0, "@ID_mon_bskt", ID_mon_bskt, "@ID_he", 0, "@ID_khoa", 0))
         End Function
 
         Public Function HienThi_TELVILIOHocKyDangKy_DanhSach(ByVal Ky_dang_ky As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_HocKyDangKy_DanhSach", P("@Ky_dang_ky", Ky_dang_ky, "@Dot", 0, "@Hoc_ky", 0, "@Nam_hoc", Nothing))
+            Return Connect.SelectTableSP("PLAN_HocKyDangKy_DanhSach", ThamSoCap("@Ky_dang_ky", Ky_dang_ky, "@Dot", 0, "@Hoc_ky", 0, "@Nam_hoc", Nothing))
         End Function
 
         Public Function HienThi_TELVILIOHocKyDangKy_DanhSach(ByVal Dot As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As DataTable
-            Return Connect.SelectTableSP("PLAN_HocKyDangKy_DanhSach", P("@Ky_dang_ky", 0, "@Dot", Dot, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
+            Return Connect.SelectTableSP("PLAN_HocKyDangKy_DanhSach", ThamSoCap("@Ky_dang_ky", 0, "@Dot", Dot, "@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
         End Function
 
         Public Function HienThi_TELVILIOKeHoachKhac_DanhSach(ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As DataTable
-            Return Connect.SelectTableSP("PLAN_KeHoachKhac_DanhSach", P("@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
+            Return Connect.SelectTableSP("PLAN_KeHoachKhac_DanhSach", ThamSoCap("@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
         End Function
 
         Public Function HienThi_TELVILIOKeHoachKyHieu_DanhSach() As DataTable
@@ -59,12 +50,12 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_TELVILIOChuongTrinhDaoTaoChiTietMonTinChi_DanhSach(ByVal Kien_thuc As Integer, ByVal Ky_thu As Integer, ByVal Bat_buoc As Integer, ByVal Tu_chon As Integer, ByVal ID_he As Integer, ByVal ID_khoa As Integer, ByVal ID_nganh As Integer, ByVal ID_chuyen_nganh As Integer, ByVal Khoa_hoc As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_ChuongTrinhDaoTaoChiTiet_DanhSach", P("@Kien_thuc", Kien_thuc, "@Ky_thu", Ky_thu, "@Bat_buoc", Bat_buoc, "@Tu_chon", Tu_chon,
+            Return Connect.SelectTableSP("PLAN_ChuongTrinhDaoTaoChiTiet_DanhSach", ThamSoCap("@Kien_thuc", Kien_thuc, "@Ky_thu", Ky_thu, "@Bat_buoc", Bat_buoc, "@Tu_chon", Tu_chon,
                 "@ID_he", ID_he, "@ID_khoa", ID_khoa, "@ID_nganh", ID_nganh, "@ID_chuyen_nganh", ID_chuyen_nganh, "@Khoa_hoc", Khoa_hoc))
         End Function
 
         Public Function HienThi_TELVILIOHocKyDangKyQuyDinh_DanhSach(ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As DataTable
-            Return Connect.SelectTableSP("PLAN_HocKyDangKyQuyDinh_DanhSach", P("@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
+            Return Connect.SelectTableSP("PLAN_HocKyDangKyQuyDinh_DanhSach", ThamSoCap("@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc))
         End Function
 
         Private Shared Function Mon(ByVal obj As TELVILIOMonBSKT, ByVal ID_mon_bskt As Integer) As Object()
@@ -78,15 +69,15 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function CapNhat_TELVILIOMonBSKT(ByVal obj As TELVILIOMonBSKT, ByVal ID_mon_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_Mon_Update", P(Mon(obj, ID_mon_bskt)))
+            Return Connect.ExecuteSP("BSKT_Mon_Update", ThamSoCap(Mon(obj, ID_mon_bskt)))
         End Function
 
         Public Function KhoaMo_MonTinChi(ByVal Lock As Boolean, ByVal ID_mon_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_Mon_Lock", P("@Locked", Lock, "@ID_mon_bskt", ID_mon_bskt))
+            Return Connect.ExecuteSP("BSKT_Mon_Lock", ThamSoCap("@Locked", Lock, "@ID_mon_bskt", ID_mon_bskt))
         End Function
 
         Public Function Xoa_TELVILIOMonBSKT(ByVal ID_mon_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_Mon_Delete", P("@ID_mon_bskt", ID_mon_bskt))
+            Return Connect.ExecuteSP("BSKT_Mon_Delete", ThamSoCap("@ID_mon_bskt", ID_mon_bskt))
         End Function
 
         Public Function KiemTra_MonTinChi(ByVal Hoc_ky_dk As Integer, ByVal ID_mon As Integer, ByVal So_hoc_trinh As Integer) As Boolean
@@ -118,40 +109,40 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function CapNhat_TELVILIOLopBSKT(ByVal obj As TELVILIOLopBSKT, ByVal ID_lop_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_Lop_Update", P(Lop(obj, ID_lop_bskt)))
+            Return Connect.ExecuteSP("BSKT_Lop_Update", ThamSoCap(Lop(obj, ID_lop_bskt)))
         End Function
 
         Public Function CapNhat_TELVILIOLopBSKTEdit(ByVal obj As TELVILIOLopBSKT, ByVal ID_lop_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_Lop_Update", P(Lop(obj, ID_lop_bskt)))
+            Return Connect.ExecuteSP("BSKT_Lop_Update", ThamSoCap(Lop(obj, ID_lop_bskt)))
         End Function
 
         Public Function CapNhat_TELVILIOLopBSKT_PhamVi(ByVal obj As TELVILIOLopBSKT, ByVal ID_lop_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_Lop_UpdatePhamVi", P("@ID_lop_bskt", ID_lop_bskt, "@ID_chuyen_nganh", obj.ID_chuyen_nganh, "@ID_chuyen_nganhs", obj.ID_chuyen_nganhs))
+            Return Connect.ExecuteSP("BSKT_Lop_UpdatePhamVi", ThamSoCap("@ID_lop_bskt", ID_lop_bskt, "@ID_chuyen_nganh", obj.ID_chuyen_nganh, "@ID_chuyen_nganhs", obj.ID_chuyen_nganhs))
         End Function
 
         Public Function Xoa_TELVILIOLopBSKT(ByVal ID_lop_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_Lop_Delete", P("@ID_lop_bskt", ID_lop_bskt))
+            Return Connect.ExecuteSP("BSKT_Lop_Delete", ThamSoCap("@ID_lop_bskt", ID_lop_bskt))
         End Function
 
         Public Function Check_SuKien_LopTinChi(ByVal ID_lop_bskt As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_SuKien_LopBSKT", P("@ID_lop_bskt", ID_lop_bskt))
+            Return Connect.SelectTableSP("BSKT_SuKien_LopBSKT", ThamSoCap("@ID_lop_bskt", ID_lop_bskt))
         End Function
 
         Public Function CapNhat_TELVILIOPhamViDangKy(ByVal obj As TELVILIOPhamViDangKy, ByVal ID_mon_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_PhamViDangKy_Update", P("@ID_mon_bskt", ID_mon_bskt, "@ID_he", obj.ID_he, "@ID_khoa", obj.ID_khoa, "@Khoa_hoc", obj.Khoa_hoc,
+            Return Connect.ExecuteSP("BSKT_PhamViDangKy_Update", ThamSoCap("@ID_mon_bskt", ID_mon_bskt, "@ID_he", obj.ID_he, "@ID_khoa", obj.ID_khoa, "@Khoa_hoc", obj.Khoa_hoc,
                 "@ID_nganh", obj.ID_nganh, "@ID_chuyen_nganh", obj.ID_chuyen_nganh))
         End Function
 
         Public Function Xoa_TELVILIOPhamViDangKy(ByVal ID_mon_bskt As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_PhamViDangKy_Delete", P("@ID_mon_bskt", ID_mon_bskt))
+            Return Connect.ExecuteSP("BSKT_PhamViDangKy_Delete", ThamSoCap("@ID_mon_bskt", ID_mon_bskt))
         End Function
 
         Private Shared Function LopHanhChinh(ByVal Ky_dang_ky As Integer, ByVal ID_he As Integer, ByVal Khoa_hoc As Integer, ByVal ID_dt As Integer, ByVal Da_phan_bo As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_LopHanhChinh", P("@ID_dot_tuyen", Ky_dang_ky, "@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@ID_dt", ID_dt, "@Da_phan_bo", Da_phan_bo))
+            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_LopHanhChinh", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@ID_dt", ID_dt, "@Da_phan_bo", Da_phan_bo))
         End Function
 
         Public Function HienThi_ESStkbPhamViDangKyLop_DanhSach(ByVal Ky_dang_ky As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_DanhSach", P("@ID_dot_tuyen", Ky_dang_ky, "@ID_dt", ID_dt, "@ID_lop", 0, "@ID_lop_bskts", Nothing, "@ID_mon_bskts", Nothing))
+            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_DanhSach", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@ID_dt", ID_dt, "@ID_lop", 0, "@ID_lop_bskts", Nothing, "@ID_mon_bskts", Nothing))
         End Function
 
         Public Function HienThi_ESStkbPhamViDangKy_ChuyenNganh_DanhSach(ByVal Ky_dang_ky As Integer, ByVal ID_he As Integer, ByVal Khoa_hoc As Integer, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
@@ -163,7 +154,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_ESStkbPhamViDangKyLopChon_DanhSach(ByVal Ky_dang_ky As Integer, ByVal ID_lop As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_LopChon", P("@ID_dot_tuyen", Ky_dang_ky, "@ID_lop", ID_lop))
+            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_LopChon", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@ID_lop", ID_lop))
         End Function
 
         Public Function HienThi_ESStkbPhamViDangKyLopPhanBo_DanhSach_LoaiMonTinChi(ByVal Ky_dang_ky As Integer, ByVal ID_dt As Integer, ByVal ID_lop As Integer, ByVal Ky_thu As Integer, ByVal ID_mon_bskts As String) As DataTable
@@ -171,7 +162,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_ESStkbPhamViDangKyLopPhanBo_DanhSach_LoaiMonTinChi(ByVal Ky_dang_ky As Integer, ByVal ID_dt As Integer, ByVal ID_lop As Integer, ByVal ID_mon_bskts As String) As DataTable
-            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_DanhSach", P("@ID_dot_tuyen", Ky_dang_ky, "@ID_dt", ID_dt, "@ID_lop", ID_lop, "@ID_lop_bskts", Nothing, "@ID_mon_bskts", ID_mon_bskts))
+            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_DanhSach", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@ID_dt", ID_dt, "@ID_lop", ID_lop, "@ID_lop_bskts", Nothing, "@ID_mon_bskts", ID_mon_bskts))
         End Function
 
         Public Function HienThi_ESStkbPhamViDangKyLopPhanBo_DanhSach(ByVal Ky_dang_ky As Integer, ByVal ID_dt As Integer, ByVal ID_lop As Integer, ByVal Ky_thu As Integer, ByVal ID_lop_bskts As String) As DataTable
@@ -179,11 +170,11 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_ESStkbPhamViDangKyLopPhanBo_DanhSach(ByVal Ky_dang_ky As Integer, ByVal ID_dt As Integer, ByVal ID_lop As Integer, ByVal ID_lop_bskts As String) As DataTable
-            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_DanhSach", P("@ID_dot_tuyen", Ky_dang_ky, "@ID_dt", ID_dt, "@ID_lop", ID_lop, "@ID_lop_bskts", ID_lop_bskts, "@ID_mon_bskts", Nothing))
+            Return Connect.SelectTableSP("BSKT_PhamViDangKyLop_DanhSach", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@ID_dt", ID_dt, "@ID_lop", ID_lop, "@ID_lop_bskts", ID_lop_bskts, "@ID_mon_bskts", Nothing))
         End Function
 
         Private Shared Function HocPhan(ByVal ID_lop As Integer, ByVal ID_dt As Integer, ByVal Chon As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_PhamViDangKyHocPhan_DanhSach", P("@ID_lop", ID_lop, "@ID_dt", ID_dt, "@Chon", Chon))
+            Return Connect.SelectTableSP("BSKT_PhamViDangKyHocPhan_DanhSach", ThamSoCap("@ID_lop", ID_lop, "@ID_dt", ID_dt, "@Chon", Chon))
         End Function
 
         Public Function HienThi_ESStkbPhamViDangKyHocPhan_DanhSach(ByVal ID_lop As Integer) As DataTable
@@ -199,7 +190,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function ThemMoi_ESStkbPhamViDangKyLop(ByVal ID_lop_bskt As Integer, ByVal ID_lop As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_PhamViDangKyLop_Insert", P("@ID_lop_bskt", ID_lop_bskt, "@ID_lop", ID_lop))
+            Return Connect.ExecuteSP("BSKT_PhamViDangKyLop_Insert", ThamSoCap("@ID_lop_bskt", ID_lop_bskt, "@ID_lop", ID_lop))
         End Function
 
         Public Function CheckExist_tkbPhamViDangKyLop(ByVal ID_lop_bskt As Integer, ByVal ID_lop As Integer) As Boolean
@@ -207,11 +198,11 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function Xoa_ESStkbPhamViDangKyLop(ByVal ID_lop_bskt As Integer, ByVal ID_lop As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_PhamViDangKyLop_Delete", P("@ID_lop_bskt", ID_lop_bskt, "@ID_lop", ID_lop))
+            Return Connect.ExecuteSP("BSKT_PhamViDangKyLop_Delete", ThamSoCap("@ID_lop_bskt", ID_lop_bskt, "@ID_lop", ID_lop))
         End Function
 
         Public Function ThemMoi_ESStkbPhamViDangKyHocPhan(ByVal ID_mon As Integer, ByVal ID_lop As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_PhamViDangKyHocPhan_Insert", P("@ID_mon", ID_mon, "@ID_lop", ID_lop))
+            Return Connect.ExecuteSP("BSKT_PhamViDangKyHocPhan_Insert", ThamSoCap("@ID_mon", ID_mon, "@ID_lop", ID_lop))
         End Function
 
         Public Function CheckExist_tkbPhamViDangKyHocPhan(ByVal ID_mon As Integer, ByVal ID_lop As Integer) As Boolean
@@ -219,7 +210,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function Xoa_ESStkbPhamViDangKyHocPhan(ByVal ID_mon As Integer, ByVal ID_lop As Integer) As Integer
-            Return Connect.ExecuteSP("BSKT_PhamViDangKyHocPhan_Delete", P("@ID_mon", ID_mon, "@ID_lop", ID_lop))
+            Return Connect.ExecuteSP("BSKT_PhamViDangKyHocPhan_Delete", ThamSoCap("@ID_mon", ID_mon, "@ID_lop", ID_lop))
         End Function
     End Class
 End Namespace
