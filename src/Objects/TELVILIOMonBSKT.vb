@@ -24,21 +24,11 @@ Namespace Global.TELVILIO.Objects
 
     ''' <summary>The classes of a subject.</summary>
     Public Class TELVILIODanhSachLopBSKT
-        Private arr As New List(Of TELVILIOLopBSKT)
-
-        Public Sub Add(ByVal obj As TELVILIOLopBSKT)
-            arr.Add(obj)
-        End Sub
-
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return arr.Count
-            End Get
-        End Property
+        Inherits TELVILIOCollection(Of TELVILIOLopBSKT)
 
         Default Public ReadOnly Property TELVILIODanhSachLopBSKT(ByVal idx As Integer) As TELVILIOLopBSKT
             Get
-                Return arr(idx)
+                Return mList(idx)
             End Get
         End Property
     End Class

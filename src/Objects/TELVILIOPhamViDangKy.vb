@@ -13,30 +13,20 @@ Namespace Global.TELVILIO.Objects
 
     ''' <summary>The registration scopes of a subject; its own ID_he..ID_chuyen_nganh are the subject's main scope.</summary>
     Public Class TELVILIODanhSachPhamViDangKy
-        Private arr As New List(Of TELVILIOPhamViDangKy)
+        Inherits TELVILIOCollection(Of TELVILIOPhamViDangKy)
         Public Property ID_he As Integer
         Public Property ID_khoa As Integer
         Public Property Khoa_hoc As Integer
         Public Property ID_chuyen_nganh As Integer
 
-        Public Sub Add(ByVal obj As TELVILIOPhamViDangKy)
-            arr.Add(obj)
-        End Sub
-
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return arr.Count
-            End Get
-        End Property
-
         Default Public ReadOnly Property TELVILIODanhSachPhamViDangKy(ByVal idx As Integer) As TELVILIOPhamViDangKy
             Get
-                Return arr(idx)
+                Return mList(idx)
             End Get
         End Property
 
         Public Function Tim_idx(ByVal ID_mon_bskt As Integer) As Integer
-            Return arr.FindIndex(Function(x) x.ID_mon_bskt = ID_mon_bskt)
+            Return mList.FindIndex(Function(x) x.ID_mon_bskt = ID_mon_bskt)
         End Function
     End Class
 End Namespace
