@@ -563,7 +563,7 @@ CREATE TABLE BSKT_SuKien (
     Tu_tuan INT, Den_tuan INT, Tu_ngay DATETIME, Den_ngay DATETIME, Tu_nam INT, Den_nam INT, ID_kh INT
 );
 CREATE TABLE BSKT_KeHoachTuan (Ky_dang_ky INT, Tuan_thu INT, Tuan_thu_trong_dot INT, Nam INT, Tu_ngay DATETIME, Den_ngay DATETIME);
-CREATE TABLE PLAN_KeHoachTuan (Ky_dang_ky INT, Tuan_thu INT, Tuan_thu_trong_dot INT, Nam INT, Tu_ngay DATETIME, Den_ngay DATETIME);
+CREATE TABLE PLAN_KeHoachTuan (Ky_dang_ky INT, Tuan_thu INT, Tuan_thu_trong_dot INT);
 CREATE TABLE PLAN_KeHoachKhac (Hoc_ky INT, Nam_hoc NVARCHAR(20), ID_he INT, ID_khoa INT, Khoa_hoc INT, ID_nganh INT, ID_chuyen_nganh INT, Tu_ngay DATETIME, Den_ngay DATETIME, Ky_hieu NVARCHAR(10));
 CREATE TABLE PLAN_KeHoachKyHieu (Ky_hieu NVARCHAR(10), Noi_dung NVARCHAR(100));
 CREATE TABLE PLAN_HocKyDangKyQuyDinh (Hoc_ky INT, Nam_hoc NVARCHAR(20), ID_he INT, So_tin_chi_min INT, So_tin_chi_max INT);

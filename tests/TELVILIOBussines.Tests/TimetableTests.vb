@@ -11,7 +11,7 @@ Friend Module TimetableData
                    "(1, 11, 0, 0, 3, 1, 9, 1, 36, 44, '2025-09-01', '2025-10-31', 2025, 2025), (2, 12, 1, 5, 3, 2, 8, 1, 36, 44, '2025-09-01', '2025-10-31', 2025, 2025), " &
                    "(3, 13, 0, 0, 3, 1, 9, 1, 44, 51, '2025-11-01', '2025-12-20', 2025, 2025), (4, 11, -1, -1, 3, 0, 9, 0, 36, 44, NULL, NULL, 2025, 2025)",
                    "INSERT INTO BSKT_KeHoachTuan (Ky_dang_ky, Tuan_thu, Tuan_thu_trong_dot, Nam) VALUES (5, 36, 1, 2025), (5, 44, 9, 2025), (5, 51, 16, 2025)",
-                   "INSERT INTO PLAN_KeHoachTuan (Ky_dang_ky, Tuan_thu, Tuan_thu_trong_dot, Nam) VALUES (5, 36, 1, 2025), (5, 44, 9, 2025), (5, 51, 16, 2025)")
+                   "INSERT INTO PLAN_KeHoachTuan (Ky_dang_ky, Tuan_thu, Tuan_thu_trong_dot) VALUES (5, 36, 1), (5, 44, 9), (5, 51, 16)")
     End Sub
 
     Friend Function Ids(ByVal list As IEnumerable(Of Su_kienModel)) As String
