@@ -95,10 +95,10 @@ Partial Public Class Diem_Bussines
         If Not dt_result.Columns.Contains("TBCHT10_lan1") Then
             dt_result.Columns.Add("TBCHT10_lan1", GetType(Double))
         End If
-        If Not dt_result.Columns.Contains("So_hoc_trinh") Then
+        If Not dt_result.Columns.Contains("So_hoc_trinh_lan1") Then
             dt_result.Columns.Add("So_hoc_trinh_lan1", GetType(Double))
         End If
-        If Not dt_result.Columns.Contains("So_hoc_trinh_tl") Then
+        If Not dt_result.Columns.Contains("So_hoc_trinh_tl_lan1") Then
             dt_result.Columns.Add("So_hoc_trinh_tl_lan1", GetType(Double))
         End If
 
@@ -164,10 +164,10 @@ Partial Public Class Diem_Bussines
         ' stored as text.
         For count_monhoc = 0 To dsMonHoc.Count - 1
             If dt_result.Columns.IndexOf("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dt_result.Columns.Add("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dt_result.Columns.Add("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dt_result.Columns.IndexOf("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dt_result.Columns.Add("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dt_result.Columns.Add("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
 
             If dt_result.Columns.IndexOf("MC" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(count_monhoc), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
@@ -236,7 +236,7 @@ Partial Public Class Diem_Bussines
             SHT_d4_tich_luy_tl = 0
             SHT_d4_lan1_tl = 0
             'Check xếp loại
-            If dvRL.Count > 0 Then
+            If dvRL IsNot Nothing AndAlso dvRL.Count > 0 Then
                 ' Only the first row matching the student is read. An empty ID_xep_loai leaves the
                 ' defaults of 0 and "", and an empty view skips the lookup entirely.
                 dvRL.RowFilter = "ID_sv='" & dt_result.Rows(sv)("ID_sv").ToString & "'"
@@ -252,7 +252,7 @@ Partial Public Class Diem_Bussines
                 dvRL.RowFilter = "1=1"
             End If
             'Check điểm thưởng
-            If dvDiemThuong.Count > 0 Then
+            If dvDiemThuong IsNot Nothing AndAlso dvDiemThuong.Count > 0 Then
                 ' The same first-match rule as for dvRL applies. A missing or empty Diem_thuong
                 ' leaves the bonus at 0, and the filter is cleared afterwards for the same reason.
                 dvDiemThuong.RowFilter = "ID_sv='" & dt_result.Rows(sv)("ID_sv").ToString & "'"
@@ -311,7 +311,7 @@ Partial Public Class Diem_Bussines
                         Diem_chu_max = d.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
                         'tính điểm hệ 10 cho điểm tốt nghiệp: tổng kết/ tồng kết lần 1: bằng điểm thi tốt nghiệp
                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(mh).Mon_tot_nghiep Then
-                            DiemHe10_chuanhoa_lan1 = Math.Round(d.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
+                            DiemHe10_chuanhoa_lan1 = Math.Round(d.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             ' The 0.00001 nudge lifts values that floating-point arithmetic left
                             ' just under a rounding boundary. Example: 6.8449999 becomes 6.8450099
                             ' and rounds to 6.85 at two digits rather than 6.84. Graduation
@@ -319,7 +319,7 @@ Partial Public Class Diem_Bussines
                             ' Lam_tron_TBCMH.
                             DiemHe10_chuanhoa_max = Math.Round(d.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Thi_cai_thien, Thanh_pham_thi, Di_thi_lan, 0, "", False, "") + 0.00001, Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                         Else
-                            DiemHe10_chuanhoa_lan1 = Math.Round(d.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
+                            DiemHe10_chuanhoa_lan1 = Math.Round(d.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             DiemHe10_chuanhoa_max = Math.Round(d.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Thi_cai_thien, Thanh_pham_thi, Di_thi_lan, 0, "", False, "") + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         End If
                         Ghi_chu_lan1 = d.dsDiemThi.Ghi_chu_lan1
@@ -357,7 +357,7 @@ Partial Public Class Diem_Bussines
                         ' display cells.
                         If flag Then
                             SoLanThi_Max = d.dsDiemThi.Count
-                            Diem_so_lan1 = Math.Round(d.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                            Diem_so_lan1 = Math.Round(d.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_lan1 = d.dsDiemThi.Diem_chu_lan1
                             Diem_so_max = Math.Round(d.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_max = d.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -628,7 +628,7 @@ Partial Public Class Diem_Bussines
                         ' Subjects outside any elective group take the same steps as a counted
                         ' elective, without the registration check.
                         SoLanThi_Max = d.dsDiemThi.Count
-                        Diem_so_lan1 = Math.Round(d.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                        Diem_so_lan1 = Math.Round(d.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         Diem_chu_lan1 = d.dsDiemThi.Diem_chu_lan1
                         Diem_so_max = Math.Round(d.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         Diem_chu_max = d.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -827,9 +827,9 @@ Partial Public Class Diem_Bussines
                         End If
                         If Hien_thi_diem = 0 Then
                             If Ghi_chu_max = "MH" Then
-                                dt_result.Rows(sv)("M" & ID_mon.ToString) = Diem_chu_max
-                            Else
                                 dt_result.Rows(sv)("M" & ID_mon.ToString) = Ghi_chu_max
+                            Else
+                                dt_result.Rows(sv)("M" & ID_mon.ToString) = Diem_chu_max
                             End If
                         ElseIf Hien_thi_diem = 1 Then
                             If Diem_so_max >= 0 Then

@@ -92,10 +92,10 @@ Partial Public Class Diem_Bussines
         If dt.Columns.Contains("TBCHT10_lan1") = False Then
             dt.Columns.Add("TBCHT10_lan1", GetType(Double))
         End If
-        If dt.Columns.Contains("So_hoc_trinh") = False Then
+        If dt.Columns.Contains("So_hoc_trinh_lan1") = False Then
             dt.Columns.Add("So_hoc_trinh_lan1", GetType(Double))
         End If
-        If dt.Columns.Contains("So_hoc_trinh_tl") = False Then
+        If dt.Columns.Contains("So_hoc_trinh_tl_lan1") = False Then
             dt.Columns.Add("So_hoc_trinh_tl_lan1", GetType(Double))
         End If
 
@@ -166,10 +166,10 @@ Partial Public Class Diem_Bussines
         ' Hien_thi_ghi_chu is set.
         For j As Integer = 0 To dsMonHoc.Count - 1
             If dt.Columns.IndexOf("M1_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dt.Columns.Add("M1_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dt.Columns.Add("M1_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dt.Columns.IndexOf("M2_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dt.Columns.Add("M2_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dt.Columns.Add("M2_" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dt.Columns.IndexOf("MC" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
                 dt.Columns.Add("MC" & DirectCast(dsMonHoc(j), TELVILIOMonHoc).ID_mon.ToString) 'Chu
@@ -200,6 +200,7 @@ Partial Public Class Diem_Bussines
         ' row in the Added state removes it from the collection at once, and a forward loop would
         ' then skip the row that slides into its index.
         For i As Integer = dt.Rows.Count - 1 To 0 Step -1
+            TBCHT = 0 : TBCHT10 = 0
             ' Every total is reset here for each student, because a value left over from the
             ' previous row would flow into this student's averages.
             So_mon_no = 0
@@ -285,14 +286,14 @@ Partial Public Class Diem_Bussines
                             Diem_so_max = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_max = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
                             If DirectCast(dsMonHoc(j), TELVILIOMonHoc).Mon_tot_nghiep Then
-                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
+                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 ' 0.00001 is added before rounding so that a value stored just
                                 ' below a midpoint still rounds up. For example, 6.45 held as
                                 ' 6.4499999 would round to 6.4 at one decimal, but 6.4500099
                                 ' rounds to 6.5.
                                 TBCMH_max = Math.Round((.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(str_ky, str_nam_hoc, str_lan_thi, 0, "", False, "") + 0.00001), Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                             Else
-                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, MidpointRounding.AwayFromZero)
+                                TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 TBCMH_max = Math.Round((.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(str_ky, str_nam_hoc, str_lan_thi, 0, "", False, "") + 0.00001), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             End If
                             Ghi_chu_lan1 = .dsDiemThi.Ghi_chu_lan1
@@ -332,7 +333,7 @@ Partial Public Class Diem_Bussines
                             If bLayDiemTichLuy Then
                                 demmonHK = .dsDiemThi.Count
 
-                                Diem_so_lan1 = Math.Round(.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                                Diem_so_lan1 = Math.Round(.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 Diem_chu_lan1 = .dsDiemThi.Diem_chu_lan1
                                 Diem_so_max = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 Diem_chu_max = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -593,7 +594,7 @@ Partial Public Class Diem_Bussines
                             ' Subjects outside elective groups are scored by the same rules as
                             ' accepted electives, without the equivalence check.
                             demmonHK = .dsDiemThi.Count
-                            Diem_so_lan1 = Math.Round(.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                            Diem_so_lan1 = Math.Round(.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_lan1 = .dsDiemThi.Diem_chu_lan1
                             Diem_so_max = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_max = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)

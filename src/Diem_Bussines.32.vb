@@ -167,10 +167,10 @@ Partial Public Class Diem_Bussines
             ' subject 5 gives "M1_5". MC, M and MG are untyped and so hold strings. MG exists only
             ' when notes are requested.
             If dtDanhSachSinhVien_tmp.Columns.IndexOf("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dtDanhSachSinhVien_tmp.Columns.Add("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dtDanhSachSinhVien_tmp.Columns.Add("M1_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dtDanhSachSinhVien_tmp.Columns.IndexOf("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
-                dtDanhSachSinhVien_tmp.Columns.Add("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString, GetType(Double))
+                dtDanhSachSinhVien_tmp.Columns.Add("M2_" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString, GetType(String))
             End If
             If dtDanhSachSinhVien_tmp.Columns.IndexOf("MC" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString) = -1 Then
                 dtDanhSachSinhVien_tmp.Columns.Add("MC" & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon), TELVILIOMonHoc).ID_mon.ToString)
@@ -199,6 +199,7 @@ Partial Public Class Diem_Bussines
         Dim objDanhSachXetTotNghiep_DataAccess As New DanhSachXetTotNghiep_DataAccess
         'END - Add 06/05/2013
         For i As Integer = dtDanhSachSinhVien_tmp.Rows.Count - 1 To 0 Step -1
+            TBCHT_lan2 = 0 : TBCHT10_lan2 = 0
             Dem_mon_na = 0
             Tong_diem4 = 0
             TBCTL_lan2 = 0
@@ -295,9 +296,7 @@ Partial Public Class Diem_Bussines
                         Continue For
                     End If
                     clngCount_So_mon_no = esDiem.dsDiemThi.Count
-                    ' The first-attempt 4-point score is rounded to a whole number, half away from
-                    ' zero. For example, 2.5 becomes 3 and 1.4 becomes 1.
-                    Diem_so_lan1 = Math.Round(esDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
+                    Diem_so_lan1 = Math.Round(esDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                     Diem_chu_lan1 = esDiem.dsDiemThi.Diem_chu_lan1()
                     Diem_so_max_TongHop = Math.Round(esDiem.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                     Diem_chu_max_TongHop = esDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -564,13 +563,12 @@ Partial Public Class Diem_Bussines
                         End If
                     End If
 
-                    ' In letter mode the M column shows the note, or the letter when the note is
-                    ' "MH". An empty note leaves an empty string.
+                    ' In letter mode the M column shows the letter, or the note when it is "MH".
                     If Hien_thi_diem = 0 Then
                         If Ghi_chu_max_lan2 = "MH" Then
-                            dtDanhSachSinhVien_tmp.Rows(i).Item("M" & Id_mon.ToString) = Diem_chu_max_TongHop
-                        Else
                             dtDanhSachSinhVien_tmp.Rows(i).Item("M" & Id_mon.ToString) = Ghi_chu_max_lan2
+                        Else
+                            dtDanhSachSinhVien_tmp.Rows(i).Item("M" & Id_mon.ToString) = Diem_chu_max_TongHop
                         End If
                     ElseIf Hien_thi_diem = 1 Then
                         If Diem_so_max_TongHop >= 0 Then

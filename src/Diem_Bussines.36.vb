@@ -83,6 +83,7 @@ Partial Public Class Diem_Bussines
         ' index i never shifts the indices still to be visited, whether Delete removes the row at
         ' once or only marks it.
         For i As Integer = dtDiemTichLuy.Rows.Count - 1 To 0 Step -1
+            TBCHT = 0 : TBCHT10 = 0
             SoMonNo = 0 : Tong_diem4 = 0 : Tong_diem_Tl = 0 : Tong_diem_Tl10 = 0 : Tong_diem10 = 0 : So_hoc_trinh_Tl = 0 : So_hoc_trinh_Tl_hs = 0
             So_hoc_trinh = 0 : So_hoc_trinh_hs = 0 : Tong_so_hoc_trinh = 0 : Name_mon_no = "" : So_mon_dat_diem_D_xuong = 0
             So_hoc_trinh_No = 0 : So_hoc_trinh_chua_hoc = 0
@@ -139,14 +140,14 @@ Partial Public Class Diem_Bussines
                         M2 = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
                         '13.06.2022 them doan nay
                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).Mon_tot_nghiep = True Then
-                            TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
+                            TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             ' Adding 0.00001 before rounding lifts values stored just below a
                             ' midpoint. With one digit, 6.8499999 becomes 6.8500099 and rounds to
                             ' 6.9, not 6.8. Mon_tot_nghiep courses round to
                             ' Lam_tron_TBCMH_TotNghiep digits, all others to Lam_tron_TBCMH.
                             Diem = Math.Round(oDiem.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(ChiTietMonThi, ChiTietThanhPhan, ChiTietKhac, 0, "", False, "") + 0.00001, Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                         Else
-                            TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), MidpointRounding.AwayFromZero)
+                            TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem = Math.Round(oDiem.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(ChiTietMonThi, ChiTietThanhPhan, ChiTietKhac, 0, "", False, "") + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         End If
                         ghichu_lan1 = oDiem.dsDiemThi.Ghi_chu_lan1()
@@ -171,10 +172,7 @@ Partial Public Class Diem_Bussines
                         If bCheck = True Then
                             '---Lay diem thi trong bang diem thi
                             So_lan_thi = oDiem.dsDiemThi.Count
-                            ' With no digits argument, Math.Round returns a whole number, so
-                            ' Diem10nl carries no decimals (2.5 becomes 3) while Diem10 keeps
-                            ' Lam_tron_TBCMH digits.
-                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
+                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             M1 = oDiem.dsDiemThi.Diem_chu_lan1()
                             Diem10 = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             M2 = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -192,8 +190,7 @@ Partial Public Class Diem_Bussines
                             If ghichu <> "M" Then
                                 If So_lan_thi > 1 Then
                                     Diem_cu = Math.Round(oDiem.dsDiemThi.TBCMH_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                    ' Diem10_cu is rounded to a whole number here, as Diem10nl is.
-                                    Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), MidpointRounding.AwayFromZero)
+                                    Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     M_cuoi = oDiem.dsDiemThi.Diem_chu_lan_cuoi()
                                     ghichu_cuoi = oDiem.dsDiemThi.Ghi_chu_lan_cuoi(0, "")
                                     If Diem >= 0 And TBCnl >= 0 Then
@@ -201,7 +198,7 @@ Partial Public Class Diem_Bussines
                                         ' comparing and display.
                                         If ghichu_lan1 = "P" Then
                                             TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), MidpointRounding.AwayFromZero)
+                                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                             M1 = oDiem.dsDiemThi.Diem_chu_lan_2Sau_P
                                             ghichu_lan1 = oDiem.dsDiemThi.Ghi_chu_lan_2Sau_P
                                         End If
@@ -435,7 +432,7 @@ Partial Public Class Diem_Bussines
                         End If
                     Else
                         So_lan_thi = oDiem.dsDiemThi.Count
-                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
+                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         M1 = oDiem.dsDiemThi.Diem_chu_lan1()
                         Diem10 = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         M2 = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -451,13 +448,13 @@ Partial Public Class Diem_Bussines
                         If ghichu <> "M" Then
                             If So_lan_thi > 1 Then
                                 Diem_cu = Math.Round(oDiem.dsDiemThi.TBCMH_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), MidpointRounding.AwayFromZero)
+                                Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 M_cuoi = oDiem.dsDiemThi.Diem_chu_lan_cuoi()
                                 ghichu_cuoi = oDiem.dsDiemThi.Ghi_chu_lan_cuoi(0, "")
                                 If Diem >= 0 And TBCnl >= 0 Then
                                     If ghichu_lan1 = "P" Then
                                         TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), MidpointRounding.AwayFromZero)
+                                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                         M1 = oDiem.dsDiemThi.Diem_chu_lan_2Sau_P
                                         ghichu_lan1 = oDiem.dsDiemThi.Ghi_chu_lan_2Sau_P
                                     End If

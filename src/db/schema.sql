@@ -25,7 +25,9 @@ CREATE TABLE STU_HoSoSinhVien (
     Dien_thoai NVARCHAR(20),
     Email NVARCHAR(100),
     Facebook NVARCHAR(100),
-    Ngay_nhap_hoc DATETIME
+    Ngay_nhap_hoc DATETIME,
+    Ho_dem NVARCHAR(80), Ten NVARCHAR(30), Trang_thai_hoc NVARCHAR(50),
+    ID_gioi_tinh INT, Dan_toc NVARCHAR(50), Ma_tinh NVARCHAR(10)
 );
 
 CREATE TABLE STU_BaoHiem (
@@ -42,7 +44,7 @@ CREATE TABLE STU_BaoHiem (
 -- PhanLoaiHocBong_Bussines, XetTotNghiep_LanXet_Bussines, DanhSachTraBangTotNghiep_Bussines
 CREATE TABLE STU_XepLoaiHocBong (
     ID_xep_loai_hb INT PRIMARY KEY,
-    Xep_loai NVARCHAR(50)
+    Ten_xep_loai NVARCHAR(50)
 );
 
 CREATE TABLE STU_DoiTuongHocBong (
@@ -79,7 +81,11 @@ CREATE TABLE MARK_XetTotNghiep (
     ID_sv INT,
     ID_he INT,
     Nam_hoc NVARCHAR(20),
-    Lan_xet INT
+    Lan_xet INT,
+    Lock BIT DEFAULT 0, So_bang NVARCHAR(20), TBCHT FLOAT, TBCHT10 FLOAT, PhanTram_ThiLai FLOAT, ID_xep_loai INT, Xep_hang NVARCHAR(50),
+    So_hieu NVARCHAR(50), So_vao_so NVARCHAR(50), So_QD NVARCHAR(50), Ngay_QD DATETIME, No_GDTC NVARCHAR(5), No_GDQP NVARCHAR(5), No_TH NVARCHAR(5), No_NN NVARCHAR(5),
+    Tin_chi_bat_buoc FLOAT, Tin_chi_tu_chon_thieu FLOAT, Tin_chi_da_tich_luy FLOAT, Thong_tin_tin_chi_hoc_phan NVARCHAR(1000), Ky_thieu_tin_chi_tu_chon NVARCHAR(200),
+    Ly_do NVARCHAR(2000), Ly_do_chi_tiet NVARCHAR(4000), Dat_tot_nghiep BIT
 );
 
 -- DanhSachHoiDong, DanhSachHoiDongDeCuong, DanhSachHoiDongPhanBien, DanhSachHoiThaoCapKhoa, DanhSachHoiThaoCapTruong,
@@ -426,13 +432,16 @@ CREATE TABLE STU_DiemNgoaiNgu (ID_sv INT, ID_loai_ngoai_ngu INT, Hoc_ky INT, Nam
 CREATE TABLE MARK_Diem (
     ID_diem INTEGER PRIMARY KEY AUTOINCREMENT,
     ID_dv NVARCHAR(10), ID_sv INT, ID_mon INT, ID_dt INT, ID_he INT,
-    Hoc_ky INT, Nam_hoc NVARCHAR(20), Tinh_tich_luy BIT, Duyet BIT, ThongTu_QuyChe NVARCHAR(20)
+    Hoc_ky INT, Nam_hoc NVARCHAR(20), Tinh_tich_luy BIT, Duyet BIT, ThongTu_QuyChe NVARCHAR(20),
+    Diem_thi FLOAT, Diem_so FLOAT, Diem_chu NVARCHAR(5),
+    TBCMH FLOAT
 );
 CREATE TABLE MARK_DiemThi (
     ID_diem_thi INTEGER PRIMARY KEY AUTOINCREMENT,
     ID_diem INT, Lan_thi INT, Diem_thi FLOAT, TBCMH FLOAT, Diem_chu NVARCHAR(5), Diem_so FLOAT,
     Ghi_chu NVARCHAR(20), Ghi_chu_thi NVARCHAR(50), Locked BIT, Locked_kt BIT,
-    Hoc_ky_thi INT, Nam_hoc_thi NVARCHAR(20), Ky_phu_thi INT, So_bao_danh NVARCHAR(20), So_phach NVARCHAR(20)
+    Hoc_ky_thi INT, Nam_hoc_thi NVARCHAR(20), Ky_phu_thi INT, So_bao_danh NVARCHAR(20), So_phach NVARCHAR(20),
+    ID_dot_thi INT
 );
 CREATE TABLE MARK_DiemThanhPhan (
     ID_diem_tp INTEGER PRIMARY KEY AUTOINCREMENT,
@@ -476,7 +485,7 @@ CREATE TABLE MARK_XepLoaiHocTap (ID_xep_loai INT, Xep_loai NVARCHAR(50), Tu_diem
 CREATE TABLE MARK_XepLoaiChungChi (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_XepHangHocLuc (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT);
 CREATE TABLE MARK_XepHangNamDaoTao (ID_xep_hang INT, Nam_thu INT, Tu_tin_chi FLOAT, Den_tin_chi FLOAT);
-CREATE TABLE MARK_XepHangTotNghiep (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Thang_diem INT);
+CREATE TABLE MARK_XepHangTotNghiep (ID_xep_hang INT, Xep_hang NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Thang_diem INT, Xep_hang_En NVARCHAR(50));
 CREATE TABLE MARK_DiemKyHieu (Ky_hieu NVARCHAR(10), Ten_ky_hieu NVARCHAR(100), Diem_thuong FLOAT);
 CREATE TABLE MARK_DiemKyHieuThanhPhan (Id INT, GhiChu NVARCHAR(200));
 CREATE TABLE MARK_MonHoc (
@@ -497,16 +506,42 @@ CREATE TABLE MARK_TongHopDiemKy (
 CREATE TABLE MARK_TongHopDiemNam (ID_sv INT, Nam_hoc NVARCHAR(20), ID_xep_loai INT, TBCHT_KY1 FLOAT, TBCHT_KY_Max FLOAT);
 CREATE TABLE MARK_XetLenLop (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Muc_canh_bao_ky INT, Lan_canh_bao INT, Lan_canh_bao_hd INT, Thoi_hoc BIT, Ly_do NVARCHAR(500));
 CREATE TABLE MARK_DiemRenLuyen (ID_sv INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Tong_diem FLOAT);
-CREATE TABLE MARK_XepLoaiRenLuyen (Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Diem_thuong FLOAT);
+CREATE TABLE MARK_XepLoaiRenLuyen (Xep_loai NVARCHAR(50), Tu_diem FLOAT, Den_diem FLOAT, Diem_thuong FLOAT,
+    ID_xep_loai INT);
 CREATE TABLE STU_KyLuat (ID_sv INT, Hoc_vu BIT, Muc_xu_ly INT, Ngay_ky_luat DATETIME);
 CREATE TABLE BSKT_DangKyMon (ID_sv INT, ID_mon INT, ID_lop_tc INT, Hoc_ky INT, Nam_hoc NVARCHAR(20), Ky_dang_ky INT, So_tin_chi FLOAT, No_hoc_phi BIT);
 CREATE TABLE PLAN_ChuongTrinhDaoTaoNhomTuChon (ID_dt INT, Nhom_tu_chon INT, So_mon_tu_chon INT, So_mon_dang_ky INT, So_tin_chi_tu_chon FLOAT);
 CREATE TABLE PLAN_MonThayThe (ID_dt INT, ID_mon INT, ID_mon_thay_the INT);
 CREATE TABLE Mark_HocPhanMien (ID_sv INT, ID_mon INT, ID_dt INT);
 CREATE TABLE MARK_XetTotNghiepDangKy (ID_sv INT, Dot_xet NVARCHAR(50));
-CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT);
+CREATE TABLE MARK_ChungChiMon (ID_chung_chi INT, ID_mon INT,
+    ThongTu_QuyChe NVARCHAR(20));
 CREATE TABLE MARK_ChuyenDiemNganh (ID_dt INT, ID_mon_chuyen INT, ID_mon_duoc_chuyen INT, ID_diem_chuyen INT);
 
+-- Diem_Bussines summaries (issue 11): whole-course bonus.
+CREATE TABLE MARK_DiemThuong_ToanKhoa (ID_sv INT, Diem_thuong FLOAT);
+-- TongHopDiem_Bussines
+CREATE TABLE MARK_TongHopDiemToanKhoa (ID_sv INT, ID_dt INT, Ky_thus NVARCHAR(50), ID_xep_loai INT, TBCHT_KY1 FLOAT, TBCHT_KY_Max FLOAT, So_hoc_trinh_tl FLOAT);
+
+-- HocBong
+CREATE TABLE STU_XepLoaiHocBong_RangBuoc (ID_xep_loai INT, FieldName NVARCHAR(50), Value FLOAT, ID_toan_tu INT);
+CREATE TABLE STU_DinhMucTienHocBong (PhanLoai INT, ID INT, ID_xep_loai_hb INT, Nam_hoc NVARCHAR(20), Hoc_ky INT, ID_khoa INT, So_tien INT);
+
+-- DanhSachXetTotNghiep_Bussines
+CREATE TABLE MARK_XetTotNghiep_Nganh2 (ID_sv INT, ID_he INT, Nam_hoc NVARCHAR(20), Lan_xet INT,
+    Lock BIT DEFAULT 0, So_bang NVARCHAR(20), TBCHT FLOAT, TBCHT10 FLOAT, PhanTram_ThiLai FLOAT, ID_xep_loai INT, Xep_hang NVARCHAR(50),
+    So_hieu NVARCHAR(50), So_vao_so NVARCHAR(50), So_QD NVARCHAR(50), Ngay_QD DATETIME, No_GDTC NVARCHAR(5), No_GDQP NVARCHAR(5), No_TH NVARCHAR(5), No_NN NVARCHAR(5),
+    Tin_chi_bat_buoc FLOAT, Tin_chi_tu_chon_thieu FLOAT, Tin_chi_da_tich_luy FLOAT, Thong_tin_tin_chi_hoc_phan NVARCHAR(1000), Ky_thieu_tin_chi_tu_chon NVARCHAR(200),
+    Ly_do NVARCHAR(2000), Ly_do_chi_tiet NVARCHAR(4000), Dat_tot_nghiep BIT
+);
+CREATE TABLE STU_Khoa (ID_khoa INT PRIMARY KEY, Ten_khoa NVARCHAR(200));
+CREATE TABLE STU_Nganh (ID_nganh INT PRIMARY KEY, Ten_nganh NVARCHAR(200), Ten_nganh_En NVARCHAR(200));
+CREATE TABLE STU_ChuyenNganh_Nganh (ID_chuyen_nganh INT PRIMARY KEY, ID_nganh INT, Chuyen_nganh_En NVARCHAR(200));
+CREATE TABLE dmHe_TiengAnh (ID_he INT PRIMARY KEY, Ten_he_En NVARCHAR(100));
+CREATE TABLE dmLoaiChungChiSinhVien (ID_chung_chi INT PRIMARY KEY, Loai_chung_chi NVARCHAR(100));
+CREATE TABLE PLAN_ChungChiChuongTrinh (ID_dt INT, ID_chung_chi INT);
+CREATE TABLE STU_ChungChiSinhVien (ID_sv INT, ID_chung_chi INT);
+CREATE TABLE STU_NoKhac (ID_sv INT, Ly_do NVARCHAR(500));
 -- Diem_Bussines academic standing, promotion, thesis eligibility, second major (issue 12)
 CREATE TABLE MARK_QuyetDinhThoiHoc (ID_qd INTEGER PRIMARY KEY, Loai_qd INT, Hoc_ky INT, Nam_hoc NVARCHAR(20));
 CREATE TABLE MARK_QuyetDinhThoiHocChiTiet (ID_qd INT, ID_sv INT);
