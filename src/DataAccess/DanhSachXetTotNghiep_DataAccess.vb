@@ -5,106 +5,92 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     ''' <summary>Stored-procedure calls of the graduation and progression reviews.</summary>
     Public Class DanhSachXetTotNghiep_DataAccess
-        Private Shared Function P(ByVal ParamArray nv() As Object) As SqlParameter()
-            Dim prms((nv.Length \ 2) - 1) As SqlParameter
-            For i As Integer = 0 To prms.Length - 1
-                prms(i) = New SqlParameter(CStr(nv(2 * i)), If(nv(2 * i + 1), ""))
-            Next
-            Return prms
-        End Function
-
-        Private Shared Function Gia_tri(ByVal sp As String, ByVal prms() As SqlParameter) As Object
-            Dim dt As DataTable = Connect.SelectTableSP(sp, prms)
-            If dt.Rows.Count = 0 OrElse IsDBNull(dt.Rows(0)(0)) Then Return 0
-            Return dt.Rows(0)(0)
-        End Function
-
         Public Function Check_MonBatBuoc_SV(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonBatBuoc_ChuaDat", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_MonBatBuoc_ChuaDat", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
         End Function
 
         Public Function Check_MonBatBuoc_TruMonKhoaLuanVaMonThi_SV(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonBatBuoc_ChuaDat_TruKhoaLuan", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_MonBatBuoc_ChuaDat_TruKhoaLuan", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
         End Function
 
         Public Function Check_MonBatBuoc_XetDoAn_TruMonKhoaLuanVaMonThi_SV(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonBatBuoc_ChuaDat_XetDoAn", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_MonBatBuoc_ChuaDat_XetDoAn", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
         End Function
 
         Public Function Check_MonDoAn_SV(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonDoAn_ChuaDat", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_MonDoAn_ChuaDat", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
         End Function
 
         Public Function Check_MonKhongTinh_TBCHT_SV(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonKhongTinhTBCHT_ChuaDat", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_MonKhongTinhTBCHT_ChuaDat", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
         End Function
 
         Public Function Check_MonTotNghiep_SV(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer, ByVal Nam_xet As String) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonTotNghiep_ChuaDat", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt, "@Nam_xet", Nam_xet))
+            Return Connect.SelectTableSP("PLAN_MonTotNghiep_ChuaDat", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt, "@Nam_xet", Nam_xet))
         End Function
 
         Public Function Check_KyThieuTinChiTuChon_SV(ByVal ID_sv As String, ByVal ID_dv As String, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_NhomTuChon_ThieuTinChi", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_NhomTuChon_ThieuTinChi", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@ID_dt", ID_dt))
         End Function
 
         Public Function Get_SoMon_TinChi_BatBuoc(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonBatBuoc_SoTinChi", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_MonBatBuoc_SoTinChi", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
         End Function
 
         Public Function Get_SoTinChiTuChon_BatBuoc(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_NhomTuChon_SoTinChi", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_NhomTuChon_SoTinChi", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
         End Function
 
         Public Function Get_SoMon_TinChi_MienHoc(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Ky_thu As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_HocPhanMien_SoTinChi", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("MARK_HocPhanMien_SoTinChi", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Ky_thu", Ky_thu, "@ID_dt", ID_dt))
         End Function
 
         Public Function Check_MonThayThe_LayDiemTichLuy(ByVal ID_sv As String, ByVal ID_dv As String, ByVal ID_mon As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonThayThe_DiemTichLuy", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@ID_mon", ID_mon, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_MonThayThe_DiemTichLuy", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@ID_mon", ID_mon, "@ID_dt", ID_dt))
         End Function
 
         Public Function Check_MonThayThe_LayDanhSachMon(ByVal ID_sv As String, ByVal ID_dv As String, ByVal ID_mon As Integer, ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_MonThayThe_DanhSach", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@ID_mon", ID_mon, "@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("PLAN_MonThayThe_DanhSach", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@ID_mon", ID_mon, "@ID_dt", ID_dt))
         End Function
 
         Public Function Check_MonTuChon_TuongDuong_LayDiemTichLuy(ByVal ID_sv As String, ByVal ID_dv As String, ByVal Nhom_tu_chon As Integer, ByVal ID_dt As Integer, Optional ByVal Ky_thu As Integer = 0) As DataTable
-            Return Connect.SelectTableSP("PLAN_NhomTuChon_DiemTichLuy", P("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Nhom_tu_chon", Nhom_tu_chon, "@ID_dt", ID_dt, "@Ky_thu", Ky_thu))
+            Return Connect.SelectTableSP("PLAN_NhomTuChon_DiemTichLuy", ThamSoRong("@ID_sv", ID_sv, "@ID_dv", ID_dv, "@Nhom_tu_chon", Nhom_tu_chon, "@ID_dt", ID_dt, "@Ky_thu", Ky_thu))
         End Function
 
         Public Function Thong_tin_nhom_tu_chon(ByVal ID_dt As Integer, ByVal Nhom_tu_chon As Integer) As DataTable
-            Return Connect.SelectTableSP("PLAN_NhomTuChon_ThongTin", P("@ID_dt", ID_dt, "@Nhom_tu_chon", Nhom_tu_chon))
+            Return Connect.SelectTableSP("PLAN_NhomTuChon_ThongTin", ThamSoRong("@ID_dt", ID_dt, "@Nhom_tu_chon", Nhom_tu_chon))
         End Function
 
         Public Function Thong_tin_nhom_tu_chon_da_hoc(ByVal ID_dt As Integer, ByVal Nhom_tu_chon As Integer, ByVal ID_sv As String) As DataTable
-            Return Connect.SelectTableSP("PLAN_NhomTuChon_DaHoc", P("@ID_dt", ID_dt, "@Nhom_tu_chon", Nhom_tu_chon, "@ID_sv", ID_sv))
+            Return Connect.SelectTableSP("PLAN_NhomTuChon_DaHoc", ThamSoRong("@ID_dt", ID_dt, "@Nhom_tu_chon", Nhom_tu_chon, "@ID_sv", ID_sv))
         End Function
 
         Public Function Check_XetTotNghiep_SV_DangKy(ByVal ID_lops As String) As DataTable
-            Return Connect.SelectTableSP("MARK_XetTotNghiep_DangKy", P("@ID_lops", ID_lops))
+            Return Connect.SelectTableSP("MARK_XetTotNghiep_DangKy", ThamSoRong("@ID_lops", ID_lops))
         End Function
 
         Public Function HienThi_DanhSach_XetLenLop(ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, ByVal ID_lops As String) As DataTable
-            Return Connect.SelectTableSP("MARK_XetLenLop_DanhSach", P("@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc, "@ID_lops", ID_lops))
+            Return Connect.SelectTableSP("MARK_XetLenLop_DanhSach", ThamSoRong("@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc, "@ID_lops", ID_lops))
         End Function
 
         Public Function HienThi_DanhSach_XetLenLop_DaXet(ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, ByVal ID_lops As String) As DataTable
-            Return Connect.SelectTableSP("MARK_XetLenLop_DaXet", P("@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc, "@ID_lops", ID_lops))
+            Return Connect.SelectTableSP("MARK_XetLenLop_DaXet", ThamSoRong("@Hoc_ky", Hoc_ky, "@Nam_hoc", Nam_hoc, "@ID_lops", ID_lops))
         End Function
 
         Public Function HienThi_DanhSach_XetLenLop_DaXet_CacKy(ByVal ID_lops As String) As DataTable
-            Return Connect.SelectTableSP("MARK_XetLenLop_DaXet_CacKy", P("@ID_lops", ID_lops))
+            Return Connect.SelectTableSP("MARK_XetLenLop_DaXet_CacKy", ThamSoRong("@ID_lops", ID_lops))
         End Function
 
         Public Function HienThi_DanhSach_XetLenLop_CacKy(ByVal ID_lops As String) As DataTable
-            Return Connect.SelectTableSP("MARK_XetLenLop_CacKy", P("@ID_lops", ID_lops))
+            Return Connect.SelectTableSP("MARK_XetLenLop_CacKy", ThamSoRong("@ID_lops", ID_lops))
         End Function
 
         Public Function HienThi_DanhSach_XetLenLop_SinhVien(ByVal ID_lops As String) As DataTable
-            Return Connect.SelectTableSP("MARK_XetLenLop_SinhVien", P("@ID_lops", ID_lops))
+            Return Connect.SelectTableSP("MARK_XetLenLop_SinhVien", ThamSoRong("@ID_lops", ID_lops))
         End Function
 
         Private Shared Function P_TotNghiep(ByVal o As TELVILIODanhSachXetTotNghiep, ByVal ID_sv As String) As SqlParameter()
-            Return P("@ID_sv", ID_sv, "@Lan_thu", o.Lan_thu, "@Nam_hoc", o.Nam_hoc, "@So_bang", o.So_bang, "@TBCHT", o.TBCHT, "@TBCHT10", o.TBCHT10,
+            Return ThamSoRong("@ID_sv", ID_sv, "@Lan_thu", o.Lan_thu, "@Nam_hoc", o.Nam_hoc, "@So_bang", o.So_bang, "@TBCHT", o.TBCHT, "@TBCHT10", o.TBCHT10,
                 "@PhanTram_ThiLai", o.PhanTram_ThiLai, "@ID_xep_loai", o.ID_xep_loai, "@Xep_hang", o.Xep_hang, "@So_hieu", o.So_hieu, "@So_vao_so", o.So_vao_so,
                 "@So_QD", o.So_QD, "@Ngay_QD", If(o.Ngay_QD = Date.MinValue, CObj(DBNull.Value), o.Ngay_QD), "@No_GDTC", o.No_GDTC, "@No_GDQP", o.No_GDQP, "@No_TH", o.No_TH, "@No_NN", o.No_NN,
                 "@Tin_chi_bat_buoc", o.Tin_chi_bat_buoc, "@Tin_chi_tu_chon_thieu", o.Tin_chi_tu_chon_thieu, "@Tin_chi_da_tich_luy", o.Tin_chi_da_tich_luy,
@@ -113,19 +99,19 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_DanhSachXetTotNghiep_DanhSach(ByVal dsID_lop As String, ByVal Tinh_chat As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_XetTotNghiep_DanhSach", P("@dsID_lop", dsID_lop, "@Tinh_chat", Tinh_chat))
+            Return Connect.SelectTableSP("MARK_XetTotNghiep_DanhSach", ThamSoRong("@dsID_lop", dsID_lop, "@Tinh_chat", Tinh_chat))
         End Function
 
         Public Function HienThi_DanhSachXetTotNghiep_Nganh2_DanhSach(ByVal ID_dt As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_XetTotNghiep_Nganh2_DanhSach", P("@ID_dt", ID_dt))
+            Return Connect.SelectTableSP("MARK_XetTotNghiep_Nganh2_DanhSach", ThamSoRong("@ID_dt", ID_dt))
         End Function
 
         Public Function HienThi_TELVILIODanhSachChungChiSinhVienNo(ByVal ID_dt As Integer, ByVal ID_sv As String) As DataTable
-            Return Connect.SelectTableSP("STU_ChungChiSinhVien_No", P("@ID_dt", ID_dt, "@ID_sv", ID_sv))
+            Return Connect.SelectTableSP("STU_ChungChiSinhVien_No", ThamSoRong("@ID_dt", ID_dt, "@ID_sv", ID_sv))
         End Function
 
         Public Function HienThi_TELVILIODanhSachNoKhac(ByVal ID_sv As String) As DataTable
-            Return Connect.SelectTableSP("STU_NoKhac_SinhVien", P("@ID_sv", ID_sv))
+            Return Connect.SelectTableSP("STU_NoKhac_SinhVien", ThamSoRong("@ID_sv", ID_sv))
         End Function
 
         Public Function ThemMoi_DanhSachXetTotNghiep(ByVal obj As TELVILIODanhSachXetTotNghiep) As Integer
@@ -141,7 +127,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function Xoa_DanhSachXetTotNghiep(ByVal ID_sv As String) As Integer
-            Return Connect.ExecuteSP("MARK_XetTotNghiep_Delete", P("@ID_sv", ID_sv, "@Nganh2", False))
+            Return Connect.ExecuteSP("MARK_XetTotNghiep_Delete", ThamSoRong("@ID_sv", ID_sv, "@Nganh2", False))
         End Function
 
         Public Function ThemMoi_DanhSachXetTotNghiep_Nganh2(ByVal obj As TELVILIODanhSachXetTotNghiep) As Integer
@@ -153,11 +139,11 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function Xoa_DanhSachXetTotNghiep_Nganh2(ByVal ID_sv As String) As Integer
-            Return Connect.ExecuteSP("MARK_XetTotNghiep_Delete", P("@ID_sv", ID_sv, "@Nganh2", True))
+            Return Connect.ExecuteSP("MARK_XetTotNghiep_Delete", ThamSoRong("@ID_sv", ID_sv, "@Nganh2", True))
         End Function
 
         Private Shared Function CapNhat_Truong(ByVal Nganh2 As Boolean, ByVal ID_sv As String, ByVal So_QD As Object, ByVal Ngay_QD As Object, ByVal So_hieu As Object, ByVal So_vao_so As Object, ByVal Lock As Object) As Integer
-            Return Connect.ExecuteSP("MARK_XetTotNghiep_CapNhatSo", P("@Nganh2", Nganh2, "@ID_sv", ID_sv, "@So_QD", If(So_QD, DBNull.Value), "@Ngay_QD", If(Ngay_QD, DBNull.Value),
+            Return Connect.ExecuteSP("MARK_XetTotNghiep_CapNhatSo", ThamSoRong("@Nganh2", Nganh2, "@ID_sv", ID_sv, "@So_QD", If(So_QD, DBNull.Value), "@Ngay_QD", If(Ngay_QD, DBNull.Value),
                 "@So_hieu", If(So_hieu, DBNull.Value), "@So_vao_so", If(So_vao_so, DBNull.Value), "@Lock", If(Lock, DBNull.Value)))
         End Function
 
@@ -198,19 +184,19 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function Mark_XetTotNghiep_ThongKe(ByVal ID_he As Integer, ByVal Khoa_hoc As Integer, ByVal Nam_hoc As String, ByVal Lan_xet As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_XetTotNghiep_ThongKe", P("@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@Nam_hoc", Nam_hoc, "@Lan_xet", Lan_xet))
+            Return Connect.SelectTableSP("MARK_XetTotNghiep_ThongKe", ThamSoRong("@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@Nam_hoc", Nam_hoc, "@Lan_xet", Lan_xet))
         End Function
 
         Public Function Mark_XetTotNghiep_ThongKe_Lop(ByVal ID_he As Integer, ByVal Khoa_hoc As Integer, ByVal Nam_hoc As String, ByVal Lan_xet As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_XetTotNghiep_ThongKe_XepHang", P("@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@Nam_hoc", Nam_hoc, "@Lan_xet", Lan_xet, "@Muc", "lop"))
+            Return Connect.SelectTableSP("MARK_XetTotNghiep_ThongKe_XepHang", ThamSoRong("@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@Nam_hoc", Nam_hoc, "@Lan_xet", Lan_xet, "@Muc", "lop"))
         End Function
 
         Public Function Mark_XetTotNghiep_ThongKe_Khoa(ByVal ID_he As Integer, ByVal Khoa_hoc As Integer, ByVal Nam_hoc As String, ByVal Lan_xet As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_XetTotNghiep_ThongKe_XepHang", P("@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@Nam_hoc", Nam_hoc, "@Lan_xet", Lan_xet, "@Muc", "khoa"))
+            Return Connect.SelectTableSP("MARK_XetTotNghiep_ThongKe_XepHang", ThamSoRong("@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@Nam_hoc", Nam_hoc, "@Lan_xet", Lan_xet, "@Muc", "khoa"))
         End Function
 
         Public Function Mark_XetTotNghiep_ThongKe_He(ByVal ID_he As Integer, ByVal Khoa_hoc As Integer, ByVal Nam_hoc As String, ByVal Lan_xet As Integer) As DataTable
-            Return Connect.SelectTableSP("MARK_XetTotNghiep_ThongKe_XepHang", P("@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@Nam_hoc", Nam_hoc, "@Lan_xet", Lan_xet, "@Muc", "he"))
+            Return Connect.SelectTableSP("MARK_XetTotNghiep_ThongKe_XepHang", ThamSoRong("@ID_he", ID_he, "@Khoa_hoc", Khoa_hoc, "@Nam_hoc", Nam_hoc, "@Lan_xet", Lan_xet, "@Muc", "he"))
         End Function
     End Class
 End Namespace

@@ -13,6 +13,22 @@ Namespace Global.TELVILIO.DataAccess
             Return p
         End Function
 
+        ''' <summary>Parameters from name/value pairs; Nothing goes as empty text.</summary>
+        Friend Function ThamSoRong(ByVal ParamArray nv() As Object) As SqlParameter()
+            Dim p(nv.Length \ 2 - 1) As SqlParameter
+            For i As Integer = 0 To p.Length - 1
+                p(i) = New SqlParameter(CStr(nv(2 * i)), If(nv(2 * i + 1), ""))
+            Next
+            Return p
+        End Function
+
+        ''' <summary>The first value of a procedure's result, 0 when it has none.</summary>
+        Friend Function Gia_tri(ByVal sp As String, ByVal prms() As SqlParameter) As Object
+            Dim dt As DataTable = Connect.SelectTableSP(sp, prms)
+            If dt.Rows.Count = 0 OrElse IsDBNull(dt.Rows(0)(0)) Then Return 0
+            Return dt.Rows(0)(0)
+        End Function
+
         ''' <summary>A defence-stage procedure's one value and its stage (Loai).</summary>
         Friend Function Thamso(ByVal Ten As String, ByVal GiaTri As Object, ByVal Loai As String) As SqlParameter()
             Return {New SqlParameter("@" & Ten, GiaTri), New SqlParameter("@Loai", Loai)}
