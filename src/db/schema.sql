@@ -577,20 +577,37 @@ CREATE TABLE PLAN_PhongHoc (ID_phong INT PRIMARY KEY, So_phong NVARCHAR(50), Suc
 CREATE TABLE BSKT_Mon (
     ID_mon_bskt INTEGER PRIMARY KEY, ID_dot_tuyen INT, ID_mon INT, Ky_hieu_lop NVARCHAR(50), So_tin_chi FLOAT, Ly_thuyet INT, Thuc_hanh INT,
     Bai_tap INT, Bai_tap_lon INT, He_so FLOAT, So_tien INT, Kien_thuc INT, Locked BIT, Phan_tram_CC FLOAT, Phan_tram_KT FLOAT, Phan_tram_TP FLOAT,
-    Ghi_chu NVARCHAR(200)
+    Ghi_chu NVARCHAR(200), ID_co_so_dao_tao INT
 );
-CREATE TABLE BSKT_Lop (
+-- One class row: the timetable's given SQL names it PLAN_LopTinChi_TC, BSKT_Lop and BSKT_LopTinChi_TC.
+CREATE TABLE PLAN_LopTinChi_TC (
     ID_lop_bskt INTEGER PRIMARY KEY, ID_mon_bskt INT, ID_lop_lt INT, STT_lop INT, STT_lop_lt INT, Ky_hieu_lop NVARCHAR(50), Ten_lop_bskt NVARCHAR(200),
     So_sv_min INT, So_sv_max INT, Tu_ngay DATETIME, Den_ngay DATETIME, Tu_tuan INT, Den_tuan INT, So_tiet_tuan INT, ID_phong INT, ID_cb INT,
     Ca_hoc INT, Huy_lop BIT, Ly_do NVARCHAR(200), ID_chuyen_nganh INT, ID_chuyen_nganhs NVARCHAR(200), He_so FLOAT,
-    ID_he INT
+    ID_he INT, ID_lops NVARCHAR(200), Ghi_chu NVARCHAR(200)
 );
+CREATE VIEW BSKT_Lop AS SELECT * FROM PLAN_LopTinChi_TC;
+CREATE TRIGGER BSKT_Lop_Update INSTEAD OF UPDATE ON BSKT_Lop BEGIN
+    UPDATE PLAN_LopTinChi_TC SET ID_mon_bskt = NEW.ID_mon_bskt WHERE ID_lop_bskt = OLD.ID_lop_bskt;
+END;
+CREATE VIEW BSKT_LopTinChi_TC AS SELECT ID_lop_bskt, ID_mon_bskt, ID_lops, Ghi_chu FROM PLAN_LopTinChi_TC;
+CREATE TRIGGER BSKT_LopTinChi_TC_Update INSTEAD OF UPDATE ON BSKT_LopTinChi_TC BEGIN
+    UPDATE PLAN_LopTinChi_TC SET ID_mon_bskt = NEW.ID_mon_bskt, Ghi_chu = NEW.Ghi_chu WHERE ID_lop_bskt = OLD.ID_lop_bskt;
+END;
+-- The course rows of the registration term (Ky_dang_ky is the intake) and their scopes, as the timetable's given SQL names them.
+CREATE VIEW BSKT_MonTinChi_TC AS
+SELECT ID_mon_bskt, ID_dot_tuyen AS Ky_dang_ky, Ky_hieu_lop AS Ky_hieu_lop_tc, ID_mon, So_tin_chi, He_so, So_tien, Ly_thuyet, Thuc_hanh, Bai_tap, Bai_tap_lon,
+    Locked, Ghi_chu, IFNULL(ID_co_so_dao_tao, 0) AS ID_co_so_dao_tao FROM BSKT_Mon;
 CREATE TABLE BSKT_DanhSachLop (
     ID_lop_bskt INT, ID_thi_sinh INT, Duyet BIT, Rut_huy BIT, Huy_dang_ky BIT, Nganh2 BIT, Ly_do NVARCHAR(200),
     Diem_CC FLOAT, Diem_KT FLOAT, Diem_Thi FLOAT, Diem FLOAT
 );
 CREATE TABLE BSKT_DiemDanh (ID_lop_bskt INT, ID_thi_sinh INT, Ngay DATETIME, Vang BIT);
 CREATE TABLE BSKT_PhamViDangKy (ID_mon_bskt INT, ID_he INT, ID_khoa INT, Khoa_hoc INT, ID_nganh INT, ID_chuyen_nganh INT);
+CREATE VIEW BSKT_PhamViDangKy_TC AS SELECT * FROM BSKT_PhamViDangKy;
+CREATE TRIGGER BSKT_PhamViDangKy_TC_Insert INSTEAD OF INSERT ON BSKT_PhamViDangKy_TC BEGIN
+    INSERT INTO BSKT_PhamViDangKy VALUES (NEW.ID_mon_bskt, NEW.ID_he, NEW.ID_khoa, NEW.Khoa_hoc, NEW.ID_nganh, NEW.ID_chuyen_nganh);
+END;
 CREATE TABLE BSKT_PhamViDangKyLop (ID_lop_bskt INT, ID_lop INT);
 CREATE TABLE BSKT_PhamViDangKyHocPhan (ID_mon INT, ID_lop INT);
 CREATE TABLE BSKT_SuKien (
@@ -623,10 +640,3 @@ CREATE TABLE E_DangkyDayBu (
     ID INTEGER PRIMARY KEY, ID_lop_bskt INT, ID_cb INT, Ngay_day_bu DATETIME, Thu INT, Tiet INT, So_tiet INT, ID_phong INT, Hoc_ky INT, Nam_hoc NVARCHAR(20),
     Status INT, Nguoi_duyet NVARCHAR(100), Ly_do_khong_duyet NVARCHAR(200), Ngay_duyet DATETIME
 );
-CREATE TABLE PLAN_LopTinChi_TC (ID_lop_bskt INT, ID_cb INT);
-CREATE TABLE BSKT_MonTinChi_TC (
-    ID_mon_bskt INTEGER PRIMARY KEY, Ky_dang_ky INT, Ky_hieu_lop_tc NVARCHAR(50), ID_mon INT, So_tin_chi INT, He_so FLOAT, So_tien INT, Ly_thuyet INT, Thuc_hanh INT,
-    Bai_tap INT, Bai_tap_lon INT, Locked BIT, Elearning BIT, Ngay_dang_ky DATETIME, Ghi_chu NVARCHAR(200), ID_co_so_dao_tao INT
-);
-CREATE TABLE BSKT_LopTinChi_TC (ID_lop_bskt INT PRIMARY KEY, ID_mon_bskt INT, ID_lops NVARCHAR(200), Ghi_chu NVARCHAR(200));
-CREATE TABLE BSKT_PhamViDangKy_TC (ID_mon_bskt INT, ID_he INT, ID_khoa INT, Khoa_hoc INT, ID_nganh INT, ID_chuyen_nganh INT);

@@ -18,7 +18,7 @@ Friend Module BsktData
                    "INSERT INTO PLAN_HocKyDangKy VALUES (5, 1, 1, '2025-2026', '2025-09-01', '2025-12-31')",
                    "INSERT INTO BSKT_Mon (ID_mon_bskt, ID_dot_tuyen, ID_mon, Ky_hieu_lop, So_tin_chi, Ly_thuyet, Thuc_hanh, He_so, Kien_thuc, Locked, Phan_tram_CC, Phan_tram_KT, Phan_tram_TP) VALUES " &
                    "(1, 5, 50, 'CTDL', 3, 30, 15, 1.5, 1, 0, 40, 60, 30), (2, 5, 51, 'GT', 2, 30, 0, 1, 2, 0, 50, 50, 40)",
-                   "INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, ID_lop_lt, STT_lop, STT_lop_lt, Ky_hieu_lop, Ten_lop_bskt, So_sv_min, So_sv_max, Tu_ngay, Den_ngay, Tu_tuan, Den_tuan, So_tiet_tuan, ID_phong, ID_cb, Ca_hoc) VALUES " &
+                   "INSERT INTO PLAN_LopTinChi_TC (ID_lop_bskt, ID_mon_bskt, ID_lop_lt, STT_lop, STT_lop_lt, Ky_hieu_lop, Ten_lop_bskt, So_sv_min, So_sv_max, Tu_ngay, Den_ngay, Tu_tuan, Den_tuan, So_tiet_tuan, ID_phong, ID_cb, Ca_hoc) VALUES " &
                    "(11, 1, 0, 1, 0, 'CTDL', 'CTDL (N01)', 5, 40, '2025-09-01', '2025-10-31', 36, 44, 10, 1, 9, 0), " &
                    "(12, 1, 11, 1, 1, 'CTDL', 'CTDL (N01.TH01)', 5, 20, '2025-09-01', '2025-10-31', 36, 44, 5, 2, 8, 1), " &
                    "(13, 2, 0, 1, 0, 'GT', 'GT (N01)', 5, 40, '2025-11-01', '2025-12-20', 44, 51, 5, 1, 9, 0)",
@@ -203,7 +203,7 @@ Public Class LopBSKTTests
 
     <Fact>
     Public Sub NamesClassesAndGroupsInTheGrid()
-        TestDb.Run("INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, ID_lop_lt, STT_lop, STT_lop_lt, Ky_hieu_lop) VALUES (14, 1, 0, 12, 0, 'CTDL'), (15, 1, 14, 12, 1, 'CTDL')")
+        TestDb.Run("INSERT INTO PLAN_LopTinChi_TC (ID_lop_bskt, ID_mon_bskt, ID_lop_lt, STT_lop, STT_lop_lt, Ky_hieu_lop) VALUES (14, 1, 0, 12, 0, 'CTDL'), (15, 1, 14, 12, 1, 'CTDL')")
         Dim dt As DataTable = New LopBSKT_Bussines().DanhSachLopHocPhanTinChi(5)
         Assert.Equal("CTDL (N01),CTDL (N01.TH01),GT (N01),CTDL (N12),CTDL (N12.TH01)", Col(dt, "Ten_lop_tc"))
         Assert.Equal("Sáng", dt.Rows(0)("Ten_ca"))

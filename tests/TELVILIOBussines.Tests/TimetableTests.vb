@@ -6,7 +6,7 @@ Imports TELVILIO.Objects
 Friend Module TimetableData
     Friend Sub SeedSessions()
         Seed()
-        TestDb.Run("UPDATE BSKT_Lop SET ID_chuyen_nganhs = '1000' WHERE ID_lop_bskt = 11", "UPDATE BSKT_Lop SET ID_chuyen_nganhs = '1001' WHERE ID_lop_bskt = 13",
+        TestDb.Run("UPDATE PLAN_LopTinChi_TC SET ID_chuyen_nganhs = '1000' WHERE ID_lop_bskt = 11", "UPDATE PLAN_LopTinChi_TC SET ID_chuyen_nganhs = '1001' WHERE ID_lop_bskt = 13",
                    "INSERT INTO BSKT_SuKien (ID, ID_lop_bskt, Thu, Tiet, So_tiet, ID_phong, ID_cb, Da_xep_lich, Tu_tuan, Den_tuan, Tu_ngay, Den_ngay, Tu_nam, Den_nam) VALUES " &
                    "(1, 11, 0, 0, 3, 1, 9, 1, 36, 44, '2025-09-01', '2025-10-31', 2025, 2025), (2, 12, 1, 5, 3, 2, 8, 1, 36, 44, '2025-09-01', '2025-10-31', 2025, 2025), " &
                    "(3, 13, 0, 0, 3, 1, 9, 1, 44, 51, '2025-11-01', '2025-12-20', 2025, 2025), (4, 11, -1, -1, 3, 0, 9, 0, 36, 44, NULL, NULL, 2025, 2025)",
@@ -145,12 +145,11 @@ Public Class LopBSKTSyverelTests
 
     <Fact>
     Public Sub AssignsOrRemovesAClassesTeacher()
-        TestDb.Run("INSERT INTO PLAN_LopTinChi_TC VALUES (11, 9)")
         Dim bu As New LopBSKT_SYVEREL(5)
         Assert.Equal(1, bu.UpdateGiaoVien(bu.GetListLopTinChi()(0), "8"))
-        Assert.Equal("8", Cell("SELECT ID_cb FROM PLAN_LopTinChi_TC"))
+        Assert.Equal("8", New LopBSKT_SYVEREL(5).GetListLopTinChi()(0).ID_cb)
         Assert.Equal(1, bu.UpdateGiaoVien(bu.GetListLopTinChi()(0), "không"))
-        Assert.Equal("", Cell("SELECT IFNULL(ID_cb, '') FROM PLAN_LopTinChi_TC"))
+        Assert.Equal("0", New LopBSKT_SYVEREL(5).GetListLopTinChi()(0).ID_cb)
     End Sub
 
     <Fact>
@@ -339,7 +338,7 @@ Public Class ThoiKhoaBieuTests
 
     <Fact>
     Public Sub CreatesMissingSessionsAndSavesPlacedOnes()
-        TestDb.Run("INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, STT_lop, Ten_lop_bskt, Tu_tuan, Den_tuan, So_tiet_tuan, ID_cb) VALUES (14, 2, 2, 'GT (N02)', 44, 51, 10, 8)")
+        TestDb.Run("INSERT INTO PLAN_LopTinChi_TC (ID_lop_bskt, ID_mon_bskt, STT_lop, Ten_lop_bskt, Tu_tuan, Den_tuan, So_tiet_tuan, ID_cb) VALUES (14, 2, 2, 'GT (N02)', 44, 51, 10, 8)")
         Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 45)
         tkb.TaoSuKien()
         Assert.Equal("5@44-51/-1/0,5@44-51/-1/0", Col(TestDb.Rows("SELECT So_tiet || '@' || Tu_tuan || '-' || Den_tuan || '/' || Thu || '/' || Da_xep_lich AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 14"), "s"))
@@ -395,16 +394,18 @@ Public Class ThoiKhoaBieuTests
     <Fact>
     Public Sub NormalisesTheTermsCourseRowsAndScopes()
         TestDb.Run("INSERT INTO NCS_NganhXa_NganhGan VALUES (1, 1000, 3000, 2)", "INSERT INTO NCS_NganhXa_NganhGan_HocPhan VALUES (1, 50, 30, 15, 4)",
-                   "INSERT INTO BSKT_MonTinChi_TC (ID_mon_bskt, Ky_dang_ky, ID_mon, So_tin_chi, ID_co_so_dao_tao) VALUES (1, 5, 50, 3, 0), (2, 5, 50, 4, 0)",
-                   "INSERT INTO BSKT_LopTinChi_TC VALUES (21, 1, '1000', NULL), (22, 1, '70,71', NULL)",
+                   "INSERT INTO BSKT_Mon (ID_mon_bskt, ID_dot_tuyen, ID_mon, So_tin_chi) VALUES (3, 5, 50, 4)",
+                   "UPDATE PLAN_LopTinChi_TC SET ID_lops = '1000' WHERE ID_lop_bskt = 11", "UPDATE PLAN_LopTinChi_TC SET ID_lops = '70,71' WHERE ID_lop_bskt = 12",
                    "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, ID_khoa, Khoa_hoc) VALUES (70, 'CH25A', 2, 10, 25), (71, 'CH25B', 2, 10, 25)")
         Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 2025, 2025, 36, 51)
         tkb.ChuanHoaMonTinChi()
-        Assert.Equal("2,1", Col(TestDb.Rows("SELECT ID_mon_bskt FROM BSKT_LopTinChi_TC ORDER BY ID_lop_bskt"), "ID_mon_bskt"))
+        ' the class loaders read the class rows that the given SQL changed
+        Assert.Equal("3,1,2", String.Join(",", New LopBSKT_SYVEREL(5).GetListLopTinChi().Select(Function(l) l.ID_mon_bskt)))
         ' the course row gets the scope shared by the member classes
-        tkb.CapNhatPhamViDangKy(22, Nothing)
-        Assert.Equal("1|2|10|25", Cell("SELECT ID_mon_bskt || '|' || ID_he || '|' || ID_khoa || '|' || Khoa_hoc FROM BSKT_PhamViDangKy_TC"))
-        tkb.CapNhatPhamViDangKy(22, Nothing)
-        Assert.Equal("1|NamViet_1", Cell("SELECT ID_mon_bskt || '|' || Ghi_chu FROM BSKT_LopTinChi_TC WHERE ID_lop_bskt = 22"))
+        tkb.CapNhatPhamViDangKy(12, Nothing)
+        Dim pv As DataTable = New TELVILIO.DataAccess.MonBSKT_DataAccess().HienThi_PhamViDangKyTheoMonTinChi(1)
+        Assert.Equal("2|10|25", pv.Rows(0)("ID_he") & "|" & pv.Rows(0)("ID_khoa") & "|" & pv.Rows(0)("Khoa_hoc"))
+        tkb.CapNhatPhamViDangKy(12, Nothing)
+        Assert.Equal("1|NamViet_1", Cell("SELECT ID_mon_bskt || '|' || Ghi_chu FROM PLAN_LopTinChi_TC WHERE ID_lop_bskt = 12"))
     End Sub
 End Class

@@ -1,1 +1,1 @@
-UPDATE BSKT_Lop SET Huy_lop = @Huy_lop, Ly_do = @Ly_do WHERE ID_lop_bskt = @ID_lop_bskt;
+UPDATE PLAN_LopTinChi_TC SET Huy_lop = @Huy_lop, Ly_do = @Ly_do WHERE ID_lop_bskt = @ID_lop_bskt;
