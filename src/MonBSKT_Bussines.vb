@@ -33,7 +33,7 @@ Public Class MonBSKT_Bussines
     End Sub
 
     ''' <summary>
-    ''' Loads the subjects, their classes and the term for one registration term. Classes are
+    ''' Loads the subjects, their classes, scopes and the term for one registration term. Classes are
     ''' attached by ID_mon_bskt, so a class whose subject is not in the subject list is dropped.
     ''' </summary>
     Public Sub New(ByVal Ky_dang_ky As Integer)
@@ -65,6 +65,12 @@ Public Class MonBSKT_Bussines
                     drMonTinChi.dsLopTinChi.Add(drLopTinChi)
                 Next
             End If
+            ' The subject's registration scopes are picked from the term's list the same way.
+            objtkbtkbPhamViDangKy.DefaultView.RowFilter = "ID_mon_bskt=" + drMonTinChi.ID_mon_bskt.ToString
+            For Each drvPhamVi As DataRowView In objtkbtkbPhamViDangKy.DefaultView
+                drMonTinChi.dsPhamViDangKy.Add(New TELVILIOPhamViDangKy With {.ID_mon_bskt = drvPhamVi("ID_mon_bskt"), .ID_he = drvPhamVi("ID_he"), .ID_khoa = drvPhamVi("ID_khoa"), .Khoa_hoc = drvPhamVi("Khoa_hoc"), _
+                    .ID_nganh = drvPhamVi("ID_nganh"), .ID_chuyen_nganh = drvPhamVi("ID_chuyen_nganh"), .Ten_he = drvPhamVi("Ten_he").ToString, .Ten_khoa = drvPhamVi("Ten_khoa").ToString})
+            Next
             ' The subject is added even when it has no classes.
             arrMonTinChi.Add(drMonTinChi)
         Next
@@ -1625,6 +1631,9 @@ Public Class MonBSKT_Bussines
             If drtkbLopTinChi("So_tiet_tuan").ToString <> "" Then objLopTinChi.So_tiet_tuan = CInt(drtkbLopTinChi("So_tiet_tuan").ToString)
             If drtkbLopTinChi("ID_phong").ToString <> "" Then objLopTinChi.ID_phong = CInt(drtkbLopTinChi("ID_phong").ToString)
             If drtkbLopTinChi("ID_cb").ToString <> "" Then objLopTinChi.ID_cb = drtkbLopTinChi("ID_cb").ToString
+            objLopTinChi.Ho_ten_gv = drtkbLopTinChi("Ho_ten").ToString
+            If drtkbLopTinChi("Ca_hoc").ToString <> "" Then objLopTinChi.Ca_hoc = CInt(drtkbLopTinChi("Ca_hoc").ToString)
+            objLopTinChi.Ten_ca_hoc = drtkbLopTinChi("Ten_ca").ToString
             objLopTinChi.Huy_lop = CBool(drtkbLopTinChi("Huy_lop").ToString)
             objLopTinChi.Ly_do = drtkbLopTinChi("Ly_do").ToString
 

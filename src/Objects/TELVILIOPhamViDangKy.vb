@@ -19,6 +19,14 @@ Namespace Global.TELVILIO.Objects
         Public Property Khoa_hoc As Integer
         Public Property ID_chuyen_nganh As Integer
 
+        ''' <summary>The first scope added becomes the main scope.</summary>
+        Public Shadows Sub Add(ByVal obj As TELVILIOPhamViDangKy)
+            If Count = 0 Then
+                ID_he = obj.ID_he : ID_khoa = obj.ID_khoa : Khoa_hoc = obj.Khoa_hoc : ID_chuyen_nganh = obj.ID_chuyen_nganh
+            End If
+            MyBase.Add(obj)
+        End Sub
+
         Default Public ReadOnly Property TELVILIODanhSachPhamViDangKy(ByVal idx As Integer) As TELVILIOPhamViDangKy
             Get
                 Return mList(idx)

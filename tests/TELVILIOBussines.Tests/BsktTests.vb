@@ -302,6 +302,21 @@ Public Class MonBSKTTests
     End Sub
 
     <Fact>
+    Public Sub CarriesEachSubjectsScopesShiftsAndTeachers()
+        Dim pv As New MonBSKT_Bussines()
+        pv.CapNhat_TELVILIOPhamViDangKy(New TELVILIOPhamViDangKy With {.ID_he = 2, .ID_khoa = 10, .Khoa_hoc = 25, .ID_nganh = 100, .ID_chuyen_nganh = 1000}, 1)
+        pv.CapNhat_TELVILIOPhamViDangKy(New TELVILIOPhamViDangKy With {.ID_he = 2, .ID_khoa = 10, .Khoa_hoc = 25, .ID_nganh = 300, .ID_chuyen_nganh = 3000}, 2)
+        Dim bu As New MonBSKT_Bussines(5)
+        Assert.Equal("1000,3000", Col(bu.DanhSachMonTinChi(), "ID_chuyen_nganh"))
+        Assert.Equal("100", Col(bu.DanhSachPhamViDangKy(0), "ID_nganh"))
+        Assert.Equal(0, bu.Tim_idx("CS1", "CTDL", 3, 2, 25, 10, 1000))
+        Dim lop As DataTable = bu.DanhSachLopTinChi(0)
+        Assert.Equal("Sáng,Chiều|Nguyễn Thầy,Đỗ Cô", Col(lop, "Ca_hoc") & "|" & Col(lop, "Ho_ten"))
+        Dim tuan As DataTable = bu.DanhSachLopTinChi()
+        Assert.Equal("1000|Chiều|H", tuan.Rows(1)("ID_chuyen_nganh") & "|" & tuan.Rows(1)("Ca_hoc") & "|" & tuan.Rows(1)("T36"))
+    End Sub
+
+    <Fact>
     Public Sub ShowsTeacherAndRoomAssignment()
         Dim bu As New MonBSKT_Bussines(5)
         Dim gv As DataTable = bu.DanhSachPhanGiaoVien(7).DefaultView.ToTable()
@@ -315,9 +330,11 @@ Public Class MonBSKTTests
     Public Sub SumsEachRoomsWeeklyHoursForAShift()
         Dim bu As New MonBSKT_Bussines(5)
         Dim sang As DataTable = bu.ThongKePhanPhongHoc(0)
-        Assert.Equal("1,2", Col(sang, "ID_phong"))
+        Assert.Equal("1", Col(sang, "ID_phong"))
         Assert.Equal("10|10|5|5|", sang.Rows(0)("T36") & "|" & sang.Rows(0)("T43") & "|" & sang.Rows(0)("T44") & "|" & sang.Rows(0)("T50") & "|" & sang.Rows(0)("T51").ToString())
-        Assert.Equal("5|", sang.Rows(1)("T36") & "|" & sang.Rows(1)("T44").ToString())
+        ' the practice group 12 meets in the afternoon
+        Dim chieu As DataTable = bu.ThongKePhanPhongHoc(1)
+        Assert.Equal("2|5|", Col(chieu, "ID_phong") & "|" & chieu.Rows(0)("T36") & "|" & chieu.Rows(0)("T44").ToString())
     End Sub
 
     <Fact>
