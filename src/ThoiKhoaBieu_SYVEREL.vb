@@ -504,13 +504,9 @@ Public Class ThoiKhoaBieu_SYVEREL
             Throw ex
         End Try
     End Sub
-    ''' <summary>
-    ''' Nam_hoc is passed where ChuanHoaSuKienLopTinChi expects an integer ID_dot_tuyen. It must
-    ''' therefore hold numeric text, otherwise the implicit conversion throws.
-    ''' </summary>
     Public Sub ChuanHoaSuKienAll(ByVal Nam_hoc As String)
         For Each lt As LopBSKTModel In bllLopTinChi.GetListLopTinChi
-            ChuanHoaSuKienLopTinChi(lt.ID_lop_bskt, Nam_hoc)
+            ChuanHoaSuKienLopTinChi(lt.ID_lop_bskt, mID_dot_tuyen)
         Next
     End Sub
 
@@ -625,7 +621,7 @@ Public Class ThoiKhoaBieu_SYVEREL
                 If sk.ID = 0 Then
                     bllSuKienTinChi.Insert(sk)
                 Else
-                    bllSuKienTinChi.Update(sk, Nam_hoc)
+                    bllSuKienTinChi.Update(sk, mID_dot_tuyen)
                 End If
             End If
         Next

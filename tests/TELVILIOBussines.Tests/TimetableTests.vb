@@ -352,7 +352,7 @@ Public Class ThoiKhoaBieuTests
         sk4.Tiet = 5
         sk4.isXep = True
         tkb.listSuKien.Add(New Su_kienModel With {.ID_lop_bskt = 13, .Thu = 4, .Tiet = 0, .So_tiet = 3, .ID_phong = 2, .ID_cb = "9", .isXep = True, .Tu_tuan = 45, .Den_tuan = 51})
-        tkb.SaveChanges("5")
+        tkb.SaveChanges("2025-2026")
         Assert.Equal("3/5/1", Cell("SELECT Thu || '/' || Tiet || '/' || Da_xep_lich FROM BSKT_SuKien WHERE ID = 4"))
         Assert.Equal("1", Cell("SELECT COUNT(*) FROM BSKT_SuKien WHERE ID_lop_bskt = 13 AND Thu = 4"))
     End Sub
@@ -363,7 +363,7 @@ Public Class ThoiKhoaBieuTests
         Dim tkb As New ThoiKhoaBieu_SYVEREL(5, True)
         tkb.ChuanHoaSuKienLopTinChi(12, 5)
         Assert.Equal("2:36-50,8:51-51", Col(TestDb.Rows("SELECT ID || ':' || Tu_tuan || '-' || Den_tuan AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 12 ORDER BY ID"), "s"))
-        tkb.ChuanHoaSuKienAll("5")
+        tkb.ChuanHoaSuKienAll("2025-2026")
         Assert.Equal("4:36-46,1:36-44", Col(TestDb.Rows("SELECT ID || ':' || Tu_tuan || '-' || Den_tuan AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 11 ORDER BY Den_tuan DESC"), "s"))
     End Sub
 
