@@ -1402,14 +1402,14 @@ Public Class DanhSachXetTotNghiep_Bussines
     Public Sub CapNhat_TELVILIOSoVB_Nganh2(ByVal dv As DataView, ByVal Tu_so As Integer)
         For i = 0 To dv.Count - 1
             Dim objDanhSachXetTotNghiep As New TELVILIODanhSachXetTotNghiep
-            objDanhSachXetTotNghiep.ID_sv = dv.Table.Rows(i)("ID_sv")
-            objDanhSachXetTotNghiep.Lan_thu = dv.Table.Rows(i)("Lan_thu")
+            objDanhSachXetTotNghiep.ID_sv = dv(i)("ID_sv")
+            objDanhSachXetTotNghiep.Lan_thu = dv(i)("Lan_thu")
             objDanhSachXetTotNghiep.So_bang = i + Tu_so
-            objDanhSachXetTotNghiep.TBCHT = dv.Table.Rows(i)("TBCHT")
-            objDanhSachXetTotNghiep.ID_xep_loai = dv.Table.Rows(i)("ID_xep_loai")
-            objDanhSachXetTotNghiep.Nam_hoc = dv.Table.Rows(i)("Nam_hoc")
+            objDanhSachXetTotNghiep.TBCHT = dv(i)("TBCHT")
+            objDanhSachXetTotNghiep.ID_xep_loai = dv(i)("ID_xep_loai")
+            objDanhSachXetTotNghiep.Nam_hoc = dv(i)("Nam_hoc")
 
-            CapNhat_TELVILIODanhSachXetTotNghiep_Nganh2(objDanhSachXetTotNghiep, dv.Table.Rows(i)("ID_SV"))
+            CapNhat_TELVILIODanhSachXetTotNghiep_Nganh2(objDanhSachXetTotNghiep, dv(i)("ID_SV"))
         Next
     End Sub
     Private Function CapNhat_TELVILIODanhSachXetTotNghiep_Nganh2(ByVal objDanhSachXetTotNghiep As TELVILIODanhSachXetTotNghiep, ByVal ID_sv As String) As Integer

@@ -156,6 +156,18 @@ Public Class DanhSachXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub NumbersSecondMajorDiplomasInTheViewsOrder()
+        Dim b As New DanhSachXetTotNghiep_Bussines()
+        For Each id As String In {"10", "11"}
+            b.ThemMoi_TELVILIODanhSachXetTotNghiep_Nganh2(New TELVILIODanhSachXetTotNghiep With {.ID_sv = id, .Nam_hoc = NH, .Lan_thu = 1, .TBCHT = 3, .ID_xep_loai = 3, .Dat_tot_nghiep = True})
+        Next
+        Dim dv As DataView = New DanhSachXetTotNghiep_Bussines("P1", "", SinhVien(), 0, 7, True, 0).dtDanhSachXetTotNghiep(0, NH).DefaultView
+        dv.Sort = "Ma_sv DESC"
+        b.CapNhat_TELVILIOSoVB_Nganh2(dv, 700)
+        Assert.Equal("10:701,11:700", TongHopDiemTests.J(TestDb.Rows("SELECT * FROM MARK_XetTotNghiep_Nganh2 ORDER BY ID_sv"), Function(r) r("ID_sv") & ":" & r("So_bang")))
+    End Sub
+
+    <Fact>
     Public Sub CountsGraduatesPerClassFacultyAndSystem()
         Bus().XetTotNghiep(NH, 1, 0, False, "2028")
         Dim b As New DanhSachXetTotNghiep_Bussines()
