@@ -16,6 +16,7 @@ Partial Public Class Diem_Bussines
             Dim mDiem As New TELVILIODiem
             mDiem.ID_mon = dt.Rows(i)("ID_mon")
             mDiem.ID_sv = dt.Rows(i)("ID_sv")
+            mDiem.dsDiemThanhPhan.ID_thanh_phan = dt.Rows(i)("ID_thanh_phan")
             mDiem.dsDiemThanhPhan.Diem = dt.Rows(i)("Diem")
             mDiem.dsDiemThanhPhan.Ty_le = dt.Rows(i)("Ty_le")
             mDiem.dsDiemThanhPhan.Nhom = dt.Rows(i)("Nhom")
@@ -26,6 +27,7 @@ Partial Public Class Diem_Bussines
             ' Rows are appended and arrDiem is never cleared here, so repeated calls accumulate
             ' entries.
             arrDiem.Add(mDiem)
+            arrDiem(Tim_idx(mDiem.ID_sv, mDiem.ID_mon)).dsDiemThanhPhan.Add(mDiem.dsDiemThanhPhan)
         Next
     End Sub
     Public Function DanhSachKhongDuDieuKienDuThi(ByVal ID_mon As Integer, ByVal MucDiem_Tran As Double, ByVal dt_DaNo As DataTable) As DataTable

@@ -88,6 +88,16 @@ Public Class DiemHocVuTests
     End Sub
 
     <Fact>
+    Public Sub CreditClassSessionBarsOnTheComponentMarksAsTheClassSheetDoes()
+        ' credit class 7: An CC 8 KT 6; Binh CC 2 KT 3.5
+        Diem("1:10:100:1;2:11:100:1", "1:1:8;1:2:6;2:1:2;2:2:3.5")
+        TestDb.Run("INSERT INTO BSKT_DangKyMon (ID_sv, ID_mon, ID_lop_tc, Hoc_ky, Nam_hoc) VALUES (10, 100, 7, 1, '2024-2025'), (11, 100, 7, 1, '2024-2025')")
+        Dim tc As New Diem_Bussines("DV", 1, NH, 100, 100, 7, SinhVien(10, 11))
+        Dim ko As DataTable = tc.DanhSachKhongDuDieuKienDuThi(100, 5, SinhVien())
+        Assert.Equal("11:1.Điểm chuyên cần không đạt - 2.Điểm X không đạt: 3.5 chi tiết: 3.5*30", String.Join(",", ko.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ly_do"))))
+    End Sub
+
+    <Fact>
     Public Sub RetakeAndRelearnSummaries()
         ' term 1: An 100 F then 101 D(4.5); Binh 100 F,F,F (relearn); Chi 101 note X
         Diem("1:10:100:1;2:11:100:1;3:12:101:1;4:10:101:1", "1:1:8;1:2:6", "1:1:3:F:0;2:1:2:F:0;2:2:3:F:0;2:3:1:F:0;3:1:0::0:X;4:1:4.5:D:1")
