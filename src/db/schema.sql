@@ -398,7 +398,7 @@ CREATE TABLE STU_LoaiGiayTo (ID_giay_to INT PRIMARY KEY, Ten_giay_to NVARCHAR(20
 CREATE TABLE STU_DoiTuongGiayTo (Ma_dt NVARCHAR(20), ID_giay_to INT);
 
 -- DanhSachCuuSinhVien, RutHoSo, QuaTrinhThucTap, XacMinhVanBang, GiaoVienChuNhiem, QuyetDinhThanhLapLop,
--- HoatDongLienKetDaoTao, ThongTinChuongTrinh, ThongKeBaoCao, ThongKeGioGiang_HoiDong, ThongKeSinhVienIelts,
+-- HoatDongLienKetDaoTao, ThongTinChuongTrinh, ThongKeGioGiang_HoiDong, ThongKeSinhVienIelts,
 -- PhanLoaiKetQuaHocTap, ThongTinNguoiInBaoCao, QuanLyCCCD, TheSinhVien, NgoaiNgu
 CREATE TABLE STU_DanhSachCuuSinhVien (ID_ds INTEGER PRIMARY KEY, ID_sv INT, Noi_cong_tac NVARCHAR(200), Chuc_vu NVARCHAR(100), Dien_thoai NVARCHAR(20), Email NVARCHAR(100));
 CREATE TABLE STU_RutHoSo (ID_sv INT PRIMARY KEY, Nam_hoc NVARCHAR(20), Ngay_rut DATETIME, Ly_do NVARCHAR(200));
@@ -412,7 +412,6 @@ CREATE TABLE STU_HoatDongLienKetDaoTao (ID_hoat_dong INTEGER PRIMARY KEY, Ten_ho
 CREATE TABLE STU_HoatDongLienKetDaoTaoChungChi (ID_hoat_dong INT, Ten_chung_chi NVARCHAR(200), So_luong INT);
 CREATE TABLE PLAN_ThongTinChuongTrinh (ID_chuong_trinh INTEGER PRIMARY KEY, Ten_chuong_trinh NVARCHAR(200), Doi_tac NVARCHAR(200), Nam_bat_dau INT);
 CREATE TABLE PLAN_ThongTinChuongTrinhChiTiet (ID_chuong_trinh INT, Tieu_de NVARCHAR(200), Noi_dung NVARCHAR(1000));
-CREATE TABLE STU_TotNghiep (ID_sv INT PRIMARY KEY, So_quyet_dinh NVARCHAR(50), Ngay_quyet_dinh DATETIME);
 CREATE TABLE PLAN_NhiemVuGiangDay (ID_cb INT, Ho_ten NVARCHAR(100), Nam_hoc NVARCHAR(20), Hoc_ky INT, So_tiet FLOAT);
 CREATE TABLE STU_GioGiangHoiDong (ID_cb INT, Ho_ten NVARCHAR(100), Nam_hoc NVARCHAR(20), Loai NVARCHAR(20), Vai_tro NVARCHAR(20));
 CREATE TABLE STU_ThongKeSinhVienIelts (ID INTEGER PRIMARY KEY, Nam INT, Khoa_hoc INT, So_sinh_vien INT, So_dat INT, Ghi_chu NVARCHAR(200));

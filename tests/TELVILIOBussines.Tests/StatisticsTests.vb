@@ -11,12 +11,17 @@ Public Class StatisticsTests
 
     <Fact>
     Public Sub ListsTheGraduatesOfAMonthWithAndWithoutTheProgrammeFilter()
-        TestDb.Run("INSERT INTO STU_TotNghiep (ID_sv, So_quyet_dinh, Ngay_quyet_dinh) VALUES (10, 'TN1', '2025-06-15'), (11, 'TN2', '2025-07-01'), (12, 'TN1', '2025-06-20')")
+        ' all three passed the review (An failed it the year before); decisions recorded as the graduation screen does
+        TestDb.Run("INSERT INTO MARK_XetTotNghiep (ID_sv, Nam_hoc, Lan_xet, Dat_tot_nghiep) VALUES (10, '2024-2025', 1, 0), (10, '2025-2026', 1, 1), (11, '2025-2026', 1, 1), (12, '2025-2026', 1, 1)")
+        Dim x As New DanhSachXetTotNghiep_Bussines()
+        x.CapNhat_QuyetDinh("130/QD-TN", #6/25/2026#, "10")
+        x.CapNhat_QuyetDinh("131/QD-TN", #7/1/2026#, "11")
+        x.CapNhat_QuyetDinh("130/QD-TN", #6/25/2026#, "12")
         Dim t As New ThongKeBaoCao_Bussines
-        Assert.Equal("SV10,SV12", Col(t.UFL_ThongKeDanhSachTotNghiepTheoThang(6, 2025), "Ma_sv"))
-        Assert.Equal("SV10", Col(t.ThongKe_DanhSachTotNghiep_He_Thang(1, 6, 2025), "Ma_sv"))
-        Assert.Equal("SV12", Col(t.ThongKe_DanhSachTotNghiep_He_Thang(2, 6, 2025), "Ma_sv"))
-        Assert.Equal(0, t.UFL_ThongKeDanhSachTotNghiepTheoThang(6, 2024).Rows.Count)
+        Assert.Equal("SV10:130/QD-TN,SV12:130/QD-TN", String.Join(",", t.UFL_ThongKeDanhSachTotNghiepTheoThang(6, 2026).Rows.Cast(Of DataRow).Select(Function(r) r("Ma_sv") & ":" & r("So_quyet_dinh"))))
+        Assert.Equal("SV10", Col(t.ThongKe_DanhSachTotNghiep_He_Thang(1, 6, 2026), "Ma_sv"))
+        Assert.Equal("SV12", Col(t.ThongKe_DanhSachTotNghiep_He_Thang(2, 6, 2026), "Ma_sv"))
+        Assert.Equal(0, t.UFL_ThongKeDanhSachTotNghiepTheoThang(6, 2025).Rows.Count)
     End Sub
 
     <Fact>
