@@ -246,6 +246,14 @@ Public Class DiemHocVuTests
         Assert.Equal(" Sinh viên chương trình học 2 năm vướt quá số lần cảnh báo quy định (3/2):True", x.Rows(0)("Ly_do_cac_ky") & ":" & x.Rows(0)("Thoi_hoc"))
         Assert.Equal(":False", x.Rows(1)("Ly_do_cac_ky") & ":" & x.Rows(1)("Thoi_hoc"))
     End Sub
+    <Fact>
+    Public Sub SharedRegulationDismissesOnlyWhenTheComponentMarksAreZero()
+        ' An: CC 9, KT 8; Binh: CC 0, KT 0
+        Diem("1:10:100:1;2:11:100:1", "1:1:9;1:2:8;2:1:0;2:2:0", "1:1:7:B:3;2:1:4:D:1")
+        TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, So_ky_toi_da) VALUES (5, 12)")
+        Dim x As DataTable = New Diem_Bussines("DV", 0, 1, NH, "1", 5, SinhVien(10, 11)).XetLenLop_QCChung_IXLAVIO(1, NH)
+        Assert.Equal(":False|Các điểm thành phần của các học phần đã đăng ký đạt điểm 0:True", String.Join("|", x.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do_cac_ky") & ":" & r("Thoi_hoc"))))
+    End Sub
 
     <Fact>
     Public Sub TermReviewVariantsApplyTheirOwnRules()
