@@ -335,14 +335,14 @@ Public Class DiemHocVuTests
         Assert.Equal("10:3.29:Gioi:7:0", String.Join(",", lv.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("Xep_hang") & ":" & r("So_tin_chi") & ":" & r("So_mon_no"))))
         Assert.Equal(0, Mo().XetLuanVan(3.3, 5).Rows.Count)
         Assert.Equal(0, Mo().XetLuanVan(2, 8).Rows.Count)
-        ' graduation project (4-point, 10-point, annual): only An, with conduct score and no bonus
+        ' graduation project (4-point, 10-point, annual): An, and Binh owing only 100 (1 allowed), with conduct score and no bonus
         Dim da As DataTable = Mo().XetNhanDoAn_TotNghiep(2, 5, 1, rl)
-        Assert.Equal("10:3.29:7.57:85", String.Join(",", da.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("TBCHT10") & ":" & r("Tong_diem_rl"))))
+        Assert.Equal("10:3.29:7.57:85,11:3.5:5.43:70", String.Join(",", da.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("TBCHT10") & ":" & r("Tong_diem_rl"))))
         ' Chi owes one course (1 allowed) and is kept out by conduct 40 < 50 only; without a conduct table she is listed
-        Assert.Equal("10:,12:", String.Join(",", Mo().XetNhanDoAn_TotNghiep(2, 5, 1, Nothing).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Tong_diem_rl").ToString)))
+        Assert.Equal("10:,11:,12:", String.Join(",", Mo().XetNhanDoAn_TotNghiep(2, 5, 1, Nothing).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Tong_diem_rl").ToString)))
         Dim da10 As DataTable = Mo().XetNhanDoAn_TotNghiep_ThangDiem10(5, 5, 1, rl)
-        Assert.Equal("10:7.57:Kha 10:0", String.Join(",", da10.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Xep_hang") & ":" & r("Diem_thuong"))))
-        Assert.Equal("10", Cot(Mo().XetNhanDoAn_TotNghiep_NC(5, 5, 1, rl), "ID_sv"))
+        Assert.Equal("10:7.57:Kha 10:0,11:5.43:Trung binh 10:0", String.Join(",", da10.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Xep_hang") & ":" & r("Diem_thuong"))))
+        Assert.Equal("10,11", Cot(Mo().XetNhanDoAn_TotNghiep_NC(5, 5, 1, rl), "ID_sv"))
         ' transfer to thesis: first attempts only, narrowed to Binh: (4*2 + 3*2)/4 = 3.5, one owed course
         Dim ct As DataView = Mo().ChuyenThi_LuanVan("11").DefaultView
         Assert.Equal("11:3.5:1:4", ct(0)("ID_sv") & ":" & ct(0)("TBCHT") & ":" & ct(0)("So_mon_no") & ":" & ct(0)("So_hoc_trinh"))
@@ -356,14 +356,14 @@ Public Class DiemHocVuTests
         Dim Mo = Function() New Diem_Bussines("DV", 0, 0, "", "1", 5, sv)
         ' every student is listed: reasons, owed counts, credits and rank
         Dim t4 As DataTable = Mo().TongHop_XetThiNoThiTotNghiep(rl.DefaultView)
-        Assert.Equal("|Chưa học môn bắt buộc : TOAN - Toan; Chưa đạt điểm môn bắt buộc: TOAN - Toan(F)|Chưa học môn bắt buộc : HOA - Hoa", String.Join("|", t4.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
-        Assert.Equal("0:7:Gioi,2:7:Gioi,1:5:Xuat sac", String.Join(",", t4.Rows.Cast(Of DataRow).Select(Function(r) r("So_mon_no") & ":" & r("So_hoc_trinh") & ":" & r("Xep_hang"))))
+        Assert.Equal("|Chưa đạt điểm môn bắt buộc: TOAN - Toan(F)|Chưa học môn bắt buộc : HOA - Hoa", String.Join("|", t4.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
+        Assert.Equal("0:7:Gioi,1:7:Gioi,1:5:Xuat sac", String.Join(",", t4.Rows.Cast(Of DataRow).Select(Function(r) r("So_mon_no") & ":" & r("So_hoc_trinh") & ":" & r("Xep_hang"))))
         ' 10-point summary ranks on the 10-point averages 53/7, 38/7, 9
         Dim t10 As DataTable = Mo().TongHop_XetThiNoThiTotNghiep_ThangDiem10(rl.DefaultView)
         Assert.Equal("7.57:Kha 10,5.43:Trung binh 10,9:Gioi 10", String.Join(",", t10.Rows.Cast(Of DataRow).Select(Function(r) r("TBCHT10") & ":" & r("Xep_hang"))))
         ' annual system: owed courses by 10-point mark
         Dim nc As DataTable = Mo().TongHop_XetThiNoThiTotNghiep_NC()
-        Assert.Equal("|Môn nợ: TOAN-Toan; " & vbCrLf & "TOAN - Toan(2)|Môn nợ: HOA-Hoa", String.Join("|", nc.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
+        Assert.Equal("|Môn nợ: TOAN - Toan(2)|Môn nợ: HOA-Hoa", String.Join("|", nc.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
         Assert.Equal("7,2,9", Cot(nc, "M100"))
     End Sub
     <Fact>
