@@ -124,7 +124,7 @@ Partial Public Class Diem_Bussines
             LyDo = ""
             LyDo_Mon_BatBuoc = ""
             Ly_do_monTotNghiep = ""
-            sum_nhan_he_so_he_4 = 0 : sum_hoc_trinh_TN = 0 : sum_diem_he_4 = 0 : sum_diem_he_10 = 0 : sum_hoc_trinh_TBC = 0 : sum_nhan_he_so_he_10 = 0 : sum_tich_luy = 0
+            sum_nhan_he_so_he_4 = 0 : sum_hoc_trinh_TN = 0 : sum_diem_he_4 = 0 : sum_diem_he_10 = 0 : sum_hoc_trinh_TBC = 0 : sum_nhan_he_so_he_10 = 0 : sum_tich_luy = 0 : isTBC = 0
             ' From here on, the student's own program id is used for all data access calls.
             ID_dt = row("ID_dt")
             Dim isTBC_sothuong As Double = 0

@@ -244,6 +244,14 @@ Public Class DiemXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub TheFourPointReviewDoesNotCarryAnAverageToTheNextStudent()
+        ' Binh fails Toan and Ly: nothing accumulated, so no average (not An's 3.8)
+        TestDb.Run("UPDATE MARK_DiemThi SET Diem_thi = 3, TBCMH = 3, Diem_chu = 'F', Diem_so = 0 WHERE ID_diem IN (3, 4)")
+        Dim d4 As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing)
+        Assert.Equal("10:3.8,11:0", Cot(d4, "ID_sv", "TBCHT"))
+    End Sub
+
+    <Fact>
     Public Sub ThePartnerReviewUsesTheHundredPointScale()
         Dim dt As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing)
         ' on that scale An's 8 and 9 fail too; Binh's 3 in the certificate subject counts as not taken
