@@ -118,7 +118,7 @@ Partial Public Class Diem_Bussines
                             ' sum.
                             If mRow.Nam_hoc > Nam_hoc Then Continue For
                             Diem_so_max_mon = mRow.dsDiemThi.Diem_so_max(0, "", False)
-                            Ma_diem_chu_max = mRow.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_hoc)
+                            Ma_diem_chu_max = mRow.dsDiemThi.Diem_chu_max(0, "")
                             'tbcht
                             If Ma_diem_chu_max.ToUpper <> "I" And Ma_diem_chu_max.ToUpper <> "X" And Ma_diem_chu_max.ToUpper <> "F" And Diem_so_max_mon >= 0 Then
                                 TBCTL += Diem_so_max_mon * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(iRow).So_hoc_trinh

@@ -285,6 +285,14 @@ Public Class DiemHocVuTests
         Assert.Equal(",1,", Cot(th, "TBCTL"))
     End Sub
     <Fact>
+    Public Sub DismissalReviewSeesAFailFromAnEarlierTerm()
+        ' Binh (100 F on 3 credits, 101 D on 2 in 2024-2025 term 1) reviewed in 2025-2026 term 2: only D accumulates, 1*2/2 = 1
+        Dim sv As DataTable = HocVu()
+        TestDb.Run("INSERT INTO STU_DanhSach VALUES (11, 1)", "INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Lan_canh_bao) VALUES (11, 2, '2025-2026', 2)")
+        Dim th As DataTable = New Diem_Bussines("DV", 0, 0, "", "1", 5, sv).XetLenLop_ThoiHoc(2, "2025-2026", 2, "1")
+        Assert.Equal("1", Cot(th.DefaultView.ToTable(), "TBCTL"))
+    End Sub
+    <Fact>
     Public Sub AnnualPromotionReview()
         ' 10-point marks of 2024-2025: An 7, 9, 8; Binh 4, 5, 4; Chi 3, 4 (100: 3 cr, 101, 102: 2 cr)
         Diem("1:10:100:1;2:10:101:1;3:10:102:2;4:11:100:1;5:11:101:1;6:11:102:2;7:12:100:1;8:12:101:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:8:B:3;4:1:4:D:1;5:1:5:D:1;6:1:4:D:1;7:1:3:F:0;8:1:4:D:1")
