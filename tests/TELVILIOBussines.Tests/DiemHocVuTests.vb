@@ -256,6 +256,14 @@ Public Class DiemHocVuTests
         Assert.Equal(" Sinh viên chương trình học 2 năm vướt quá số lần cảnh báo quy định (3/2):True", x.Rows(0)("Ly_do_cac_ky") & ":" & x.Rows(0)("Thoi_hoc"))
         Assert.Equal(":False", x.Rows(1)("Ly_do_cac_ky") & ":" & x.Rows(1)("Thoi_hoc"))
     End Sub
+    <Fact>
+    Public Sub SharedRegulationDismissesOnlyWhenTheComponentMarksAreZero()
+        ' An: CC 9, KT 8; Binh: CC 0, KT 0
+        Diem("1:10:100:1;2:11:100:1", "1:1:9;1:2:8;2:1:0;2:2:0", "1:1:7:B:3;2:1:4:D:1")
+        TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, So_ky_toi_da) VALUES (5, 12)")
+        Dim x As DataTable = New Diem_Bussines("DV", 0, 1, NH, "1", 5, SinhVien(10, 11)).XetLenLop_QCChung_IXLAVIO(1, NH)
+        Assert.Equal(":False|Các điểm thành phần của các học phần đã đăng ký đạt điểm 0:True", String.Join("|", x.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do_cac_ky") & ":" & r("Thoi_hoc"))))
+    End Sub
 
     <Fact>
     Public Sub TermReviewVariantsApplyTheirOwnRules()
@@ -285,6 +293,14 @@ Public Class DiemHocVuTests
         Dim th As DataTable = New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv).XetLenLop_ThoiHoc(1, NH, 2, "1")
         Assert.Equal("|HK đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2|", LyDo(th))
         Assert.Equal(",1,", Cot(th, "TBCTL"))
+    End Sub
+    <Fact>
+    Public Sub DismissalReviewSeesAFailFromAnEarlierTerm()
+        ' Binh (100 F on 3 credits, 101 D on 2 in 2024-2025 term 1) reviewed in 2025-2026 term 2: only D accumulates, 1*2/2 = 1
+        Dim sv As DataTable = HocVu()
+        TestDb.Run("INSERT INTO STU_DanhSach VALUES (11, 1)", "INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Lan_canh_bao) VALUES (11, 2, '2025-2026', 2)")
+        Dim th As DataTable = New Diem_Bussines("DV", 0, 0, "", "1", 5, sv).XetLenLop_ThoiHoc(2, "2025-2026", 2, "1")
+        Assert.Equal("1", Cot(th.DefaultView.ToTable(), "TBCTL"))
     End Sub
     <Fact>
     Public Sub AnnualPromotionReview()
@@ -337,14 +353,14 @@ Public Class DiemHocVuTests
         Assert.Equal("10:3.29:Gioi:7:0", String.Join(",", lv.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("Xep_hang") & ":" & r("So_tin_chi") & ":" & r("So_mon_no"))))
         Assert.Equal(0, Mo().XetLuanVan(3.3, 5).Rows.Count)
         Assert.Equal(0, Mo().XetLuanVan(2, 8).Rows.Count)
-        ' graduation project (4-point, 10-point, annual): only An, with conduct score and no bonus
+        ' graduation project (4-point, 10-point, annual): An, and Binh owing only 100 (1 allowed), with conduct score and no bonus
         Dim da As DataTable = Mo().XetNhanDoAn_TotNghiep(2, 5, 1, rl)
-        Assert.Equal("10:3.29:7.57:85", String.Join(",", da.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("TBCHT10") & ":" & r("Tong_diem_rl"))))
+        Assert.Equal("10:3.29:7.57:85,11:3.5:5.43:70", String.Join(",", da.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT") & ":" & r("TBCHT10") & ":" & r("Tong_diem_rl"))))
         ' Chi owes one course (1 allowed) and is kept out by conduct 40 < 50 only; without a conduct table she is listed
-        Assert.Equal("10:,12:", String.Join(",", Mo().XetNhanDoAn_TotNghiep(2, 5, 1, Nothing).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Tong_diem_rl").ToString)))
+        Assert.Equal("10:,11:,12:", String.Join(",", Mo().XetNhanDoAn_TotNghiep(2, 5, 1, Nothing).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Tong_diem_rl").ToString)))
         Dim da10 As DataTable = Mo().XetNhanDoAn_TotNghiep_ThangDiem10(5, 5, 1, rl)
-        Assert.Equal("10:7.57:Kha 10:0", String.Join(",", da10.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Xep_hang") & ":" & r("Diem_thuong"))))
-        Assert.Equal("10", Cot(Mo().XetNhanDoAn_TotNghiep_NC(5, 5, 1, rl), "ID_sv"))
+        Assert.Equal("10:7.57:Kha 10:0,11:5.43:Trung binh 10:0", String.Join(",", da10.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("TBCHT10") & ":" & r("Xep_hang") & ":" & r("Diem_thuong"))))
+        Assert.Equal("10,11", Cot(Mo().XetNhanDoAn_TotNghiep_NC(5, 5, 1, rl), "ID_sv"))
         ' transfer to thesis: first attempts only, narrowed to Binh: (4*2 + 3*2)/4 = 3.5, one owed course
         Dim ct As DataView = Mo().ChuyenThi_LuanVan("11").DefaultView
         Assert.Equal("11:3.5:1:4", ct(0)("ID_sv") & ":" & ct(0)("TBCHT") & ":" & ct(0)("So_mon_no") & ":" & ct(0)("So_hoc_trinh"))
@@ -358,14 +374,14 @@ Public Class DiemHocVuTests
         Dim Mo = Function() New Diem_Bussines("DV", 0, 0, "", "1", 5, sv)
         ' every student is listed: reasons, owed counts, credits and rank
         Dim t4 As DataTable = Mo().TongHop_XetThiNoThiTotNghiep(rl.DefaultView)
-        Assert.Equal("|Chưa học môn bắt buộc : TOAN - Toan; Chưa đạt điểm môn bắt buộc: TOAN - Toan(F)|Chưa học môn bắt buộc : HOA - Hoa", String.Join("|", t4.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
-        Assert.Equal("0:7:Gioi,2:7:Gioi,1:5:Xuat sac", String.Join(",", t4.Rows.Cast(Of DataRow).Select(Function(r) r("So_mon_no") & ":" & r("So_hoc_trinh") & ":" & r("Xep_hang"))))
+        Assert.Equal("|Chưa đạt điểm môn bắt buộc: TOAN - Toan(F)|Chưa học môn bắt buộc : HOA - Hoa", String.Join("|", t4.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
+        Assert.Equal("0:7:Gioi,1:7:Gioi,1:5:Xuat sac", String.Join(",", t4.Rows.Cast(Of DataRow).Select(Function(r) r("So_mon_no") & ":" & r("So_hoc_trinh") & ":" & r("Xep_hang"))))
         ' 10-point summary ranks on the 10-point averages 53/7, 38/7, 9
         Dim t10 As DataTable = Mo().TongHop_XetThiNoThiTotNghiep_ThangDiem10(rl.DefaultView)
         Assert.Equal("7.57:Kha 10,5.43:Trung binh 10,9:Gioi 10", String.Join(",", t10.Rows.Cast(Of DataRow).Select(Function(r) r("TBCHT10") & ":" & r("Xep_hang"))))
         ' annual system: owed courses by 10-point mark
         Dim nc As DataTable = Mo().TongHop_XetThiNoThiTotNghiep_NC()
-        Assert.Equal("|Môn nợ: TOAN-Toan; " & vbCrLf & "TOAN - Toan(2)|Môn nợ: HOA-Hoa", String.Join("|", nc.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
+        Assert.Equal("|Môn nợ: TOAN - Toan(2)|Môn nợ: HOA-Hoa", String.Join("|", nc.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
         Assert.Equal("7,2,9", Cot(nc, "M100"))
     End Sub
     <Fact>
