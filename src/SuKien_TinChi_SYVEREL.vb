@@ -310,7 +310,7 @@ Public Class SuKien_TinChi_SYVEREL
                 prs(11) = New SqlParameter("@Den_ngay", sk.Den_ngay)
             End If
 
-            Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKien_SYVEREL_INSERT", prs)
+            Return TELVILIOConnect.Connect.SelectTableSP("BSKT_SuKien_SYVEREL_INSERT", prs).Rows(0)(0)
         Catch ex As Exception
 
         End Try

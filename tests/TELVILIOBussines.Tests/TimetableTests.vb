@@ -71,7 +71,7 @@ Public Class SuKienTinChiTests
     Public Sub SavesSessions()
         Dim bu As New SuKien_TinChi_SYVEREL()
         Dim sk As New Su_kienModel With {.ID_lop_bskt = 13, .Thu = 2, .Tiet = 5, .So_tiet = 3, .ID_phong = 2, .ID_cb = "8", .isXep = True, .Tu_tuan = 44, .Den_tuan = 51}
-        Assert.Equal(1, bu.Insert(sk))
+        Assert.Equal(5, bu.Insert(sk))
         Assert.Equal(1, bu.InsertPCQ(sk))
         Assert.Equal(1, bu.InsertInportTkb(sk))
         Assert.Equal(1, bu.InsertInportTkb_2021(sk, 77))
@@ -342,6 +342,7 @@ Public Class ThoiKhoaBieuTests
         TestDb.Run("INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, STT_lop, Ten_lop_bskt, Tu_tuan, Den_tuan, So_tiet_tuan, ID_cb) VALUES (14, 2, 2, 'GT (N02)', 44, 51, 10, 8)")
         Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 45)
         tkb.TaoSuKien()
+        Assert.Equal("5,6", Ids(tkb.listSuKien.Where(Function(x) x.ID_lop_bskt = 14)))
         Assert.Equal("5@44-51/-1/0,5@44-51/-1/0", Col(TestDb.Rows("SELECT So_tiet || '@' || Tu_tuan || '-' || Den_tuan || '/' || Thu || '/' || Da_xep_lich AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 14"), "s"))
         Assert.Equal(6, tkb.listSuKien.Count)
         tkb.TaoSuKien()
