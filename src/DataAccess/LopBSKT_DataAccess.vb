@@ -3,8 +3,8 @@ Imports TELVILIOConnect
 Namespace Global.TELVILIO.DataAccess
     ''' <summary>BSKT classes of an intake (ID_lop_tc is the BSKT class), their registrations and sessions.</summary>
     Public Class LopBSKT_DataAccess
-        Private Shared Function DanhSach_TKB(ByVal ID_dot_tuyen As Integer, ByVal Tu_tuan As Integer, ByVal Den_tuan As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_Lop_DanhSach_TKB", ThamSoCap("@ID_dot_tuyen", ID_dot_tuyen, "@Tu_tuan", Tu_tuan, "@Den_tuan", Den_tuan, "@Ca_huy", 0))
+        Private Shared Function DanhSach_TKB(ByVal ID_dot_tuyen As Integer, ByVal Tu_tuan As Integer, ByVal Den_tuan As Integer, Optional ByVal Tu_nam As Integer = 0, Optional ByVal Den_nam As Integer = 0) As DataTable
+            Return Connect.SelectTableSP("BSKT_Lop_DanhSach_TKB", ThamSoCap("@ID_dot_tuyen", ID_dot_tuyen, "@Tu_tuan", Tu_tuan, "@Den_tuan", Den_tuan, "@Ca_huy", 0, "@Tu_nam", Tu_nam, "@Den_nam", Den_nam))
         End Function
 
         Public Function HienThi_TELVILIOLopBSKT_DanhSach_TKB(ByVal ID_dot_tuyen As Integer) As DataTable
@@ -20,7 +20,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_TELVILIOLopTinChi_DanhSach_TKB_TuanThu(ByVal Ky_dang_ky As Integer, ByVal Tu_nam As Integer, ByVal Den_nam As Integer, ByVal Tu_tuan As Integer, ByVal Den_tuan As Integer) As DataTable
-            Return DanhSach_TKB(Ky_dang_ky, Tu_tuan, Den_tuan)
+            Return DanhSach_TKB(Ky_dang_ky, Tu_tuan, Den_tuan, Tu_nam, Den_nam)
         End Function
 
         Public Function HienThi_TELVILIOLopSinhVienDangKyTinChi_DanhSach(ByVal Huy_lop As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, ByVal ID_he As Integer, ByVal ID_khoa As Integer, ByVal Khoa_hoc As Integer, ByVal ID_chuyen_nganh As Integer, ByVal ID_lops As String) As DataTable

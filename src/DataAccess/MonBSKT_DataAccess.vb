@@ -22,7 +22,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function HienThi_TELVILIOLopBSKT_DanhSach(ByVal ID_dot_tuyen As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_Lop_DanhSach_TKB", ThamSoCap("@ID_dot_tuyen", ID_dot_tuyen, "@Tu_tuan", 0, "@Den_tuan", 0, "@Ca_huy", 1))
+            Return Connect.SelectTableSP("BSKT_Lop_DanhSach_TKB", ThamSoCap("@ID_dot_tuyen", ID_dot_tuyen, "@Tu_tuan", 0, "@Den_tuan", 0, "@Ca_huy", 1, "@Tu_nam", 0, "@Den_nam", 0))
         End Function
 
         Public Function HienThi_TELVILIOPhamViDangKy_DanhSach(ByVal Ky_dang_ky As Integer, ByVal ID_he As Integer, ByVal ID_khoa As Integer) As DataTable

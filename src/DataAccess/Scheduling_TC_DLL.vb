@@ -9,7 +9,7 @@ Namespace Global.TELVILIO.DataAccess
         End Function
 
         Public Function SuKiensTinChi_Read_from_sukien(ByVal Ky_dang_ky As Integer, ByVal Tu_nam As Integer, ByVal Den_nam As Integer, ByVal Tu_tuan As Integer, ByVal Den_tuan As Integer) As DataTable
-            Return Connect.SelectTableSP("BSKT_SuKien_Read", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@Tu_tuan", Tu_tuan, "@Den_tuan", Den_tuan))
+            Return Connect.SelectTableSP("BSKT_SuKien_Read", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@Tu_tuan", Tu_tuan, "@Den_tuan", Den_tuan, "@Tu_nam", Tu_nam, "@Den_nam", Den_nam))
         End Function
 
         Public Function ToChucThiChiTiet_NienChe_Insert(ByVal ID_thi As Integer, ByVal ID_phong As Integer, ByVal ID_giao_vien As Integer, ByVal Ghi_chu As String) As Integer

@@ -10,5 +10,7 @@ FROM BSKT_Lop l JOIN BSKT_Mon m ON m.ID_mon_bskt = l.ID_mon_bskt LEFT JOIN dmMon
 LEFT JOIN dmKhoa k ON k.ID_khoa = bm.ID_khoa LEFT JOIN TS_DotTuyenSinh d ON d.ID_dot_tuyen = m.ID_dot_tuyen LEFT JOIN dmHe h ON h.ID_he = d.ID_he
 LEFT JOIN dmChuyenNganh cn ON cn.ID_chuyen_nganh = l.ID_chuyen_nganh LEFT JOIN dmNganh n ON n.ID_nganh = cn.ID_nganh
 LEFT JOIN PLAN_PhongHoc ph ON ph.ID_phong = l.ID_phong LEFT JOIN PLAN_GiaoVien gv ON gv.ID_cb = l.ID_cb
-WHERE m.ID_dot_tuyen = @ID_dot_tuyen AND (@Ca_huy = 1 OR IFNULL(l.Huy_lop, 0) = 0) AND (@Tu_tuan = 0 OR (l.Tu_tuan <= @Den_tuan AND l.Den_tuan >= @Tu_tuan))
+WHERE m.ID_dot_tuyen = @ID_dot_tuyen AND (@Ca_huy = 1 OR IFNULL(l.Huy_lop, 0) = 0) AND (@Tu_tuan = 0 OR (@Tu_nam = 0 AND l.Tu_tuan <= @Den_tuan AND l.Den_tuan >= @Tu_tuan)
+    OR (@Tu_nam > 0 AND (IFNULL(CAST(strftime('%Y', l.Tu_ngay) AS INT), @Tu_nam), l.Tu_tuan) <= (@Den_nam, @Den_tuan)
+        AND (IFNULL(CAST(strftime('%Y', l.Den_ngay) AS INT), @Den_nam), l.Den_tuan) >= (@Tu_nam, @Tu_tuan)))
 ORDER BY l.ID_lop_bskt;
