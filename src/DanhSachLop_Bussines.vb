@@ -24,9 +24,8 @@ Public Class DanhSachLop_Bussines
 
     End Sub
     ''' <summary>
-    ''' Loads the class list into arrDanhSach. When isHuyRut is False, mID_lop_tc is ignored and the
-    ''' list comes from the same query as New(ID_lop_bskt), keyed by mID_mon_tc. Only the HuyRut
-    ''' query uses both IDs.
+    ''' Loads the class list into arrDanhSach. When isHuyRut is False, the list comes from the same
+    ''' query as New(ID_lop_bskt), keyed by mID_lop_tc. Only the HuyRut query uses both IDs.
     ''' </summary>
     Public Sub New(mID_mon_tc As Integer, mID_lop_tc As Integer, Optional isHuyRut As Boolean = False)
         Try
@@ -34,7 +33,7 @@ Public Class DanhSachLop_Bussines
             Dim objDanhSachSinhVienLopBSKT_DataAccess As New DanhSachSinhVienLopBSKT_DataAccess
             Dim dtDanhSach As DataTable
             If isHuyRut = False Then
-                dtDanhSach = objDanhSachSinhVienLopBSKT_DataAccess.HienThi_TELVILIODanhSachSinhVienLopBSKT_DanhSach(mID_mon_tc)
+                dtDanhSach = objDanhSachSinhVienLopBSKT_DataAccess.HienThi_TELVILIODanhSachSinhVienLopBSKT_DanhSach(mID_lop_tc)
             Else
                 dtDanhSach = objDanhSachSinhVienLopBSKT_DataAccess.HienThi_TELVILIODanhSachSinhVienLopTinChi_HuyRut_HienThi_DanhSach(mID_mon_tc, mID_lop_tc)
             End If
@@ -56,7 +55,7 @@ Public Class DanhSachLop_Bussines
     End Sub
     ''' <summary>
     ''' Loads the list for one ID_lop_bskt. This gives the same result as the three-argument
-    ''' constructor with isHuyRut False and the same first ID.
+    ''' constructor with isHuyRut False and the same second ID.
     ''' </summary>
     Public Sub New(ID_lop_bskt As Integer)
         Try

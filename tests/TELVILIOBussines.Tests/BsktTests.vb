@@ -43,7 +43,8 @@ Public Class DanhSachLopTests
         Assert.Equal("Nữ", dt.Rows(1)("Gioi_tinh"))
         Assert.Equal("Toán", dt.Rows(0)("Chuyen_nganh_tot_nghiep"))
         Assert.Equal("CTDL (N01)", dt.Rows(0)("Ten_lop_hp"))
-        Assert.Equal("1,2", Col(New DanhSachLop_Bussines(11, 0).Danh_sach_sinh_vien(), "ID_thi_sinh"))
+        ' by subject and class
+        Assert.Equal("1,2", Col(New DanhSachLop_Bussines(1, 11).Danh_sach_sinh_vien(), "ID_thi_sinh"))
         ' the withdrawn/cancelled list of the class
         Assert.Equal("3", Col(New DanhSachLop_Bussines(0, 11, True).Danh_sach_sinh_vien(), "ID_thi_sinh"))
     End Sub
