@@ -161,6 +161,7 @@ Public Class KeHoachMon_BLL
                     ' key.
                     Me.Update_KeHoachMon(objKEHOACH, objKEHOACH.ID_kh_mon)
                 Else
+                    objKEHOACH = New TELVILIO.Objects.KeHoachMon
                     objKEHOACH.ID_dot_tuyen = ID_dot_tuyen
                     objKEHOACH.ID_he = CInt(dt.Rows(i)("ID_he"))
                     objKEHOACH.ID_chuyen_nganh = CInt(dt.Rows(i)("ID_chuyen_nganh"))
@@ -170,6 +171,7 @@ Public Class KeHoachMon_BLL
                     objKEHOACH.Thuc_hanh = CInt(dt.Rows(i)("Thuc_hanh"))
                     objKEHOACH.So_hoc_trinh = CInt(dt.Rows(i)("So_tin_chi"))
                     Me.Insert_KeHoachMon(objKEHOACH)
+                    arrKeHoachMon.Add(objKEHOACH)
                 End If
             Next
         Catch ex As Exception

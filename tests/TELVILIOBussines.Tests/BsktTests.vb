@@ -467,6 +467,16 @@ Public Class KeHoachMonTests
     End Sub
 
     <Fact>
+    Public Sub GeneratesThePlanTwiceKeepingEntriesApart()
+        TestDb.Run("INSERT INTO BSKT_KeHoachMon (ID_dot_tuyen, Nam_hoc, ID_he, ID_chuyen_nganh, ID_mon) VALUES (5, '2025', 2, 1000, 50)")
+        Dim bu As New KeHoachMon_BLL(5)
+        bu.TaoKehoachChiTietMon(5)
+        Assert.Equal(50, bu(0).ID_mon)
+        bu.TaoKehoachChiTietMon(5)
+        Assert.Equal("50,51", Col(TestDb.Rows("SELECT ID_mon FROM BSKT_KeHoachMon ORDER BY ID_mon"), "ID_mon"))
+    End Sub
+
+    <Fact>
     Public Sub SavesAnEntryAndAssignsTeacherAndRoom()
         Dim bu As New KeHoachMon_BLL()
         Assert.Equal(1, bu.Insert_KeHoachMon(New KeHoachMon With {.ID_dot_tuyen = 5, .Nam_hoc = "2025", .ID_he = 2, .ID_chuyen_nganh = 1000, .ID_mon = 51, .Ly_thuyet = 30, .So_hoc_trinh = 2}))
