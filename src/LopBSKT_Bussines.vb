@@ -419,7 +419,7 @@ Public Class LopBSKT_Bussines
     End Function
     Public Function Ky_dang_ky(ByVal Dot As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As Integer
         With New MonTinChi_DataAccess
-            Dim dt As DataTable = .HienThi_TELVILIOHocKyDangKy_DanhSach(0, Hoc_ky, Nam_hoc)
+            Dim dt As DataTable = .HienThi_TELVILIOHocKyDangKy_DanhSach(Dot, Hoc_ky, Nam_hoc)
             ' Takes Ky_dang_ky from the first matching row. Returns 0 when the term has no
             ' registration record.
             If dt.Rows.Count > 0 Then

@@ -254,6 +254,12 @@ Public Class LopBSKTTests
         Assert.Equal("P101,P101", Col(bu.tkb_PhongHoc(5), "So_phong"))
         Assert.Equal("11,13", Col(bu.tkb_GiaoVien(5), "ID_lop_bskt"))
     End Sub
+
+    <Fact>
+    Public Sub FindsTheTermOfTheGivenRound()
+        TestDb.Run("INSERT INTO PLAN_HocKyDangKy (Ky_dang_ky, Dot, Hoc_ky, Nam_hoc) VALUES (20, 1, 2, '2025-2026'), (21, 2, 2, '2025-2026')")
+        Assert.Equal(21, New LopBSKT_Bussines().Ky_dang_ky(2, 2, "2025-2026"))
+    End Sub
 End Class
 
 Public Class MonBSKTTests
