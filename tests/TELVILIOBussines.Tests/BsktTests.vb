@@ -43,7 +43,8 @@ Public Class DanhSachLopTests
         Assert.Equal("Nữ", dt.Rows(1)("Gioi_tinh"))
         Assert.Equal("Toán", dt.Rows(0)("Chuyen_nganh_tot_nghiep"))
         Assert.Equal("CTDL (N01)", dt.Rows(0)("Ten_lop_hp"))
-        Assert.Equal("1,2", Col(New DanhSachLop_Bussines(11, 0).Danh_sach_sinh_vien(), "ID_thi_sinh"))
+        ' by subject and class
+        Assert.Equal("1,2", Col(New DanhSachLop_Bussines(1, 11).Danh_sach_sinh_vien(), "ID_thi_sinh"))
         ' the withdrawn/cancelled list of the class
         Assert.Equal("3", Col(New DanhSachLop_Bussines(0, 11, True).Danh_sach_sinh_vien(), "ID_thi_sinh"))
     End Sub
@@ -252,6 +253,12 @@ Public Class LopBSKTTests
         Assert.Equal(0, bu.Ky_dang_ky(1, 2, "2025-2026"))
         Assert.Equal("P101,P101", Col(bu.tkb_PhongHoc(5), "So_phong"))
         Assert.Equal("11,13", Col(bu.tkb_GiaoVien(5), "ID_lop_bskt"))
+    End Sub
+
+    <Fact>
+    Public Sub FindsTheTermOfTheGivenRound()
+        TestDb.Run("INSERT INTO PLAN_HocKyDangKy (Ky_dang_ky, Dot, Hoc_ky, Nam_hoc) VALUES (20, 1, 2, '2025-2026'), (21, 2, 2, '2025-2026')")
+        Assert.Equal(21, New LopBSKT_Bussines().Ky_dang_ky(2, 2, "2025-2026"))
     End Sub
 End Class
 
@@ -480,6 +487,16 @@ Public Class KeHoachMonTests
         Assert.Equal(45, lai(lai.Tim_mon_hoc(50, 1000, 2, 5)).Ly_thuyet)
         Assert.Equal(-1, lai.Tim_mon_hoc(50, 1001, 2, 5))
         Assert.Equal(1, lai.Tim_mon_hoc(lai(1).ID_kh_mon))
+    End Sub
+
+    <Fact>
+    Public Sub GeneratesThePlanTwiceKeepingEntriesApart()
+        TestDb.Run("INSERT INTO BSKT_KeHoachMon (ID_dot_tuyen, Nam_hoc, ID_he, ID_chuyen_nganh, ID_mon) VALUES (5, '2025', 2, 1000, 50)")
+        Dim bu As New KeHoachMon_BLL(5)
+        bu.TaoKehoachChiTietMon(5)
+        Assert.Equal(50, bu(0).ID_mon)
+        bu.TaoKehoachChiTietMon(5)
+        Assert.Equal("50,51", Col(TestDb.Rows("SELECT ID_mon FROM BSKT_KeHoachMon ORDER BY ID_mon"), "ID_mon"))
     End Sub
 
     <Fact>

@@ -71,7 +71,7 @@ Public Class SuKienTinChiTests
     Public Sub SavesSessions()
         Dim bu As New SuKien_TinChi_SYVEREL()
         Dim sk As New Su_kienModel With {.ID_lop_bskt = 13, .Thu = 2, .Tiet = 5, .So_tiet = 3, .ID_phong = 2, .ID_cb = "8", .isXep = True, .Tu_tuan = 44, .Den_tuan = 51}
-        Assert.Equal(1, bu.Insert(sk))
+        Assert.Equal(5, bu.Insert(sk))
         Assert.Equal(1, bu.InsertPCQ(sk))
         Assert.Equal(1, bu.InsertInportTkb(sk))
         Assert.Equal(1, bu.InsertInportTkb_2021(sk, 77))
@@ -195,6 +195,15 @@ Public Class ThoiKhoaBieuTests
         Dim caller As New ThoiKhoaBieu_SYVEREL(dt, 5, 40)
         Assert.Equal("P102", Sk(caller, 2).So_phong)
         Assert.Equal(3, caller.GetListLopTinChiTuanSau(44).Count)
+    End Sub
+
+    <Fact>
+    Public Sub OpensAWorkspaceOverANewYear()
+        TestDb.Run("INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, STT_lop, Ten_lop_bskt, Tu_ngay, Den_ngay, Tu_tuan, Den_tuan) VALUES (15, 1, 2, 'CTDL (N02)', '2026-12-07', '2027-01-15', 50, 2)",
+                   "INSERT INTO BSKT_SuKien (ID, ID_lop_bskt, Thu, Tiet, So_tiet, Tu_tuan, Den_tuan, Tu_nam, Den_nam) VALUES (5, 15, 0, 0, 3, 50, 2, 2026, 2027)")
+        Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 2026, 2027, 50, 2)
+        Assert.Equal("15", String.Join(",", tkb.bllLopTinChi.GetListLopTinChi().Select(Function(x) x.ID_lop_bskt)))
+        Assert.Equal("5", Ids(tkb.GetListSuKien()))
     End Sub
 
     <Fact>
@@ -341,6 +350,7 @@ Public Class ThoiKhoaBieuTests
         TestDb.Run("INSERT INTO PLAN_LopTinChi_TC (ID_lop_bskt, ID_mon_bskt, STT_lop, Ten_lop_bskt, Tu_tuan, Den_tuan, So_tiet_tuan, ID_cb) VALUES (14, 2, 2, 'GT (N02)', 44, 51, 10, 8)")
         Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 45)
         tkb.TaoSuKien()
+        Assert.Equal("5,6", Ids(tkb.listSuKien.Where(Function(x) x.ID_lop_bskt = 14)))
         Assert.Equal("5@44-51/-1/0,5@44-51/-1/0", Col(TestDb.Rows("SELECT So_tiet || '@' || Tu_tuan || '-' || Den_tuan || '/' || Thu || '/' || Da_xep_lich AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 14"), "s"))
         Assert.Equal(6, tkb.listSuKien.Count)
         tkb.TaoSuKien()
