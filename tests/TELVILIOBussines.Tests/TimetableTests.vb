@@ -199,7 +199,7 @@ Public Class ThoiKhoaBieuTests
 
     <Fact>
     Public Sub OpensAWorkspaceOverANewYear()
-        TestDb.Run("INSERT INTO BSKT_Lop (ID_lop_bskt, ID_mon_bskt, STT_lop, Ten_lop_bskt, Tu_ngay, Den_ngay, Tu_tuan, Den_tuan) VALUES (15, 1, 2, 'CTDL (N02)', '2026-12-07', '2027-01-15', 50, 2)",
+        TestDb.Run("INSERT INTO PLAN_LopTinChi_TC (ID_lop_bskt, ID_mon_bskt, STT_lop, Ten_lop_bskt, Tu_ngay, Den_ngay, Tu_tuan, Den_tuan) VALUES (15, 1, 2, 'CTDL (N02)', '2026-12-07', '2027-01-15', 50, 2)",
                    "INSERT INTO BSKT_SuKien (ID, ID_lop_bskt, Thu, Tiet, So_tiet, Tu_tuan, Den_tuan, Tu_nam, Den_nam) VALUES (5, 15, 0, 0, 3, 50, 2, 2026, 2027)")
         Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 2026, 2027, 50, 2)
         Assert.Equal("15", String.Join(",", tkb.bllLopTinChi.GetListLopTinChi().Select(Function(x) x.ID_lop_bskt)))
