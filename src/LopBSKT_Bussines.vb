@@ -149,6 +149,8 @@ Public Class LopBSKT_Bussines
         End Try
     End Sub
     Public Sub Edit_SoNhom(ByVal ID_lop_tc As Integer, ByVal So_nhom As Integer)
+        Dim idx As Integer = Tim_chi_so(ID_lop_tc)
+        If idx >= 0 Then TELVILIOLop(idx).So_nhom = So_nhom
     End Sub
     ''' <summary>
     ''' Builds a grid-ready table with fixed column types. Chon is left DBNull on every row.
@@ -390,7 +392,7 @@ Public Class LopBSKT_Bussines
             dt = .Danh_sach_sinh_vien()
         End With
         For i = 0 To dt.Rows.Count - 1
-            If Not KiemTra_TKB_SV(Tu_ngay, Den_ngay, ID_lop_tc_tu, So_tiet, thu, tiet, dt.Rows(i)("ID_sv")) Then
+            If Not KiemTra_TKB_SV(Tu_ngay, Den_ngay, ID_lop_tc_tu, So_tiet, thu, tiet, dt.Rows(i)("ID_thi_sinh")) Then
                 Return False
             End If
         Next
@@ -398,8 +400,9 @@ Public Class LopBSKT_Bussines
     End Function
     'kiểm tra TKB sinh viên
     Public Function KiemTra_TKB_SV(ByVal Tu_ngay As Date, ByVal Den_ngay As Date, ByVal ID_lop_tc_tu As Integer, ByVal So_tiet As Integer, ByVal thu As Integer, ByVal tiet As Integer, ByVal ID_sv As Integer) As Boolean
-
-
+        With New LopBSKT_DataAccess
+            Return .SuKiensTrungLichThiSinh(Tu_ngay, Den_ngay, ID_lop_tc_tu, So_tiet, thu, tiet, ID_sv).Rows.Count = 0
+        End With
     End Function
     'kiểm tra thời khóa biểu sinh viên
     Public Function KiemTra_TKB_SV(ByVal Ky_dang_ky As Integer, ByVal thu As Integer, ByVal tiet As Integer, ByVal ID_sv As Integer) As Boolean

@@ -81,7 +81,7 @@ Public Class Scheduling_TC_Bussines
 
 
     ''' <summary>
-    ''' Builds one row per class in lps for the printed class notice. Needs the constructor that
+    ''' Builds one row per class in lps (of subject ID_mon_bskt, when given) for the printed class notice. Needs the constructor that
     ''' takes ID_dot_tuyen. With the parameterless one, lps is Nothing and this returns Nothing.
     ''' </summary>
     Function Baocao_TKB_Lop_GiayBao(Optional ID_mon_bskt = Nothing) As DataTable
@@ -154,6 +154,7 @@ Public Class Scheduling_TC_Bussines
             Dim mon = New DataAccess.MonTinChi_DataAccess
             Dim mName As String = ""
             For i = 0 To lps.Count - 1
+                If ID_mon_bskt IsNot Nothing AndAlso lps(i).ID_mon_bskt <> ID_mon_bskt Then Continue For
                 idx = i
                 Dim r = tb.NewRow()
 

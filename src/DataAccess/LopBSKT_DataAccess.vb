@@ -47,6 +47,10 @@ Namespace Global.TELVILIO.DataAccess
             Return Connect.SelectTableSP("BSKT_SuKien_LopBSKT", ThamSoCap("@ID_lop_bskt", ID_lop_tc))
         End Function
 
+        Public Function SuKiensTrungLichThiSinh(ByVal Tu_ngay As Date, ByVal Den_ngay As Date, ByVal ID_lop_tc_tu As Integer, ByVal So_tiet As Integer, ByVal thu As Integer, ByVal tiet As Integer, ByVal ID_sv As Integer) As DataTable
+            Return Connect.SelectTableSP("BSKT_SuKien_TrungLichThiSinh", ThamSoCap("@Tu_ngay", Tu_ngay, "@Den_ngay", Den_ngay, "@ID_lop_bskt", ID_lop_tc_tu, "@So_tiet", So_tiet, "@Thu", thu, "@Tiet", tiet, "@ID_thi_sinh", ID_sv))
+        End Function
+
         Public Function tkb_PhongHoc(ByVal Ky_dang_ky As Integer) As DataTable
             Return Connect.SelectTableSP("BSKT_SuKien_TKB", ThamSoCap("@ID_dot_tuyen", Ky_dang_ky, "@Theo_phong", 1))
         End Function

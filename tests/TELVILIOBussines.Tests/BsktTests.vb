@@ -247,6 +247,15 @@ Public Class LopBSKTTests
     End Sub
 
     <Fact>
+    Public Sub ChecksAClassesCandidatesForAClashOverADateRange()
+        Dim bu As New LopBSKT_Bussines()
+        Assert.False(bu.KiemTra_TKB_Lop(#11/1/2025#, #11/30/2025#, 1, 11, 4, 8, 3))
+        Assert.True(bu.KiemTra_TKB_Lop(#9/1/2025#, #10/31/2025#, 1, 11, 4, 6, 3))
+        Assert.True(bu.KiemTra_TKB_Lop(#11/1/2025#, #11/30/2025#, 1, 11, 4, 3, 3))
+        Assert.True(bu.KiemTra_TKB_Lop(#9/1/2025#, #10/31/2025#, 1, 11, 2, 1, 3))
+    End Sub
+
+    <Fact>
     Public Sub FindsTheTermAndListsRoomAndTeacherTimetables()
         Dim bu As New LopBSKT_Bussines()
         Assert.Equal(5, bu.Ky_dang_ky(1, 1, "2025-2026"))

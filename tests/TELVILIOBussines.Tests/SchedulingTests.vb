@@ -12,6 +12,9 @@ Public Class SchedulingTests
         Assert.Equal("GT (N01)", bu.GetLopTinChi(13).Ten_lop_hp)
         Assert.Null(bu.GetLopTinChi(99))
         bu.Edit_Nhom(11, 3)
+        bu.Edit_Nhom(99, 2)
+        Assert.Equal(3, bu.GetLopTinChi(11).So_nhom)
+        Assert.Equal("3,0,0", Col(bu.Baocao_TKB_Lop_GiayBao(), "So_nhom"))
     End Sub
 
     <Fact>
@@ -25,6 +28,7 @@ Public Class SchedulingTests
         Assert.Equal("01/09/2025-31/10/2025", dt.Rows(1)("Giai_doan"))
         Assert.Equal("1.5,1.5,1", Col(dt, "He_so"))
         Assert.Equal("1,0,0", Col(dt, "So_nhom"))
+        Assert.Equal("13", Col(New Scheduling_TC_Bussines(5).Baocao_TKB_Lop_GiayBao(2), "ID_lop_bskt"))
         Assert.Null(New Scheduling_TC_Bussines().Baocao_TKB_Lop_GiayBao())
     End Sub
 
