@@ -11,7 +11,7 @@ Public Class BaoHiem_Bussines
             Dim objBussines As New BaoHiem_DataAccess
             Return objBussines.Cap_Nhat_BHYT(obj)
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
     Public Function Cap_Nhat_BHYT_DacBiet(ByVal obj As BaoHiem) As Integer
@@ -19,7 +19,7 @@ Public Class BaoHiem_Bussines
             Dim objBussines As New BaoHiem_DataAccess
             Return objBussines.Cap_Nhat_BHYT_DacBiet(obj)
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
     Public Function Cap_Nhat_Chua_Co_BHYT(ByVal obj As BaoHiem) As Integer
@@ -27,7 +27,7 @@ Public Class BaoHiem_Bussines
             Dim objBussines As New BaoHiem_DataAccess
             Return objBussines.Cap_Nhat_Chua_Co_BHYT(obj)
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
     Public Function Lay_danh_sach_khong_mua_tai_truong(ByVal Nam_hoc As String, ByVal ID_lops As String) As DataTable
