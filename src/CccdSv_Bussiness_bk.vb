@@ -245,7 +245,7 @@ Public Class CccdSv_Bussiness_bk
     Public Function CheckExist_svKhenThuong(ByVal Id_Ql_Cccd As Integer) As Boolean
         Try
             Dim objData As New CccdSv_DataAccess_bk
-            objData.CheckExist_Cccd(Id_Ql_Cccd)
+            Return objData.CheckExist_Cccd(Id_Ql_Cccd)
         Catch ex As Exception
             Throw ex
         End Try
