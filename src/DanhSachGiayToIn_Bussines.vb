@@ -32,7 +32,7 @@ Public Class DanhSachGiayToIn_Bussines
                 aDanhSach.Add(obj)
             Next
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
     Public Function Maping(ByVal row As DataRow) As DanhSachGiayToIn_SinhVien
