@@ -409,7 +409,7 @@ Partial Public Class Diem_Bussines
                 If (Diem_chuyen_can_dat_Active_LienKet AndAlso bcocc) Or (Diem_kiem_tra_bo_phan_dat_Active_LienKet AndAlso bcoKTBP) Or coChuyenCan Or bcoKTBPDaKhong Then
                     dr("Ghi_chu") = "K"
                 Else
-                    If TELVILIODiem.dsDiemThi.Ghi_chu_lan(1, Hoc_ky, Nam_hoc, Ky_dang_ky).ToString <> "K" Or TELVILIODiem.dsDiemThi.Ghi_chu_lan(1, Hoc_ky, Nam_hoc, Ky_dang_ky).ToString <> "HP" Then
+                    If TELVILIODiem.dsDiemThi.Ghi_chu_lan(1, Hoc_ky, Nam_hoc, Ky_dang_ky).ToString <> "K" AndAlso TELVILIODiem.dsDiemThi.Ghi_chu_lan(1, Hoc_ky, Nam_hoc, Ky_dang_ky).ToString <> "HP" Then
                         dr("Ghi_chu") = TELVILIODiem.dsDiemThi.Ghi_chu_lan(1, Hoc_ky, Nam_hoc, Ky_dang_ky)
                     Else
                         If dr("ID_bien_lai").ToString <> "" AndAlso dr("ID_bien_lai") = 0 Then
