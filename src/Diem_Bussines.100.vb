@@ -206,6 +206,9 @@ Partial Public Class Diem_Bussines
 
                 Next
 
+                Row("So_TCTL") = TH_SoTCHTN0_HK2
+                Row("So_TCHT") = TH_SoTCHTN0_CN
+                Row("So_TC_No") = So_hoc_trinh_tich_luy
                 ' With no counted credits, TBCHT, ID_xep_loai and Xep_loai stay DBNull for this
                 ' student.
                 If TH_Diem_he10_CN >= 0 And TH_SoTCHTN0_CN > 0 Then
@@ -216,6 +219,8 @@ Partial Public Class Diem_Bussines
                     If TH_SoTCHTN0_HK2 > 0 Then
                         TB4_TBChung_CN = Math.Round(TH_SoTCTL_HK2 / TH_SoTCHTN0_HK2 + 0.00001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
                         Diem10_TBChung_CN = Math.Round(TH_Diem_he_10_SF / TH_SoTCHTN0_HK2 + 0.00001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
+                        Row("TBCTL") = TB4_TBChung_CN
+                        Row("TBCTL10") = Diem10_TBChung_CN
                     End If
 
                     If TH_SoTCHT_CN > 0 Then TB4_VP_CN = Math.Round(TH_DiemHe4_classify_CN / TH_SoTCHT_CN + 0.00001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)

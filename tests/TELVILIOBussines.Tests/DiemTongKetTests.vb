@@ -159,6 +159,7 @@ Public Class DiemTongKetTests
         Assert.Equal("2.78|7.13|Toan (TOAN)- F", V(n, "10", "TBCHT") & "|" & V(n, "10", "TBCHT10") & "|" & V(n, "11", "Ten_mon_no"))
         Dim c = Ky(0).TongHop_Diem_TBCHT_CacHocKy()
         Assert.Equal("8.04|6|2.78", V(c, "10", "TBCHT10_1_2024") & "|" & V(c, "10", "TBCHT10_2_2024") & "|" & V(c, "10", "TBCHT"))
+        Assert.Equal("9|9|0|2.78|7.13,5|5|0|1.6|5.78", String.Join(",", {"10", "11"}.Select(Function(sv) String.Join("|", {"So_TCTL", "So_TCHT", "So_TC_No", "TBCTL", "TBCTL10"}.Select(Function(col) V(c, sv, col))))))
         Dim k = Ky(0).TongHop_DiemTrungBinhCacKy()
         Assert.Equal("8.04|6.00|3.40|5.78", V(k, "10", "12024") & "|" & V(k, "10", "22024") & "|" & V(k, "10", "12024_4") & "|" & V(k, "11", "12024"))
         Dim r = Ky(0).TongHopDiemTinChiTichLuy_CacLanHoc_ThangDiem10(1, True)
