@@ -289,7 +289,7 @@ Partial Public Class Diem_Bussines
                                 End If
                             Else
                                 If objDiem.dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc).ToString <> "" Then
-                                    tbTemp.Rows(k)("T" + diem_hoc_trinh.ToString + "Thi") = Math.Round(objDiem.dsDiemThi.Diem_thi_max(0, "") + 0.00001, CInt(Lam_tron_TBCMH))
+                                    tbTemp.Rows(k)("T" + diem_hoc_trinh.ToString + "Thi") = Math.Round(objDiem.dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) + 0.00001, CInt(Lam_tron_TBCMH))
                                 End If
                             End If
                         End If
@@ -372,15 +372,15 @@ Partial Public Class Diem_Bussines
                                         If Ghi_chu.Trim <> "" Then
                                             tbTemp.Rows(k)("M1_" + diem_hoc_trinh.ToString) += Ghi_chu.ToString
                                         End If
-                                        If Ghi_chu_truoc.Trim <> "" Then
-                                            tbTemp.Rows(k)("M2_" + diem_hoc_trinh.ToString) += Ghi_chu_truoc.ToString
+                                        If Ghi_chu_lan2.Trim <> "" Then
+                                            tbTemp.Rows(k)("M2_" + diem_hoc_trinh.ToString) += Ghi_chu_lan2.ToString
                                         End If
                                     Else
                                         If Ghi_chu.Trim <> "" Then
                                             tbTemp.Rows(k)("M1_" + diem_hoc_trinh.ToString) += "(" + Ghi_chu.ToString + ")"
                                         End If
-                                        If Ghi_chu_truoc.Trim <> "" Then
-                                            tbTemp.Rows(k)("M2_" + diem_hoc_trinh.ToString) += "(" + Ghi_chu_truoc.ToString + ")"
+                                        If Ghi_chu_lan2.Trim <> "" Then
+                                            tbTemp.Rows(k)("M2_" + diem_hoc_trinh.ToString) += "(" + Ghi_chu_lan2.ToString + ")"
                                         End If
                                     End If
                                 End If

@@ -166,6 +166,10 @@ Public Class DiemTongKetTests
         ' the 10-point sheet also owes LY (D, 5.0)
         Assert.Equal("2.78|0|2|2", V(r, "10", "TBCTL") & "|" & V(r, "11", "M1_100") & "|" & V(r, "11", "M2_100") & "|" & V(r, "11", "TBCTL"))
         Assert.Equal("HOA - Hoa; " & vbCrLf & "Ly (LY)- TBCMH=5; " & vbCrLf & "Hoa (HOA)", V(r, "11", "Ten_mon_no"))
+        ' the resit's own note goes with the resit's mark
+        TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu = 'CT' WHERE ID_diem = 4 AND Lan_thi = 2")
+        Dim e2 = Ky(1).TongHopDiemHocKy_EDU(False, 2, 1, True, False, 1, NH)
+        Assert.Equal("0|2(CT)", V(e2, "11", "M1_100") & "|" & V(e2, "11", "M2_100"))
     End Sub
 
     <Fact>
