@@ -149,6 +149,7 @@ Partial Public Class Diem_Bussines
                             diemHPTL = Math.Round(objDiem.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(Thong_tin_max, strphuTrach, Dat, Hoc_ky, Nam_hoc, False, "") + 0.00001, CInt(Lam_tron_TBCMH))
                             Ghi_chu_truoc = objDiem.dsDiemThi.Ghi_chu_lan(1, Hoc_ky, Nam_hoc, Ky_phu)
                         End If
+                        Dat_truoc = Ghi_chu_truoc
 
                         ' A negative mark means no mark on that scale. The subject is counted
                         ' or displayed as a score only when both the 4-point and the 10-point

@@ -123,6 +123,7 @@ Partial Public Class Diem_Bussines
                     sGhiChu = Objdiem.dsDiemThi.Ghi_chu_lan(1, 0, Nam_hoc, 0)
 
                 End If
+                sGhiChuMon = sGhiChu
                 ' A negative dDiemHe10 means no score, so the subject is left out of the fail
                 ' count, the averages and the letter-threshold count.
                 If dDiemHe10 >= 0 Then

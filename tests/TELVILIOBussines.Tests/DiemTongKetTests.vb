@@ -170,6 +170,11 @@ Public Class DiemTongKetTests
         TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu = 'CT' WHERE ID_diem = 4 AND Lan_thi = 2")
         Dim e2 = Ky(1).TongHopDiemHocKy_EDU(False, 2, 1, True, False, 1, NH)
         Assert.Equal("0|2(CT)", V(e2, "11", "M1_100") & "|" & V(e2, "11", "M2_100"))
+        ' SV11's first TOAN attempt marked P (pass only): not owed, and the best mark counts: (2*3 + 1*2)/5
+        TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu = 'P' WHERE ID_diem = 4 AND Lan_thi = 1")
+        For Each t In {Ky(1).TongHopDiemHocKy_EDU(False, 1, 1, True, False, 1, NH), Ky(0).TongHopDiemNamHoc_EDU(0, NH, 1, 1, True, False)}
+            Assert.Equal("1.6|", V(t, "11", "TBCHT") & "|" & V(t, "11", "Ten_mon_no"))
+        Next
     End Sub
 
     <Fact>
