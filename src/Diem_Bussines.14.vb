@@ -368,7 +368,6 @@ Partial Public Class Diem_Bussines
                     dtDanhSachDiem.Rows(i)("idx_diem_thi") = Diem.dsDiemThi.idx_diem_thi(Hoc_ky, Nam_hoc, Lan_thi, Ky_dang_ky)
                     dtDanhSachDiem.Rows(i)("ID_diem") = Diem.ID_diem
                     dtDanhSachDiem.Rows(i)("Diem_chu") = Diem.dsDiemThi.Diem_chu_lan(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky)
-                    dtDanhSachDiem.Rows(i)("Diem_so") = Diem.dsDiemThi.Diem_so_lan(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky)
                     dtDanhSachDiem.Rows(i)("Ghi_chu") = Diem.dsDiemThi.Ghi_chu_lan(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky)
                     dtDanhSachDiem.Rows(i)("So_bao_danh1") = So_bao_danh
                     dtDanhSachDiem.Rows(i)("So_phach1") = So_phach
@@ -396,6 +395,7 @@ Partial Public Class Diem_Bussines
         Next
 
         ' The totals go on one row only; the other rows keep them null.
+        dtDanhSachDiem.AcceptChanges()
         If dtDanhSachDiem.Rows.Count > 0 Then
             dtDanhSachDiem.Rows(dtDanhSachDiem.Rows.Count - 1)("Tong_SV_Du_DKDT") = ""
             dtDanhSachDiem.Rows(dtDanhSachDiem.Rows.Count - 1)("Tong_SV_KoDu_DKDT") = ""
