@@ -169,7 +169,7 @@ Partial Public Class Diem_Bussines
                                     Diem_thi = TELVILIO_diem.dsDiemThanhPhan(idx_Diem_tp).Diem
                                     ' Only the displayed value is rounded; the group sums use the
                                     ' unrounded score.
-                                    dtDiemThi.Rows(i_sv).Item(dsThanhPhanDiem(idex_tp).Ky_hieu) = Math.Round(Diem_thi, CInt(Lam_tron_TBCMH))
+                                    dtDiemThi.Rows(i_sv).Item(dsThanhPhanDiem(idex_tp).Ky_hieu) = Math.Round(Diem_thi, CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                     If Nhom > 0 Then
                                         ' Accumulates the weighted sum and the weight total per
                                         ' group. For example, scores 8 at weight 30 and 6 at
@@ -229,7 +229,6 @@ Partial Public Class Diem_Bussines
                     dtDiemThi.Rows(i_sv).Item("idx_diem_thi") = TELVILIO_diem.dsDiemThi.idx_diem_thi(Hoc_ky, Nam_hoc, Lan_thi, TELVILIO_diem.dsDiemThi.Ky_dang_ky)
                     dtDiemThi.Rows(i_sv).Item("ID_diem") = TELVILIO_diem.ID_diem
                     dtDiemThi.Rows(i_sv).Item("Diem_chu") = TELVILIO_diem.dsDiemThi.Diem_chu_lan(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky)
-                    dtDiemThi.Rows(i_sv).Item("Diem_so") = TELVILIO_diem.dsDiemThi.Diem_so_lan(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky)
                     dtDiemThi.Rows(i_sv).Item("Ghi_chu") = TELVILIO_diem.dsDiemThi.Ghi_chu_lan(Lan_thi, Hoc_ky, Nam_hoc, Ky_dang_ky)
 
                     dtDiemThi.Rows(i_sv).Item("So_bao_danh1") = So_bao_danh
@@ -252,6 +251,7 @@ Partial Public Class Diem_Bussines
 
         ' Only the last row carries the class totals. Tong_SV_X gets the row count, and the other
         ' totals are left empty.
+        dtDiemThi.AcceptChanges()
         If dtDiemThi.Rows.Count > 0 Then
             dtDiemThi.Rows(dtDiemThi.Rows.Count - 1).Item("Tong_SV_Du_DKDT") = ""
             dtDiemThi.Rows(dtDiemThi.Rows.Count - 1).Item("Tong_SV_KoDu_DKDT") = ""
