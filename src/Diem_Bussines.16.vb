@@ -232,7 +232,7 @@ Partial Public Class Diem_Bussines
                                 Locked_kt = d.dsDiemThanhPhan(idx_tp).Locked_kt
                                 ' Only the displayed score is rounded; group sums use the
                                 ' unrounded Diem. With Lam_tron_TBCMH 1, 6.74 shows as 6.7.
-                                dtTam.Rows(i)(dsThanhPhanDiem(k).Ky_hieu) = Math.Round(Diem, CInt(Lam_tron_TBCMH))
+                                dtTam.Rows(i)(dsThanhPhanDiem(k).Ky_hieu) = Math.Round(Diem, CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 ' Also overwritten per component; the row's Locked is the last
                                 ' found component's value.
                                 Locked = d.dsDiemThanhPhan(idx_tp).Locked
