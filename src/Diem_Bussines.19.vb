@@ -411,7 +411,7 @@ Partial Public Class Diem_Bussines
                 dt.Rows.Add(row)
             End If
         Next
-        Dim tongso, slsv As Integer
+        Dim tongso, slsv, mauso As Integer
         For i As Integer = 0 To dt.Rows.Count - 1
             For k As Integer = 0 To dtxl.Rows.Count - 1
                 ' This must test the same thing as the column loop above, or it would write to SL
@@ -431,18 +431,19 @@ Partial Public Class Diem_Bussines
                             End If
                         End If
                     Next
-                    ' Setting the total to 1 keeps the division below from dividing by zero. In
+                    ' Setting the divisor to 1 keeps the division below from dividing by zero. In
                     ' that case slsv is also 0, so the cells stay empty.
-                    If tongso = 0 Then
-                        tongso = 1
+                    mauso = tongso
+                    If mauso = 0 Then
+                        mauso = 1
                     End If
                     dt.Rows(i)("SL" & dtxl.Rows(k)("ID_xep_loai").ToString) = IIf(slsv > 0, slsv, "")
                     ' For example, 12 of 40 scored students in one rank gives "30".
-                    dt.Rows(i)("PT" & dtxl.Rows(k)("ID_xep_loai").ToString) = IIf(slsv > 0, Format((slsv * 100 / tongso), "##0"), "")
+                    dt.Rows(i)("PT" & dtxl.Rows(k)("ID_xep_loai").ToString) = IIf(slsv > 0, Format((slsv * 100 / mauso), "##0"), "")
                 End If
             Next
             ' Tong_so takes the count from the last pass over the ranks. Every pass counts the
-            ' same students, but a subject with no scores shows 1 because of the guard above.
+            ' same students, so a subject with no scores shows 0.
             dt.Rows(i)("Tong_so") = tongso
         Next
 
@@ -472,7 +473,7 @@ Partial Public Class Diem_Bussines
             row.Item("Ten_mon") = DirectCast(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i), TELVILIOMonHoc).Ten_mon.ToString
             dt.Rows.Add(row)
         Next
-        Dim tongso, slsv As Integer
+        Dim tongso, slsv, mauso As Integer
         For i As Integer = 0 To dt.Rows.Count - 1
             For k As Integer = 0 To dtxl.Rows.Count - 1
                 If dtxl.Rows(k)("Xep_loai").ToString <> "" Then
@@ -486,11 +487,12 @@ Partial Public Class Diem_Bussines
                             End If
                         End If
                     Next
-                    If tongso = 0 Then
-                        tongso = 1
+                    mauso = tongso
+                    If mauso = 0 Then
+                        mauso = 1
                     End If
                     dt.Rows(i)("SL" & dtxl.Rows(k)("ID_xep_loai").ToString) = IIf(slsv > 0, slsv, "")
-                    dt.Rows(i)("PT" & dtxl.Rows(k)("ID_xep_loai").ToString) = IIf(slsv > 0, Format((slsv * 100 / tongso), "##0"), "")
+                    dt.Rows(i)("PT" & dtxl.Rows(k)("ID_xep_loai").ToString) = IIf(slsv > 0, Format((slsv * 100 / mauso), "##0"), "")
                 End If
             Next
             dt.Rows(i)("Tong_so") = tongso

@@ -225,6 +225,9 @@ Public Class DiemTongKetTests
             Assert.Equal("2|1|1", Hang(m.Rows(0), "Tong_so", "SL1", "SL4"))
             Assert.Equal("1|1", Hang(m.Rows(1), "SL2", "SL5"))
         Next
+        ' a listed subject that no student has a score for counts nobody
+        For Each r As DataRow In t10.Rows : r("M101") = DBNull.Value : Next
+        Assert.Equal("0|0", k.PhanLoaiHocTap_Mon(t10).Rows(1)("Tong_so") & "|" & k.PhanLoaiHocTap_Mon_He10(t10).Rows(1)("Tong_so"))
         ' from the stored term summaries (4-point bands) and the registrations of the term
         TestDb.Run("INSERT INTO BSKT_DangKyMon (ID_sv, ID_mon, ID_lop_tc, Hoc_ky, Nam_hoc, Ky_dang_ky, So_tin_chi) VALUES (10, 100, 7, 1, '2024-2025', 0, 3), (11, 100, 7, 1, '2024-2025', 0, 3), (10, 101, 8, 1, '2024-2025', 0, 2)")
         k.TongHopDiemHocKy_ThangDiem4(0, 1, 1, False, False, 1, NH)
