@@ -294,7 +294,7 @@ Partial Public Class Diem_Bussines
                                     End If
                                 Else
                                     If .dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) >= 0 Then
-                                        dtDanhSach.Rows(i)("T" & id_mon.ToString & "Thi") = IIf(Math.Round(.dsDiemThi.Diem_thi_max(0, "") + 0.00001, Lam_tron_TBCMH) >= 0, Math.Round(.dsDiemThi.Diem_thi_max(0, "") + 0.00001, Lam_tron_TBCMH), DBNull.Value)
+                                        dtDanhSach.Rows(i)("T" & id_mon.ToString & "Thi") = IIf(Math.Round(.dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) + 0.00001, Lam_tron_TBCMH) >= 0, Math.Round(.dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) + 0.00001, Lam_tron_TBCMH), DBNull.Value)
                                     End If
                                 End If
                             End If
