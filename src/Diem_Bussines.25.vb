@@ -264,7 +264,7 @@ Partial Public Class Diem_Bussines
                                 End If
                             Else
                                 If .dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc).ToString <> "" Then
-                                    dt.Rows(i)("T" & ID_mon.ToString & "Thi") = IIf(Math.Round(.dsDiemThi.Diem_thi_max(0, "") + 0.00001, CType(Lam_tron_TBCMH, Integer)) >= 0, Math.Round(.dsDiemThi.Diem_thi_max(0, "") + 0.00001, CType(Lam_tron_TBCMH, Integer)), DBNull.Value)
+                                    dt.Rows(i)("T" & ID_mon.ToString & "Thi") = IIf(Math.Round(.dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) + 0.00001, CType(Lam_tron_TBCMH, Integer)) >= 0, Math.Round(.dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) + 0.00001, CType(Lam_tron_TBCMH, Integer)), DBNull.Value)
 
                                 End If
                             End If
