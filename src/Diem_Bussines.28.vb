@@ -35,6 +35,9 @@ Partial Public Class Diem_Bussines
         Dim TongSoHocTrinh_CtietMon As Double
         Dim So_mon_hoc_lai, So_mon_thi_lai, So_mon_dat_diem_D_xuong As Integer
         Dim TongSoHocTrinh_TL As Double
+        Dim Lam_tron_TBCMH_Chung_chi_Goc As Integer = Lam_tron_TBCMH_Chung_chi
+        Dim Lam_tron_TBCMH_Goc As Integer = Lam_tron_TBCMH
+        Dim Lam_tron_TBCMH_TotNghiep_Goc As Integer = Lam_tron_TBCMH_TotNghiep
         Dim Ghi_chu_10_nLan As String
         Ghi_chu_10_nLan = ""
         ' Rows are walked from the end because the range filter at the bottom may delete the
@@ -63,10 +66,13 @@ Partial Public Class Diem_Bussines
                 If idxDiem >= 0 Then
                     With DirectCast(arrDiem.Item(idxDiem), TELVILIODiem)
                         ''''Lam tron diem cho mon chung chi.
+                        Lam_tron_TBCMH_Chung_chi = Lam_tron_TBCMH_Chung_chi_Goc
+                        Lam_tron_TBCMH = Lam_tron_TBCMH_Goc
+                        Lam_tron_TBCMH_TotNghiep = Lam_tron_TBCMH_TotNghiep_Goc
                         Select Case .ID_he
-                            ' These are class fields, not locals. Once a record with ID_he 2, 3 or
-                            ' 4 is seen, whole-number rounding stays in force for every later
-                            ' subject and student, and for later calls on this object.
+                            ' These are class fields, not locals. They are set back to their
+                            ' values at entry for each subject and when the function ends, so
+                            ' whole-number rounding applies only to records with ID_he 2, 3 or 4.
                             Case 2, 3, 4
                                 Lam_tron_TBCMH_Chung_chi = 0
                                 Lam_tron_TBCMH = 0
@@ -370,6 +376,9 @@ Partial Public Class Diem_Bussines
                 End If
             End If
         Next
+        Lam_tron_TBCMH_Chung_chi = Lam_tron_TBCMH_Chung_chi_Goc
+        Lam_tron_TBCMH = Lam_tron_TBCMH_Goc
+        Lam_tron_TBCMH_TotNghiep = Lam_tron_TBCMH_TotNghiep_Goc
         ' This commits the filter's deletions, so the returned table holds only the kept students,
         ' all in the Unchanged state.
         dtTongHopDiemNamHoc.AcceptChanges()

@@ -81,6 +81,9 @@ Public Class DiemTongKetTests
         Assert.Equal("10:8:7.13,11:6:3.86", Col(TestDb.Rows("SELECT ID_sv || ':' || ID_xep_loai || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemNam ORDER BY ID_sv"), "k"))
         ' the best attempt: SV11 (6.3*3 + 5*2)/5 = 5.78
         Assert.Equal("5.78", V(Ky(0).TongHopDiemNamHoc_ThangDiem10(0, NH, 2, 2, True, False), "11", "TBCHT10"))
+        ' SV11's TOAN record under programme 2 rounds to whole numbers; SV10, summed after it, does not
+        TestDb.Run("UPDATE MARK_Diem SET ID_he = 2 WHERE ID_diem = 4")
+        Assert.Equal("7.13", V(Ky(0).TongHopDiemNamHoc_NEW_NienChe_TienDo(0, NH, 1, 2, True, False), "10", "TBCHT10"))
     End Sub
 
     <Fact>
