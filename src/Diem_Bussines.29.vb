@@ -258,7 +258,7 @@ Partial Public Class Diem_Bussines
                         Next
                         If mon_tuong_duong_chuong_trinh_hoc = True Then
                             iSoLanThi = ds.dsDiemThi.Count
-                            dDiem_so_lan1 = Math.Round(ds.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                            dDiem_so_lan1 = Math.Round(ds.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             sDiem_chu_so = ds.dsDiemThi.Diem_chu_lan1
                             dDiem_max_CKTT = Math.Round(ds.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             sDiem_chu_Hien_thi = ds.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -382,7 +382,7 @@ Partial Public Class Diem_Bussines
                                                 arrDanhSach.Rows(dem).Item("M1_" & lID_Mon_thay_the.ToString) = IIf(dDiem_so_lan1 >= 0, dDiem_so_lan1, DBNull.Value)
                                                 arrDanhSach.Rows(dem).Item("M2_" & lID_Mon_thay_the.ToString) = dDiem_max_CKTT.ToString
                                             Else
-                                                arrDanhSach.Rows(dem).Item("M2_" & lID_Mon_thay_the.ToString) = IIf(dDiem_so_lan1 >= 0, dDiem_max_CKTT, DBNull.Value)
+                                                arrDanhSach.Rows(dem).Item("M2_" & lID_Mon_thay_the.ToString) = IIf(dDiem_max_CKTT >= 0, dDiem_max_CKTT, DBNull.Value)
                                             End If
                                         End If
                                     Else
@@ -482,7 +482,7 @@ Partial Public Class Diem_Bussines
                     Else
                         'Neu la mon bat buoc
                         iSoLanThi = ds.dsDiemThi.Count
-                        dDiem_so_lan1 = Math.Round(ds.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                        dDiem_so_lan1 = Math.Round(ds.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         sDiem_chu_so = ds.dsDiemThi.Diem_chu_lan1
                         dDiem_max_CKTT = Math.Round(ds.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         sDiem_chu_Hien_thi = ds.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)

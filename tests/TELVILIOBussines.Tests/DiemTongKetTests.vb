@@ -100,6 +100,9 @@ Public Class DiemTongKetTests
         ' the old version accumulates only C and above: SV11 keeps TOAN (2*3/3)
         Dim o = Ky(0).TongHopDiemTinChiTichLuy_ThangDiem10_OLD(1, True)
         Assert.Equal("2,3,1.6", V(o, "11", "TBCTL") & "," & V(o, "11", "So_hoc_trinh_tl") & "," & V(o, "11", "TBCHT"))
+        ' a first attempt of 1.5 keeps its decimal beside the best mark
+        TestDb.Run("UPDATE MARK_DiemThi SET Diem_so = 1.5 WHERE ID_diem = 4 AND Lan_thi = 1")
+        Assert.Equal("1.5", V(Ky(0).TongHopDiemTinChiTichLuy_ThangDiem10_OLD(1, True), "11", "M1_100"))
     End Sub
 
     <Fact>
