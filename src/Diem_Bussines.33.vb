@@ -33,7 +33,7 @@ Partial Public Class Diem_Bussines
                 ' The comparison is with the previous item in the whole list, not the previous
                 ' item in this column. Items of one term must be adjacent, or the same term shows
                 ' up in several " ; " groups.
-                If (i > 0 AndAlso (iHK_Tmp <> objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(i).Hoc_ky_TP Or sNH_Tmp <> objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(i).Nam_hoc_TP Or iDK_Tmp <> objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(i).Ky_dang_ky)) Then
+                If (i > 0 AndAlso drTongHop(sTenCot_TP).ToString <> "" AndAlso (iHK_Tmp <> objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(i).Hoc_ky_TP Or sNH_Tmp <> objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(i).Nam_hoc_TP Or iDK_Tmp <> objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(i).Ky_dang_ky)) Then
                     drTongHop(sTenCot_TP) += " ; " & CStr(objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(i).Diem)
                 ElseIf drTongHop(sTenCot_TP).ToString <> "" Then
                     drTongHop(sTenCot_TP) += " | " & CStr(objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(i).Diem)
