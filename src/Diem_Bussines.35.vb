@@ -482,12 +482,12 @@ Partial Public Class Diem_Bussines
                                                 ' under a culture that uses a point, and 10 stays
                                                 ' 10.
                                                 TongHopDiemTinChiTichLuy_ThangDiem4.Rows(iSV)("M1_" & ID_mon.ToString) = IIf(diem_lan1 < 10, FormatNumber(diem_lan1, 1), diem_lan1)
-                                                TongHopDiemTinChiTichLuy_ThangDiem4.Rows(iSV)("M2_" & ID_mon.ToString) = IIf(bFind_monHocLai = True, DBNull.Value, IIf(diem_lan_cuoi >= 0, IIf(diem_lan_cuoi < 10, diem_lan_cuoi, FormatNumber(diem_lan_cuoi, 1)), DBNull.Value))
+                                                TongHopDiemTinChiTichLuy_ThangDiem4.Rows(iSV)("M2_" & ID_mon.ToString) = IIf(bFind_monHocLai = True, DBNull.Value, IIf(diem_lan_cuoi >= 0, IIf(diem_lan_cuoi < 10, FormatNumber(diem_lan_cuoi, 1), diem_lan_cuoi), DBNull.Value))
                                             Else
                                                 ' With no first-attempt score, only M2_ is filled,
                                                 ' with the best result. M1_ stays empty, so a note
                                                 ' added below is appended to it bare.
-                                                TongHopDiemTinChiTichLuy_ThangDiem4.Rows(iSV)("M2_" & ID_mon.ToString) = IIf(diem_max >= 0, IIf(diem_max < 10, diem_max, FormatNumber(diem_max, 1)), DBNull.Value)
+                                                TongHopDiemTinChiTichLuy_ThangDiem4.Rows(iSV)("M2_" & ID_mon.ToString) = IIf(diem_max >= 0, IIf(diem_max < 10, FormatNumber(diem_max, 1), diem_max), DBNull.Value)
                                             End If
                                         End If
                                         '========
