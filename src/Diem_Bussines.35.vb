@@ -256,7 +256,7 @@ Partial Public Class Diem_Bussines
                             'Xac dinh so lan thi
                             so_lan_thi = Diem_sv.dsDiemThi.Count
 
-                            diem_lan1 = Math.Round(Diem_sv.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                            diem_lan1 = Math.Round(Diem_sv.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             sDiemChu = Diem_sv.dsDiemThi.Diem_chu_lan1
                             diem_max = Math.Round(Diem_sv.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             sDiemChu4 = Diem_sv.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -288,7 +288,7 @@ Partial Public Class Diem_Bussines
                                     ' then replace them.
                                     tbcmh_lan_cuoi = Math.Round(Diem_sv.dsDiemThi.TBCMH_lan_cuoi, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
 
-                                    diem_lan_cuoi = Math.Round(Diem_sv.dsDiemThi.Diem_so_lan_cuoi, MidpointRounding.AwayFromZero)
+                                    diem_lan_cuoi = Math.Round(Diem_sv.dsDiemThi.Diem_so_lan_cuoi, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     sDiemChu_lan_cuoi = Diem_sv.dsDiemThi.Diem_chu_lan_cuoi
 
                                     GhiChu_lan_cuoi = Diem_sv.dsDiemThi.Ghi_chu_lan_cuoi(0, "")
@@ -300,7 +300,7 @@ Partial Public Class Diem_Bussines
                                             tbcmh4_lan1 = Diem_sv.dsDiemThi.TBCMH_lan_2Sau_P
                                             tbcmh4_lan1 = Math.Round(tbcmh4_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                             diem_lan1 = Diem_sv.dsDiemThi.Diem_so_lan_2Sau_P
-                                            diem_lan1 = Math.Round(diem_lan1, MidpointRounding.AwayFromZero)
+                                            diem_lan1 = Math.Round(diem_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                             sDiemChu = Diem_sv.dsDiemThi.Diem_chu_lan_2Sau_P
                                             GhiChu_lan1 = Diem_sv.dsDiemThi.Ghi_chu_lan_2Sau_P
 
@@ -635,7 +635,7 @@ Partial Public Class Diem_Bussines
                         'Diem mot lan
                         so_lan_thi = Diem_sv.dsDiemThi.Count
 
-                        diem_lan1 = Math.Round(Diem_sv.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                        diem_lan1 = Math.Round(Diem_sv.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         sDiemChu = Diem_sv.dsDiemThi.Diem_chu_lan1
                         diem_max = Math.Round(Diem_sv.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         sDiemChu4 = Diem_sv.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -658,7 +658,7 @@ Partial Public Class Diem_Bussines
                             'xac dinh diem lan cuoi
                             If so_lan_thi > 1 Then
                                 tbcmh_lan_cuoi = Math.Round(Diem_sv.dsDiemThi.TBCMH_lan_cuoi, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                diem_lan_cuoi = Math.Round(Diem_sv.dsDiemThi.Diem_so_lan_cuoi, MidpointRounding.AwayFromZero)
+                                diem_lan_cuoi = Math.Round(Diem_sv.dsDiemThi.Diem_so_lan_cuoi, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 sDiemChu_lan_cuoi = Diem_sv.dsDiemThi.Diem_chu_lan_cuoi
                                 GhiChu_lan_cuoi = Diem_sv.dsDiemThi.Ghi_chu_lan_cuoi(0, "")
                                 'xac dinh diem cai thien
@@ -667,7 +667,7 @@ Partial Public Class Diem_Bussines
                                         tbcmh4_lan1 = Diem_sv.dsDiemThi.TBCMH_lan_2Sau_P
                                         tbcmh4_lan1 = Math.Round(tbcmh4_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                         diem_lan1 = Diem_sv.dsDiemThi.Diem_so_lan_2Sau_P
-                                        diem_lan1 = Math.Round(diem_lan1, MidpointRounding.AwayFromZero)
+                                        diem_lan1 = Math.Round(diem_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                         sDiemChu = Diem_sv.dsDiemThi.Diem_chu_lan_2Sau_P
                                         GhiChu_lan1 = Diem_sv.dsDiemThi.Ghi_chu_lan_2Sau_P
                                     End If

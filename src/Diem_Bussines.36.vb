@@ -172,10 +172,8 @@ Partial Public Class Diem_Bussines
                         If bCheck = True Then
                             '---Lay diem thi trong bang diem thi
                             So_lan_thi = oDiem.dsDiemThi.Count
-                            ' With no digits argument, Math.Round returns a whole number, so
-                            ' Diem10nl carries no decimals (2.5 becomes 3) while Diem10 keeps
-                            ' Lam_tron_TBCMH digits.
-                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
+                            ' Diem10nl and Diem10 both keep Lam_tron_TBCMH digits.
+                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             M1 = oDiem.dsDiemThi.Diem_chu_lan1()
                             Diem10 = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             M2 = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -193,8 +191,8 @@ Partial Public Class Diem_Bussines
                             If ghichu <> "M" Then
                                 If So_lan_thi > 1 Then
                                     Diem_cu = Math.Round(oDiem.dsDiemThi.TBCMH_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                    ' Diem10_cu is rounded to a whole number here, as Diem10nl is.
-                                    Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), MidpointRounding.AwayFromZero)
+                                    ' Diem10_cu keeps Lam_tron_TBCMH digits here, as Diem10nl does.
+                                    Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     M_cuoi = oDiem.dsDiemThi.Diem_chu_lan_cuoi()
                                     ghichu_cuoi = oDiem.dsDiemThi.Ghi_chu_lan_cuoi(0, "")
                                     If Diem >= 0 And TBCnl >= 0 Then
@@ -202,7 +200,7 @@ Partial Public Class Diem_Bussines
                                         ' comparing and display.
                                         If ghichu_lan1 = "P" Then
                                             TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), MidpointRounding.AwayFromZero)
+                                            Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                             M1 = oDiem.dsDiemThi.Diem_chu_lan_2Sau_P
                                             ghichu_lan1 = oDiem.dsDiemThi.Ghi_chu_lan_2Sau_P
                                         End If
@@ -342,9 +340,9 @@ Partial Public Class Diem_Bussines
                                                 ' Values below 10 are written as FormatNumber text
                                                 ' with one decimal; a 10 is written unformatted.
                                                 dtDiemTichLuy.Rows(i).Item("M1_" + ID_mon.ToString) = IIf(Diem10nl < 10, FormatNumber(Diem10nl, 1), Diem10nl)
-                                                dtDiemTichLuy.Rows(i).Item("M2_" + ID_mon.ToString) = IIf(bThiLai = True, DBNull.Value, IIf(Diem10_cu >= 0, IIf(Diem10_cu < 10, Diem10_cu, FormatNumber(Diem10_cu, 1)), DBNull.Value))
+                                                dtDiemTichLuy.Rows(i).Item("M2_" + ID_mon.ToString) = IIf(bThiLai = True, DBNull.Value, IIf(Diem10_cu >= 0, IIf(Diem10_cu < 10, FormatNumber(Diem10_cu, 1), Diem10_cu), DBNull.Value))
                                             Else
-                                                dtDiemTichLuy.Rows(i).Item("M2_" + ID_mon.ToString) = IIf(Diem10 >= 0, IIf(Diem10 < 10, Diem10, FormatNumber(Diem10, 1)), DBNull.Value)
+                                                dtDiemTichLuy.Rows(i).Item("M2_" + ID_mon.ToString) = IIf(Diem10 >= 0, IIf(Diem10 < 10, FormatNumber(Diem10, 1), Diem10), DBNull.Value)
                                             End If
                                         End If
                                     Else
@@ -436,7 +434,7 @@ Partial Public Class Diem_Bussines
                         End If
                     Else
                         So_lan_thi = oDiem.dsDiemThi.Count
-                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
+                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         M1 = oDiem.dsDiemThi.Diem_chu_lan1()
                         Diem10 = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         M2 = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
@@ -452,13 +450,13 @@ Partial Public Class Diem_Bussines
                         If ghichu <> "M" Then
                             If So_lan_thi > 1 Then
                                 Diem_cu = Math.Round(oDiem.dsDiemThi.TBCMH_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), MidpointRounding.AwayFromZero)
+                                Diem10_cu = Math.Round(oDiem.dsDiemThi.Diem_so_lan_cuoi(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 M_cuoi = oDiem.dsDiemThi.Diem_chu_lan_cuoi()
                                 ghichu_cuoi = oDiem.dsDiemThi.Ghi_chu_lan_cuoi(0, "")
                                 If Diem >= 0 And TBCnl >= 0 Then
                                     If ghichu_lan1 = "P" Then
                                         TBCnl = Math.Round(oDiem.dsDiemThi.TBCMH_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
-                                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), MidpointRounding.AwayFromZero)
+                                        Diem10nl = Math.Round(oDiem.dsDiemThi.Diem_so_lan_2Sau_P(), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                         M1 = oDiem.dsDiemThi.Diem_chu_lan_2Sau_P
                                         ghichu_lan1 = oDiem.dsDiemThi.Ghi_chu_lan_2Sau_P
                                     End If

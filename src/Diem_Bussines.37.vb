@@ -275,31 +275,31 @@ Partial Public Class Diem_Bussines
                             ' Attempts are read by position starting at 0, so attempt n comes from
                             ' index n - 1. Only the first five are kept separately.
                             If So_lan_thi >= 1 Then
-                                Diem_pt1 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(0), MidpointRounding.AwayFromZero)
+                                Diem_pt1 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 DiemChu_lan1 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(0)
                                 Diem_TBC_lan1 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(0), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu1 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(0)
                             End If
                             If So_lan_thi >= 2 Then
-                                Diem_pt2 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(1), MidpointRounding.AwayFromZero)
+                                Diem_pt2 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(1), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 DiemChu_lan2 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(1)
                                 Diem_TBC_lan2 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(1), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu2 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(1)
                             End If
                             If So_lan_thi >= 3 Then
-                                Diemso_lan3 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(2), MidpointRounding.AwayFromZero)
+                                Diemso_lan3 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(2), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 DiemChu_lan3 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(2)
                                 Diem_TBC_lan3 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(2), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu3 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(2)
                             End If
                             If So_lan_thi >= 4 Then
-                                Diemso_lan4 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(3), MidpointRounding.AwayFromZero)
+                                Diemso_lan4 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(3), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 DiemChu_lan4 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(3)
                                 Diem_TBC_lan4 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(3), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu4 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(3)
                             End If
                             If So_lan_thi >= 5 Then
-                                Diemso_lan5 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(4), MidpointRounding.AwayFromZero)
+                                Diemso_lan5 = Math.Round(objDiemMonHoc.dsDiemThi.Diem_so_lan_idx(4), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 DiemChu_lan5 = objDiemMonHoc.dsDiemThi.Diem_chu_lan_idx(4)
                                 Diem_TBC_lan5 = Math.Round(objDiemMonHoc.dsDiemThi.TBCMH_lan_idx(4), CInt(Lam_tron_TBCMH), MidpointRounding.AwayFromZero)
                                 Ghichu5 = objDiemMonHoc.dsDiemThi.Ghi_chu_lan_idx(4)
