@@ -99,10 +99,10 @@ Partial Public Class Diem_Bussines
                 R.Item("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT)
                 R.Item("Xep_loai") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT)
                 R.Item("Nam_thu") = dsXepHangNamDaoTao.TELVILIOXepHangNamDaoTao(So_hoc_trinh_HocLai)
-                If So_mon_no > 0 Then
-                    R.Item("So_mon_no") = So_mon_no
-                End If
                 R.Item("So_hoc_trinh") = So_hoc_trinh_HocLai
+            End If
+            If So_mon_no > 0 Then
+                R.Item("So_mon_no") = So_mon_no
             End If
         Next
 
@@ -222,10 +222,12 @@ Partial Public Class Diem_Bussines
                                                 diem_thuchanh = objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(0).Diem
                                             End If
 
+                                            If objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.Count >= 2 Then
                                             If objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).ID_thanh_phan_thi = 1 Then
                                                 diem_lythuyet = objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).Diem
                                             ElseIf objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).ID_thanh_phan_thi = 2 Then
                                                 diem_thuchanh = objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).Diem
+                                            End If
                                             End If
                                         End If
                                     End If
@@ -233,11 +235,11 @@ Partial Public Class Diem_Bussines
                             End If
 
                             'Ghi_chu = "M" la mien hoc
-                            dtMien_Xet_Diem_TB.RowFilter = "ID_mon=" & ID_mon
+                            dtMien_Xet_Diem_TB.RowFilter = "ID_sv='" & R.Item("ID_sv").ToString & "' AND ID_mon=" & ID_mon
                             If dtMien_Xet_Diem_TB.Count > 0 Then
-                                Ghi_chu = "MH"
+                                Ghi_chu = "M"
                             End If
-                            dtMien_Xet_Diem_TB.RowFilter = "1=1"
+                            dtMien_Xet_Diem_TB.RowFilter = "ID_sv='" & R.Item("ID_sv").ToString & "'"
                             ' Only a note of exactly "M" takes this branch. The subject is then
                             ' left out of both averages and shown as MH with no numeric score.
                             If Ghi_chu = "M" Then 'Theo thi TS 775
@@ -284,11 +286,11 @@ Partial Public Class Diem_Bussines
                             End If
                         Else 'Chưa học môn
                             Ghi_chu = ""
-                            dtMien_Xet_Diem_TB.RowFilter = "ID_mon=" & ID_mon
+                            dtMien_Xet_Diem_TB.RowFilter = "ID_sv='" & R.Item("ID_sv").ToString & "' AND ID_mon=" & ID_mon
                             If dtMien_Xet_Diem_TB.Count > 0 Then
-                                Ghi_chu = "MH"
+                                Ghi_chu = "M"
                             End If
-                            dtMien_Xet_Diem_TB.RowFilter = "1=1"
+                            dtMien_Xet_Diem_TB.RowFilter = "ID_sv='" & R.Item("ID_sv").ToString & "'"
                             If Ghi_chu <> "M" Then
                                 If chuaHocMon = "" Then
                                     chuaHocMon = "Chưa học môn: " & CType(dsMonHoc(i), TELVILIOMonHoc).Ten_mon
@@ -313,7 +315,7 @@ Partial Public Class Diem_Bussines
                     strDieu_kien = strDieu_kien & ";" & vbCrLf & chuaHocMon
                 End If
             Else
-                If SoTinh = "M" Then
+                If SoTinh = "M" AndAlso strDieu_kien = "" Then
                     strDieu_kien = SoTinh
                 End If
             End If

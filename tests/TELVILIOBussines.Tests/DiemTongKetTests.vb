@@ -113,6 +113,11 @@ Public Class DiemTongKetTests
         Assert.Equal("2.78,7.13,1.6", V(d, "10", "TBCTL") & "," & V(d, "10", "TBCTL10") & "," & V(d, "11", "TBCHT"))
         Dim n = Ky(0).TongHopDiemTinChiTichLuy_New(1, True)
         Assert.Equal("2.78,Kha,1", V(n, "10", "TBCHT") & "," & V(n, "10", "Xep_loai") & "," & V(n, "10", "Nam_thu"))
+        ' SV12 failed its only subject: nothing is averaged, yet the failed subject is counted
+        TestDb.Run("INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (12, 'SV12', 'Cuong', 1)",
+                   "INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, ID_he, Hoc_ky, Nam_hoc, Tinh_tich_luy, ThongTu_QuyChe) VALUES (6, 'DV', 12, 100, 5, 1, 1, '2024-2025', 1, '1323')",
+                   "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi, Ghi_chu) VALUES (6, 1, 2, 3.1, 'F', 0, 1, '2024-2025', 0, '')")
+        Assert.Equal("1", V(New Diem_Bussines("DV", 0, 0, NH, "1", 5, SinhVien(12)).TongHopDiemTinChiTichLuy_New(1, True), "12", "So_mon_no"))
     End Sub
 
     <Fact>

@@ -238,6 +238,19 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal("10:8,11:3", Cot(bd, "ID_sv", "M8"))
         Dim one As DataTable = New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_MonChungChi("10", 1)
         Assert.Equal("GDTC1:B+:3.5:8", Cot(one, "Ky_hieu", "Diem_chu", "TBCHT", "TBCHT10"))
+        ' GDTC2, a second certificate subject: An 6 but exempt (MH, out of the average), Binh not taken
+        TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (9, 'GDTC2', 'The chat 2')",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Tu_chon, Khong_tinh_TBCHT) VALUES (7, 9, 4, 2, 1, 0, 1)",
+                   "INSERT INTO MARK_ChungChiMon (ID_chung_chi, ID_mon, ThongTu_QuyChe) VALUES (1, 9, '')",
+                   "INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc, ThongTu_QuyChe) VALUES (9, 'P1', 10, 9, 7, 2, '2024-2025', '')",
+                   "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES (9, 1, 6, 6, 'B+', 3.5, 2, '2024-2025', 0)",
+                   "INSERT INTO Mark_HocPhanMien (ID_sv, ID_mon, ID_dt) VALUES (10, 9, 7)")
+        Assert.Equal("10:8:MH", Cot(New Diem_Bussines("P1", 0, 0, "", "1", 7, sv, "", True).TongHopDiemMonChungChi(7, 1, 5, 5, dtMonCC, True), "ID_sv", "TBCHT", "M9"))
+        ' An's exemption is not Binh's
+        Assert.Equal("11:Nợ môn: The chat 1: TBCMH =3; ; ;" & vbCrLf & "Chưa học môn: The chat 2", Cot(New Diem_Bussines("P1", 0, 0, "", "1", 7, sv, "", True).TongHopDiemMonChungChi(7, 1, 5, 5, dtMonCC, True, True), "ID_sv", "Ly_do"))
+        ' exempt from GDTC2 too, Binh still owes GDTC1
+        TestDb.Run("INSERT INTO Mark_HocPhanMien (ID_sv, ID_mon, ID_dt) VALUES (11, 9, 7)")
+        Assert.Equal("11:Nợ môn: The chat 1: TBCMH =3; ;", Cot(New Diem_Bussines("P1", 0, 0, "", "1", 7, sv, "", True).TongHopDiemMonChungChi(7, 1, 5, 5, dtMonCC, True, True), "ID_sv", "Ly_do"))
     End Sub
 
     <Fact>
