@@ -86,7 +86,7 @@ Partial Public Class Diem_Bussines
             If dvThamSo.Count > 0 Then
                 KyBatKy_TBCHT10 = Double.Parse(CStr(dvThamSo(0)("Gia_tri")), System.Globalization.CultureInfo.InvariantCulture)
                 KyBatKy_TBCHT10_Active = CDbl(dvThamSo(0)("Active")) <> 0
-                KyBatKy_TBCHT_QuyChe = dvThamSo(0)("ThongTu_QuyChe").ToString()
+                KyBatKy_TBCHT10_QuyChe = dvThamSo(0)("ThongTu_QuyChe").ToString()
             End If
             dvThamSo.RowFilter = "ID_tham_so='KyBatKy_TBCTL' AND (ThongTu_QuyChe='" & ThongTu_QuyChe & "' OR ThongTu_QuyChe = '')"
             If dvThamSo.Count > 0 Then
