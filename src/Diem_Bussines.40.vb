@@ -196,7 +196,7 @@ Partial Public Class Diem_Bussines
                 Dim CongTrinh_so_hoc_trinh As Integer = 0
                 ' A null So_hoc_trinh leaves the requirement at 0, so no shortfall message is
                 ' written.
-                If dtChuongTrinhDaoTao.DefaultView.Count > 0 And Not IsDBNull(dtChuongTrinhDaoTao.DefaultView(0)("So_hoc_trinh")) Then CongTrinh_so_hoc_trinh = CInt(dtChuongTrinhDaoTao.DefaultView(0)("So_hoc_trinh"))
+                If dtChuongTrinhDaoTao.DefaultView.Count > 0 AndAlso Not IsDBNull(dtChuongTrinhDaoTao.DefaultView(0)("So_hoc_trinh")) Then CongTrinh_so_hoc_trinh = CInt(dtChuongTrinhDaoTao.DefaultView(0)("So_hoc_trinh"))
                 If Tong_so_hoc_trinh_tinh_TBCHT < CongTrinh_so_hoc_trinh Then
                     iRow("So_tinchi_tichluy") = "Phải tích luỹ >=" & CongTrinh_so_hoc_trinh & " tín chỉ, mới được " & Tong_so_hoc_trinh_tinh_TBCHT & " TC"
                 End If
@@ -427,7 +427,7 @@ Partial Public Class Diem_Bussines
                 Dim dtChuongTrinhDaoTao As DataTable = BoMon_Bussines.DanhSachChuongTrinhDaoTao()
                 dtChuongTrinhDaoTao.DefaultView.RowFilter = "ID_dt=" & ID_dt
                 Dim CongTrinh_so_hoc_trinh As Integer = 0
-                If dtChuongTrinhDaoTao.DefaultView.Count > 0 And Not IsDBNull(dtChuongTrinhDaoTao.DefaultView(0)("So_hoc_trinh")) Then CongTrinh_so_hoc_trinh = CInt(dtChuongTrinhDaoTao.DefaultView(0)("So_hoc_trinh"))
+                If dtChuongTrinhDaoTao.DefaultView.Count > 0 AndAlso Not IsDBNull(dtChuongTrinhDaoTao.DefaultView(0)("So_hoc_trinh")) Then CongTrinh_so_hoc_trinh = CInt(dtChuongTrinhDaoTao.DefaultView(0)("So_hoc_trinh"))
                 If Tong_so_hoc_trinh_tinh_TBCHT < CongTrinh_so_hoc_trinh Then
                     iRow("So_tinchi_tichluy") = "Phải tích luỹ >=" & CongTrinh_so_hoc_trinh & " tín chỉ, mới được " & Tong_so_hoc_trinh_tinh_TBCHT & " TC"
                 End If

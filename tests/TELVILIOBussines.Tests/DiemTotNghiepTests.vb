@@ -269,6 +269,15 @@ Public Class DiemXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub TheClassReviewRunsForAProgrammeWithoutItsListRow()
+        ' programme 7 missing from the programme list: no credit requirement to report, the averages as usual
+        TestDb.Run("DELETE FROM PLAN_ChuongTrinhDaoTao WHERE ID_dt = 7")
+        For Each dt As DataTable In {Lop().TongHopDiemTinChiTichLuy_XetTotNghiep(), Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_New1()}
+            Assert.Equal("10:3.8,11:1", Cot(dt, "ID_sv", "TBCHT"))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub TheFourPointReviewDoesNotCarryAnAverageToTheNextStudent()
         ' Binh fails Toan and Ly: nothing accumulated, so no average (not An's 3.8)
         TestDb.Run("UPDATE MARK_DiemThi SET Diem_thi = 3, TBCMH = 3, Diem_chu = 'F', Diem_so = 0 WHERE ID_diem IN (3, 4)")
