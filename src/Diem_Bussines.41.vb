@@ -88,7 +88,7 @@ Partial Public Class Diem_Bussines
         Dim CTDT_SoTinChiTotNghiep As DataTable = DaoTao_chuongtrinh.HienThi_TELVILIOChuongTrinhDaoTao(ID_dt)
         ' Nhom1 to Nhom10 record which elective groups 1 to 10 occur among scored courses. Groups
         ' above 10 fall through every Select Case below and are neither counted nor reported.
-        ' These flags are declared outside the student loop and are only ever set, never cleared.
+        ' These flags are declared outside the student loop and are cleared for each student.
         Dim Nhom1, Nhom2, Nhom3, Nhom4, Nhom5, Nhom6, Nhom7, Nhom8, Nhom9, Nhom10 As Integer
         Nhom1 = 0 : Nhom2 = 0 : Nhom3 = 0 : Nhom4 = 0 : Nhom5 = 0 : Nhom6 = 0 : Nhom7 = 0 : Nhom8 = 0 : Nhom9 = 0 : Nhom10 = 0
         ' These are per-group quotas, reset for each student at the start of the loop.
@@ -143,6 +143,7 @@ Partial Public Class Diem_Bussines
             Ky_hieu_tu_chon_thieu = ""
             Ly_do_TC_BB_no = ""
             LyDo_Mon_ChuaDat = ""
+            Nhom1 = 0 : Nhom2 = 0 : Nhom3 = 0 : Nhom4 = 0 : Nhom5 = 0 : Nhom6 = 0 : Nhom7 = 0 : Nhom8 = 0 : Nhom9 = 0 : Nhom10 = 0
             SoHocTrinh_N1 = 0 : SoHocTrinh_N2 = 0 : SoHocTrinh_N3 = 0 : SoHocTrinh_N4 = 0 : SoHocTrinh_N5 = 0 : SoHocTrinh_N6 = 0 : SoHocTrinh_N7 = 0 : SoHocTrinh_N8 = 0 : SoHocTrinh_N9 = 0 : SoHocTrinh_N10 = 0
             SoHocTrinh_Da_Thi_N1 = 0 : SoHocTrinh_Da_Thi_N2 = 0 : SoHocTrinh_Da_Thi_N3 = 0 : SoHocTrinh_Da_Thi_N4 = 0 : SoHocTrinh_Da_Thi_N5 = 0 : SoHocTrinh_Da_Thi_N6 = 0 : SoHocTrinh_Da_Thi_N7 = 0 : SoHocTrinh_Da_Thi_N8 = 0 : SoHocTrinh_Da_Thi_N9 = 0 : SoHocTrinh_Da_Thi_N10 = 0
 
@@ -175,7 +176,7 @@ Partial Public Class Diem_Bussines
             ' otherwise it is appended after the required-course list.
             If LyDo_Mon_BatBuoc.Trim = "" Then
                 LyDo_Mon_BatBuoc = Ly_do_monTotNghiep
-            ElseIf LyDo_Mon_BatBuoc <> "" Then
+            ElseIf Ly_do_monTotNghiep.Trim <> "" Then
                 LyDo_Mon_BatBuoc = LyDo_Mon_BatBuoc & ", " & vbCrLf & Ly_do_monTotNghiep
             End If
 
@@ -360,7 +361,7 @@ Partial Public Class Diem_Bussines
                             ' strings.
                             If TBCMH_max_TongHop_ThanhPhanThi >= 0 And Diem_Max >= 1 And Ly_do_trung_Mon_td = "" And Nhom_Hoc_Phan_thieu = "" Then
                                 sum_so_hoc_trinh_ht += So_hoc_trinh
-                            ElseIf TBCMH_max_TongHop_ThanhPhanThi >= 0 And Diem_Max >= 0 And Diem_Max < 0 And Diem_chu <> "" Or Ly_do_trung_Mon_td <> "" Or Nhom_Hoc_Phan_thieu <> "" Then
+                            ElseIf TBCMH_max_TongHop_ThanhPhanThi >= 0 And Diem_Max >= 0 And Diem_Max < 1 And Diem_chu <> "" Or Ly_do_trung_Mon_td <> "" Or Nhom_Hoc_Phan_thieu <> "" Then
                                 sum_so_hoc_trinh_ht += So_hoc_trinh
                                 If LyDo_Mon_ChuaDat.Trim = "" Then
                                     LyDo_Mon_ChuaDat = "Chưa đạt môn: " & CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).Ky_hieu & " - " & CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).Ten_mon & ": TBCMH=" & TBCMH_max_TongHop_ThanhPhanThi & IIf(Ly_do_trung_Mon_td <> "", ", " & Ly_do_trung_Mon_td, "") & IIf(Nhom_Hoc_Phan_thieu <> "", "," & Nhom_Hoc_Phan_thieu, "") & ")"
@@ -675,7 +676,7 @@ Partial Public Class Diem_Bussines
                                         If Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).Mon_tot_nghiep Then
                                             sum_diem_he_4 += Diem_Max * So_hoc_trinh * CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).He_so_diem
                                             sum_diem_he_10 += TBCMH_sothuong_max_TongHop_ThanhPhanThi * So_hoc_trinh * CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).He_so_diem
-                                            sum_nhan_he_so_he_4 += TBCMH_sothuong_max_TongHop_ThanhPhanThi * So_hoc_trinh
+                                            sum_nhan_he_so_he_4 += Diem_Max * So_hoc_trinh
                                             sum_nhan_he_so_he_10 += So_hoc_trinh * CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).He_so_diem
                                             sum_tich_luy += So_hoc_trinh
                                             sum_hoc_trinh_TN += So_hoc_trinh
@@ -947,7 +948,7 @@ Partial Public Class Diem_Bussines
                 If Diem_rl > 0 Then
                     isTBC += Diem_rl
                     If isTBC > 4 Then
-                        isTBC = 0
+                        isTBC = 4
                     End If
                 End If
                 row("LyDo_no_mon") = LyDo

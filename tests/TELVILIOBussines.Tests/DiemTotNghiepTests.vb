@@ -60,7 +60,7 @@ Public Class DanhSachXetTotNghiepTests
         Dim dt As DataTable = TestDb.Rows("SELECT * FROM MARK_XetTotNghiep ORDER BY ID_sv")
         ' An: (4*3 + 3.5*2)/5 = 3.8 on 5 credits, 10-point (9*3 + 8*2)/5 = 8.6
         Assert.Equal("10:1:True:3.8:8.6:5:1:Xuất sắc:", TongHopDiemTests.J(dt, Function(r) r("ID_sv") & ":" & r("ID_he") & ":" & r("Dat_tot_nghiep") & ":" & r("TBCHT") & ":" & r("TBCHT10") & ":" & r("Tin_chi_da_tich_luy") & ":" & r("ID_xep_loai") & ":" & r("Xep_hang") & ":" & r("Ly_do")).Split(","c)(0))
-        Assert.Equal("11:False:1:0::TBCHT tích luỹ < 2.0", TongHopDiemTests.J(dt, Function(r) r("ID_sv") & ":" & r("Dat_tot_nghiep") & ":" & r("TBCHT") & ":" & r("ID_xep_loai") & ":" & r("Xep_hang") & ":" & r("Ly_do")).Split(","c)(1))
+        Assert.Equal("11:False:1:0::Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 2.0", TongHopDiemTests.J(dt, Function(r) r("ID_sv") & ":" & r("Dat_tot_nghiep") & ":" & r("TBCHT") & ":" & r("ID_xep_loai") & ":" & r("Xep_hang") & ":" & r("Ly_do")).Split(","c)(1))
     End Sub
 
     <Fact>
@@ -193,7 +193,7 @@ Public Class DanhSachXetTotNghiepTests
         ' An lacks GDTC (fails) and Tin hoc (marked only); Binh owes a fee
         Dim dt As DataTable = TestDb.Rows("SELECT * FROM MARK_XetTotNghiep ORDER BY ID_sv")
         Assert.Equal("False:Thiếu chứng chỉ: " & vbCrLf & "GDTC:X:0:X", TongHopDiemTests.J(dt, Function(r) r("Dat_tot_nghiep") & ":" & r("Ly_do") & ":" & r("No_GDTC") & ":" & r("No_GDQP") & ":" & r("No_TH")).Split(","c)(0))
-        Assert.Equal("TBCHT tích luỹ < 2.0; Nợ khác: Học phí", dt.Rows(1)("Ly_do"))
+        Assert.Equal("Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 2.0; Nợ khác: Học phí", dt.Rows(1)("Ly_do"))
     End Sub
 
     <Fact>
@@ -265,7 +265,20 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal("10:8.6:6:Giỏi:", Cot(d10, "ID_sv", "TBCHT10", "ID_xep_loai", "Xep_loai", "Ly_do").Split(","c)(0))
         Assert.Equal("Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 5.0", d10.Rows(1)("Ly_do"))
         Dim d4 As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing)
-        Assert.Equal("10:3.8:5:,11:1:5:TBCHT tích luỹ < 2.0", Cot(d4, "ID_sv", "TBCHT", "So_hoc_trinh_tl", "Ly_do"))
+        Assert.Equal("10:3.8:5:,11:1:5:Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 2.0", Cot(d4, "ID_sv", "TBCHT", "So_hoc_trinh_tl", "Ly_do"))
+        Assert.Equal("GDTC1 - The chat 1", d4.Rows(1)("LyDo_mon_batbuoc"))
+        ' a bonus that lifts An above 4 caps the average at 4
+        Dim rl As New DataTable
+        rl.Columns.Add("ID_sv") : rl.Columns.Add("Diem_thuong", GetType(Double))
+        rl.Rows.Add("10", 0.5)
+        Assert.Equal("10:4:1", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", rl.DefaultView), "ID_sv", "TBCHT", "ID_xep_loai").Split(","c)(0))
+    End Sub
+
+    <Fact>
+    Public Sub TheFourPointReviewAveragesGraduationCoursesOnTheFourPointScale()
+        ' Ly as a graduation course: An's B+ gives TBCDA 3.5, not the 10-point 8
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1, He_so_diem = 1 WHERE ID_mon = 6")
+        Assert.Equal("10:3.5", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), "ID_sv", "TBCDA").Split(","c)(0))
     End Sub
 
     <Fact>
