@@ -100,9 +100,9 @@ Partial Public Class Diem_Bussines
         End If
         Dim dsCtdt As New ChuongTrinhDaoTao_Bussines
         Dim dt_CTDT As DataTable = dsCtdt.HienThi_TELVILIOChuongTrinhDaoTao(ID_nganh)
-        ' These group markers are declared outside the student loop and are not cleared with the
-        ' other per-student values. Once a group is marked, it stays marked for every later
-        ' student in the list.
+        ' These group markers are declared outside the student loop and are cleared with the
+        ' other per-student values. Once a group is marked, it stays marked for the rest of
+        ' that student's subjects.
         Dim So_Mon_Dang_Ky_nhom_1 As Integer = 0
         Dim So_Mon_Dang_Ky_nhom_2 As Integer = 0
         Dim So_Mon_Dang_Ky_nhom_3 As Integer = 0
@@ -193,6 +193,16 @@ Partial Public Class Diem_Bussines
             str_Ly_do_chi_tiet = ""
             str_No_Tot_nghiep = ""
             _Dat_tot_nghiep = False
+            So_Mon_Dang_Ky_nhom_1 = 0
+            So_Mon_Dang_Ky_nhom_2 = 0
+            So_Mon_Dang_Ky_nhom_3 = 0
+            So_Mon_Dang_Ky_nhom_4 = 0
+            So_Mon_Dang_Ky_nhom_5 = 0
+            So_Mon_Dang_Ky_nhom_6 = 0
+            So_Mon_Dang_Ky_nhom_7 = 0
+            So_Mon_Dang_Ky_nhom_8 = 0
+            So_Mon_Dang_Ky_nhom_9 = 0
+            So_Mon_Dang_Ky_nhom_10 = 0
             So_Tin_Chi_Dang_Ky_nhom_1 = 0
             So_Tin_Chi_Dang_Ky_nhom_2 = 0
             So_Tin_Chi_Dang_Ky_nhom_3 = 0
@@ -245,7 +255,7 @@ Partial Public Class Diem_Bussines
             If str_Ly_do_no_mon_batbuoc.Trim = "" Then
                 str_Ly_do_no_mon_batbuoc = str_Ly_do_no_mon_tot_nghiep
             Else
-                If str_Ly_do_no_mon_batbuoc <> "" Then
+                If str_Ly_do_no_mon_tot_nghiep.Trim <> "" Then
                     str_Ly_do_no_mon_batbuoc = str_Ly_do_no_mon_batbuoc & ", " & vbCrLf & str_Ly_do_no_mon_tot_nghiep
                 End If
             End If
@@ -1025,7 +1035,7 @@ Partial Public Class Diem_Bussines
                 ' TBCHT10 is unaffected.
                 If DiemQT > 0 Then
                     TBCHT_Diemc_Max_TruySuat += DiemQT
-                    If TBCHT_Diemc_Max_TruySuat > 4 Then TBCHT_Diemc_Max_TruySuat = 0
+                    If TBCHT_Diemc_Max_TruySuat > 4 Then TBCHT_Diemc_Max_TruySuat = 4
                 End If
 
                 dr("LyDo_no_mon") = str_Ly_do_no_mon

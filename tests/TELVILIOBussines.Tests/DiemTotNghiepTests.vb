@@ -264,6 +264,7 @@ Public Class DiemXetTotNghiepTests
         Dim d10 As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing)
         Assert.Equal("10:8.6:6:Giỏi:", Cot(d10, "ID_sv", "TBCHT10", "ID_xep_loai", "Xep_loai", "Ly_do").Split(","c)(0))
         Assert.Equal("Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 5.0", d10.Rows(1)("Ly_do"))
+        Assert.Equal("GDTC1 - The chat 1", d10.Rows(1)("LyDo_mon_batbuoc"))
         Dim d4 As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing)
         Assert.Equal("10:3.8:5:,11:1:5:Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 2.0", Cot(d4, "ID_sv", "TBCHT", "So_hoc_trinh_tl", "Ly_do"))
         Assert.Equal("GDTC1 - The chat 1", d4.Rows(1)("LyDo_mon_batbuoc"))
@@ -272,6 +273,7 @@ Public Class DiemXetTotNghiepTests
         rl.Columns.Add("ID_sv") : rl.Columns.Add("Diem_thuong", GetType(Double))
         rl.Rows.Add("10", 0.5)
         Assert.Equal("10:4:1", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", rl.DefaultView), "ID_sv", "TBCHT", "ID_xep_loai").Split(","c)(0))
+        Assert.Equal("10:4", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", rl.DefaultView), "ID_sv", "TBCHT").Split(","c)(0))
     End Sub
 
     <Fact>
