@@ -100,7 +100,7 @@ Partial Public Class Diem_Bussines
                     ' Resetting the filter to "1=1" restores the full view for the next student.
                     ' An empty Diem_thuong leaves the bonus at 0.
                     dvRL.RowFilter = "ID_sv='" & row.Item("ID_sv").ToString & "'"
-                    If Not dvRL(0).Item("Diem_thuong").ToString = "" Then
+                    If dvRL.Count > 0 AndAlso Not dvRL(0).Item("Diem_thuong").ToString = "" Then
                         Tong_diemthuong = dvRL(0).Item("Diem_thuong")
                     End If
                     dvRL.RowFilter = "1=1"
@@ -114,6 +114,7 @@ Partial Public Class Diem_Bussines
             soMonBatBuoc = ""
             Tongdiem_TBCDA_TotNghiep = 0
             TBCDA = 0
+            TBCHT = 0
             Tongdiem_TBCHT_tichluy_TotNghiep = 0
             Tongdiem_TBCDA = 0
             Tongdiem_TBCHT_hocky_TotNghiep = 0
@@ -187,7 +188,7 @@ Partial Public Class Diem_Bussines
             If soMonBatBuocNo.Trim = "" Then
                 soMonBatBuocNo = soMonBatBuoc
             Else
-                If soMonBatBuocNo <> "" Then
+                If soMonBatBuoc.Trim <> "" Then
                     soMonBatBuocNo = soMonBatBuocNo & ", " & vbCrLf & soMonBatBuoc
                 End If
             End If
@@ -217,12 +218,12 @@ Partial Public Class Diem_Bussines
                 If idxdiem >= 0 Then
                     Dim diem As TELVILIODiem = arrDiem.Item(idxdiem)
 
-                    ' Kien_thuc 11 courses: a mark from 0 to 60 inclusive is recorded as a reason,
+                    ' Kien_thuc 11 courses: a mark from 0 to below 60 is recorded as a reason,
                     ' with the mark, and sets result_da_hoc. A negative mark is listed as "no
-                    ' mark" without setting the flag. A mark above 60 only sets the flag.
+                    ' mark" without setting the flag. A mark of 60 or more only sets the flag.
                     If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Mon_tot_nghiep Then
                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Kien_thuc = 11 Then ' Đồ án/Khóa luận
-                            If diem.dsDiemThi.TBCMH_max_TongHop() >= 0 And diem.dsDiemThi.TBCMH_max_TongHop() <= 60 Then
+                            If diem.dsDiemThi.TBCMH_max_TongHop() >= 0 And diem.dsDiemThi.TBCMH_max_TongHop() < 60 Then
                                 result_da_hoc = True
                                 If ly_do_chi_tiet_no_mon_tot_nghiep.Trim = "" Then
                                     ly_do_chi_tiet_no_mon_tot_nghiep = "- Môn Đồ án/Khóa luận:" & dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Ten_mon & "(" & diem.dsDiemThi.TBCMH_max_TongHop().ToString & ")"
@@ -242,7 +243,7 @@ Partial Public Class Diem_Bussines
                             End If
 
                         ElseIf dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Kien_thuc = 12 Then 'Môn thay thế tốt nghiệp
-                            If diem.dsDiemThi.TBCMH_max_TongHop() >= 0 And diem.dsDiemThi.TBCMH_max_TongHop() <= 60 Then
+                            If diem.dsDiemThi.TBCMH_max_TongHop() >= 0 And diem.dsDiemThi.TBCMH_max_TongHop() < 60 Then
                                 result_thay_the_da_hoc = True
                                 If ly_do_chi_tiet_no_mon_tot_nghiep_thay_the.Trim = "" Then
                                     ly_do_chi_tiet_no_mon_tot_nghiep_thay_the = "- Môn HP thay thế TN:" & dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Ten_mon & "(" & diem.dsDiemThi.TBCMH_max_TongHop().ToString & ")"

@@ -305,6 +305,25 @@ Public Class DiemXetTotNghiepTests
         Dim dt As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing)
         ' on that scale An's 8 and 9 fail too; Binh's 3 in the certificate subject counts as not taken
         Assert.Equal("10:0:Chưa đạt môn: GDTC1 - The chat 1:8; TBCHT tích luỹ < 50", Cot(dt, "ID_sv", "TBCHT", "Ly_do").Split(","c)(0))
+        ' a bonus table without a row for Binh
+        Dim rl As New DataTable
+        rl.Columns.Add("ID_sv") : rl.Columns.Add("Diem_thuong", GetType(Double))
+        rl.Rows.Add("10", 5)
+        Assert.Equal("10:5,11:0", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", rl.DefaultView), "ID_sv", "TBCHT10"))
+    End Sub
+
+    <Fact>
+    Public Sub ThePartnerReviewDoesNotCarryAnAverageToTheNextStudent()
+        ' An passes Toan and Ly on the hundred-point scale, Binh passes nothing
+        TestDb.Run("UPDATE MARK_DiemThi SET Diem_thi = Diem_thi * 10, TBCMH = TBCMH * 10 WHERE ID_diem IN (1, 2)")
+        Assert.Equal("10:3.8,11:0", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing), "ID_sv", "TBCHT"))
+    End Sub
+
+    <Fact>
+    Public Sub ThePartnerReviewPassesAThesisMarkedSixty()
+        ' Ly as An's thesis, marked 60: only the certificate subject is owed
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1, Kien_thuc = 11, He_so_diem = 1 WHERE ID_mon = 6", "UPDATE MARK_DiemThi SET Diem_thi = 60, TBCMH = 60 WHERE ID_diem = 2")
+        Assert.Equal("Chưa đạt môn: GDTC1 - The chat 1:8", Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing).Rows(0)("No_Chuan_Dau_Ra"))
     End Sub
 
     <Fact>
