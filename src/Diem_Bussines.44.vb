@@ -215,13 +215,15 @@ Partial Public Class Diem_Bussines
                 ' subject is then skipped and is not listed as owed.
                 i_Diem_Max = Tim_idx_Diem_Max(dr_TH("ID_sv").ToString, _ID_mon)
 
-                Dim dtMienHoc As DataTable = clsXetTN.Get_SoMon_TinChi_MienHoc(dr_TH("ID_sv").ToString, mID_dv, 0, i_dt)
-                If dtMienHoc.Rows.Count > 0 Then
-                    Tong_tc_mien_hoc = dtMienHoc.Rows(0)("So_hoc_trinh_mien_hoc")
-                    Tong_mon_mien_hoc = dtMienHoc.Rows(0)("So_mon_mien_hoc")
-                Else
-                    Tong_tc_mien_hoc = 0
-                    Tong_mon_mien_hoc = 0
+                If i_monhoc = 0 Then
+                    Dim dtMienHoc As DataTable = clsXetTN.Get_SoMon_TinChi_MienHoc(dr_TH("ID_sv").ToString, mID_dv, 0, i_dt)
+                    If dtMienHoc.Rows.Count > 0 Then
+                        Tong_tc_mien_hoc = dtMienHoc.Rows(0)("So_hoc_trinh_mien_hoc")
+                        Tong_mon_mien_hoc = dtMienHoc.Rows(0)("So_mon_mien_hoc")
+                    Else
+                        Tong_tc_mien_hoc = 0
+                        Tong_mon_mien_hoc = 0
+                    End If
                 End If
 
                 If i_Diem_Max >= 0 Then

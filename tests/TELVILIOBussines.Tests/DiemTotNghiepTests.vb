@@ -301,6 +301,13 @@ Public Class DiemXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub TheAnnualReviewKeepsTheExemptCredits()
+        ' An is exempt from Toan (3 credits), the first subject of the programme
+        TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu = 'M' WHERE ID_diem = 1")
+        Assert.Equal("10:2:True", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_New_NC("2028"), "ID_sv", "Tin_chi_bat_buoc", "Dat_tin_chi_bat_buoc").Split(","c)(0))
+    End Sub
+
+    <Fact>
     Public Sub ThePartnerReviewUsesTheHundredPointScale()
         Dim dt As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing)
         ' on that scale An's 8 and 9 fail too; Binh's 3 in the certificate subject counts as not taken
