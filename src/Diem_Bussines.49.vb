@@ -266,7 +266,7 @@ Partial Public Class Diem_Bussines
                             End If
                             If Not dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT Then
                                 If (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Mon_tot_nghiep) Then
-                                    If DiemThi_Mon >= 0 Then
+                                    If DiemThi_Mon >= 0 And SoHT_tich_luy >= 0 Then
                                         HS_DIEM_HK_4 = HS_DIEM_HK_4 + DiemThi_Mon * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i), TELVILIO.Objects.TELVILIOMonHoc).He_so_diem
                                         HS_DIEM_HK_10 = HS_DIEM_HK_10 + SoHT_tich_luy * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i), TELVILIO.Objects.TELVILIOMonHoc).He_so_diem
                                         SoHT = SoHT + dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
@@ -286,7 +286,7 @@ Partial Public Class Diem_Bussines
                                         HS_DIEM_HK_10 = HS_DIEM_HK_10 + SoHT_tich_luy * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                                         Tong_SoHT_tinh_diem = Tong_SoHT_tinh_diem + dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                                     End If
-                                    If DiemThi_Mon >= 2 And SoHT_tich_luy >= 0 And Diem_chu_hoc_phan = "" And Diem_chu_hp10 = "" And Diem_chu_hp4 = "" Then
+                                    If DiemThi_Mon >= 2 And SoHT_tich_luy >= 5 And Diem_chu_hoc_phan = "" And Diem_chu_hp10 = "" And Diem_chu_hp4 = "" Then
                                         'update 18/11/2013 chỉ cộng những bạn chưa trả nợ hoặc những môn chưa học cải thiện
                                         HS_DIEM_TL_4 = HS_DIEM_TL_4 + DiemThi_Mon * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                                         SoHT_tich_luy_HT = SoHT_tich_luy_HT + dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
