@@ -246,7 +246,11 @@ Partial Public Class Diem_Bussines
                                 newRow("Ghi_chu") = Ghi_chu_1
                             End If
                             If Ghi_chu_2 <> "" Then
-                                newRow("Ghi_chu") = Ghi_chu_2
+                                If newRow("Ghi_chu").ToString <> "" Then
+                                    newRow("Ghi_chu") = newRow("Ghi_chu") & "," & Ghi_chu_2
+                                Else
+                                    newRow("Ghi_chu") = Ghi_chu_2
+                                End If
                             End If
                             If ghi_Chu_3 <> "" Then
                                 If newRow("Ghi_chu").ToString <> "" Then
@@ -353,7 +357,11 @@ Partial Public Class Diem_Bussines
                                 newRow("Ghi_chu") = Ghi_chu_1
                             End If
                             If Ghi_chu_2 <> "" Then
-                                newRow("Ghi_chu") = Ghi_chu_2
+                                If newRow("Ghi_chu").ToString <> "" Then
+                                    newRow("Ghi_chu") = newRow("Ghi_chu") & "," & Ghi_chu_2
+                                Else
+                                    newRow("Ghi_chu") = Ghi_chu_2
+                                End If
                             End If
                             If ghi_Chu_3 <> "" Then
                                 If newRow("Ghi_chu").ToString <> "" Then

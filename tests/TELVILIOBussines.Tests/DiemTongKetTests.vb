@@ -165,6 +165,11 @@ Public Class DiemTongKetTests
         Dim k = S().BangDiemSinhVien("11", 1, NH)
         Assert.Equal("TOAN:6.3:C,LY:5:D", String.Join(",", k.Rows.Cast(Of DataRow).Select(Function(x) Hang(x, "Ky_hieu", "TBCMH", "Diem_chu").Replace("|", ":"))))
         Assert.Equal("3.1-6.3", k.Rows(0)("TBCMH_2Lan").ToString)
+        ' the resit of TOAN failed its written part and was reprimanded: both notes are listed
+        TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu_thi = 'KT' WHERE ID_diem = 4 AND Lan_thi = 2",
+                   "INSERT INTO MARK_ThanhPhanThi (ID_thanh_phan_thi, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Nhom, Ty_le_nhom, Diem_toi_da, DiemDatTu, ThiLai_KeThuaDiemDat) VALUES (1, 1, 'VIET', 'Viet', 100, 1, 100, 10, 5, 0)",
+                   "INSERT INTO MARK_DiemThanhPhanThi (ID_diem_thi, ID_thanh_phan_thi, Lan_thi, Diem) VALUES (5, 1, 2, 4)")
+        Assert.Equal("Viet: 4,KT", S().BangDiemSinhVien("11", 1, NH).Rows(0)("Ghi_chu").ToString)
         Dim f = S().BangDiemSinhVienFull("11")
         Assert.Equal("TOAN:3.1:6.3:C", Hang(f.Rows(0), "Ky_hieu", "TBCMH1", "TBCMH", "Diem_chu").Replace("|", ":"))
         For Each t In {S().BangDiemSinhVienToanKhoa("11", 0, ""), S().KetQuaHocTap("11", 0, ""), S().BangDiemSinhVienToanKhoa_HocKy("11", 1, NH)}
