@@ -326,10 +326,10 @@ Partial Public Class Diem_Bussines
                 End If
                 dv.Item(i)("Tong_so_TC") = soTC_Tong
 
-                dv.Item(i)("TBCHT_TK") = Math.Round(TBCHT_TK / soTC_TK, 2, MidpointRounding.AwayFromZero)
+                If soTC_TK > 0 Then dv.Item(i)("TBCHT_TK") = Math.Round(TBCHT_TK / soTC_TK, 2, MidpointRounding.AwayFromZero)
                 dv.Item(i)("Tong_so_TC_TK") = soTC_TK
 
-                dv.Item(i)("TBCHT_DA") = Math.Round(TBCHT_DA / soTC_DA, 2, MidpointRounding.AwayFromZero)
+                If soTC_DA > 0 Then dv.Item(i)("TBCHT_DA") = Math.Round(TBCHT_DA / soTC_DA, 2, MidpointRounding.AwayFromZero)
                 dv.Item(i)("Tong_so_TC_DA") = soTC_DA
 
                 dv.Item(i)("So_hoc_trinh_thi_lai") = SoHoctrinhThiLai

@@ -339,7 +339,8 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal("1:Xuất sắc:3.8:5:0:0", Cot(tk, "ID_xep_hang_hoc_luc", "Xep_hang_hoc_luc", "TBC_tich_luy", "So_hoc_trinh_tich_luy", "So_mon_hoc_lai", "So_mon_cho_diem"))
         Dim bd4 As DataTable = New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_ThangDiem4("10", 0, "")
         Assert.Equal("GDTC1:B+:Tám,TOAN:A:Chín,LY:B+:Tám", Cot(bd4, "Ky_hieu", "Diem_chu", "Diem_chu_doc"))
-        Assert.Equal("8.6:5", Cot(bd4, "TBCHT_TK", "Tong_so_TC_TK").Split(","c)(0))
+        ' no graduation subjects: their average stays blank, not NaN
+        Assert.Equal("8.6:5::0", Cot(bd4, "TBCHT_TK", "Tong_so_TC_TK", "TBCHT_DA", "Tong_so_TC_DA").Split(","c)(0))
         Assert.Equal(Cot(bd4, "Ky_hieu", "TBCMH"), Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_ThangDiem10("10", 0, ""), "Ky_hieu", "TBCMH"))
         ' the full-time transcript counts the certificate credit in Tong_so_TC, the simpler one lists in programme order
         Assert.Equal("6:5", Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_CQ("10", 0, ""), "Tong_so_TC", "Tong_so_TC_TK").Split(","c)(0))
