@@ -366,13 +366,17 @@ Partial Public Class Diem_Bussines
                     dvMH(j)("TBCHT_10") = Math.Round(Tong_TBCMH_10_tich_luy / Tong_hoc_trinh_tich_luy, 2, MidpointRounding.AwayFromZero)
                 End If
                 dvMH(j)("Tong_so_TC") = Tong_hoc_trinh_tich_luy
-                ' With no coursework credits this is 0 divided by 0, which gives NaN instead
-                ' of an error. The thesis average below behaves the same way.
-                dvMH(j)("TBCHT_TK") = Math.Round(Tong_TBCMH_tich_luy / Tong_hoc_trinh_Tot_Nghiep, 2, MidpointRounding.AwayFromZero)
+                ' With no coursework credits this average is left blank. The thesis average
+                ' below is handled the same way.
+                If Tong_hoc_trinh_Tot_Nghiep > 0 Then
+                    dvMH(j)("TBCHT_TK") = Math.Round(Tong_TBCMH_tich_luy / Tong_hoc_trinh_Tot_Nghiep, 2, MidpointRounding.AwayFromZero)
+                End If
                 dvMH(j)("Tong_so_TC_TK") = Tong_hoc_trinh_Tot_Nghiep
 
 
-                dvMH(j)("TBCHT_DA") = Math.Round(Tong_TBCMH_do_an / Tong_hoc_trinh_do_an, 2, MidpointRounding.AwayFromZero)
+                If Tong_hoc_trinh_do_an > 0 Then
+                    dvMH(j)("TBCHT_DA") = Math.Round(Tong_TBCMH_do_an / Tong_hoc_trinh_do_an, 2, MidpointRounding.AwayFromZero)
+                End If
                 dvMH(j)("Tong_so_TC_DA") = Tong_hoc_trinh_do_an
 
                 ' The same total of retake credits is written on every row.

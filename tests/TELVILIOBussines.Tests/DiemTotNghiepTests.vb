@@ -341,7 +341,9 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal("GDTC1:B+:Tám,TOAN:A:Chín,LY:B+:Tám", Cot(bd4, "Ky_hieu", "Diem_chu", "Diem_chu_doc"))
         ' no graduation subjects: their average stays blank, not NaN
         Assert.Equal("8.6:5::0", Cot(bd4, "TBCHT_TK", "Tong_so_TC_TK", "TBCHT_DA", "Tong_so_TC_DA").Split(","c)(0))
-        Assert.Equal(Cot(bd4, "Ky_hieu", "TBCMH"), Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_ThangDiem10("10", 0, ""), "Ky_hieu", "TBCMH"))
+        Dim bd10 As DataTable = New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_ThangDiem10("10", 0, "")
+        Assert.Equal(Cot(bd4, "Ky_hieu", "TBCMH"), Cot(bd10, "Ky_hieu", "TBCMH"))
+        Assert.Equal(":0", Cot(bd10, "TBCHT_DA", "Tong_so_TC_DA").Split(","c)(0))
         ' the full-time transcript counts the certificate credit in Tong_so_TC, the simpler one lists in programme order
         Assert.Equal("6:5", Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_CQ("10", 0, ""), "Tong_so_TC", "Tong_so_TC_TK").Split(","c)(0))
         Assert.Equal("TOAN:5:8.6,GDTC1::,LY::", Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_ThangDiem101("10", 0, ""), "Ky_hieu", "Tong_so_TC", "TBCHT_10"))
