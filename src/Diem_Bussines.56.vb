@@ -163,15 +163,15 @@ Partial Public Class Diem_Bussines
                             End If
                             dr("Diem_chu") = Diem_chu
                         Else
-                            dr("TBCMH1") = ""
-                            dr("Diem_so") = ""
+                            dr("TBCMH1") = DBNull.Value
+                            dr("Diem_so") = DBNull.Value
                             dr("TBCMH_nLan") = ""
                             dr("TBCMH_2Lan") = ""
                             dr("TBCMH_2Lan_DiemChu") = ""
                             dr("TBCMH4_2Lan") = ""
                             dr("Hoc_ky") = TELVILIODiem.dsDiemThi.TELVILIODiemThi(0).Hoc_ky_thi
                             dr("Nam_hoc") = TELVILIODiem.dsDiemThi.TELVILIODiemThi(0).Nam_hoc_thi
-                            If TELVILIODiem.dsDiemThi.TBCMH_max_TongHop >= 0 Then dr("TBCMH") = ""
+                            If TELVILIODiem.dsDiemThi.TBCMH_max_TongHop >= 0 Then dr("TBCMH") = DBNull.Value
                             dr("Diem_chu") = Ghi_chu
                             dr("Diem_chu_doc") = ""
                         End If
@@ -241,15 +241,15 @@ Partial Public Class Diem_Bussines
                         End If
                         dr("Diem_chu") = Diem_chu
                     Else
-                        dr("TBCMH1") = ""
-                        dr("Diem_so") = ""
+                        dr("TBCMH1") = DBNull.Value
+                        dr("Diem_so") = DBNull.Value
                         dr("TBCMH_nLan") = ""
                         dr("TBCMH_2Lan") = ""
                         dr("TBCMH_2Lan_DiemChu") = ""
                         dr("TBCMH4_2Lan") = ""
                         dr("Hoc_ky") = TELVILIODiem.dsDiemThi.TELVILIODiemThi(0).Hoc_ky_thi
                         dr("Nam_hoc") = TELVILIODiem.dsDiemThi.TELVILIODiemThi(0).Nam_hoc_thi
-                        If TELVILIODiem.dsDiemThi.TBCMH_max_TongHop() >= 0 Then dr("TBCMH") = ""
+                        If TELVILIODiem.dsDiemThi.TBCMH_max_TongHop() >= 0 Then dr("TBCMH") = DBNull.Value
                         dr("Diem_chu") = Ghi_chu
                         dr("Diem_chu_doc") = ""
                     End If
@@ -276,7 +276,7 @@ Partial Public Class Diem_Bussines
                 dv(i)("TBCHT_TK") = Math.Round(TongDiem10_2 / TongHoc_trinh, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
                 dv(i)("Tong_so_TC_TK") = Math.Round(TongHoc_trinh_3, 1, MidpointRounding.AwayFromZero)
 
-                dv(i)("TBCHT_DA") = Math.Round(TBCMH4_TotNghiep / TongDiem10_3, Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
+                If TongDiem10_3 > 0 Then dv(i)("TBCHT_DA") = Math.Round(TBCMH4_TotNghiep / TongDiem10_3, Lam_tron_TBCMH_TotNghiep, MidpointRounding.AwayFromZero)
                 dv(i)("Tong_so_TC_DA") = Math.Round(TongHoc_trinh_2, 1, MidpointRounding.AwayFromZero)
                 dv(i)("So_hoc_trinh_thi_lai") = Tong_so_hoc_trinh_thi_lai
                 ' STT is renumbered in the sorted order and replaces the insertion counter.

@@ -345,8 +345,11 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal(Cot(bd4, "Ky_hieu", "TBCMH"), Cot(bd10, "Ky_hieu", "TBCMH"))
         Assert.Equal(":0", Cot(bd10, "TBCHT_DA", "Tong_so_TC_DA").Split(","c)(0))
         ' the full-time transcript counts the certificate credit in Tong_so_TC, the simpler one lists in programme order
-        Assert.Equal("6:5", Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_CQ("10", 0, ""), "Tong_so_TC", "Tong_so_TC_TK").Split(","c)(0))
+        Assert.Equal("6:5::0", Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_CQ("10", 0, ""), "Tong_so_TC", "Tong_so_TC_TK", "TBCHT_DA", "Tong_so_TC_DA").Split(","c)(0))
         Assert.Equal("TOAN:5:8.6,GDTC1::,LY::", Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_ThangDiem101("10", 0, ""), "Ky_hieu", "Tong_so_TC", "TBCHT_10"))
+        ' a subject exempted at the first attempt (note M) is listed with the note and no marks
+        TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu = 'M' WHERE ID_diem = 2")
+        Assert.Equal("LY:::M", Cot(New Diem_Bussines("P1", "10", 7).BangDiemSinhVienToanKhoa_TotNghiep_CQ("10", 0, ""), "Ky_hieu", "TBCMH1", "TBCMH", "Diem_chu").Split(","c)(2))
     End Sub
 
     <Fact>
