@@ -219,7 +219,7 @@ Partial Public Class Diem_Bussines
                         End If
                         rowDiem("TBCMH_2Lan") = Math.Round(((diem.dsDiemThi.TBCMH_max(Hoc_ky, Nam_hoc) + 0.00001)), Lam_tron_TBCMH)
                         rowDiem("TBCMH_2Lan_DiemChu") = diem.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_hoc)
-                        rowDiem("TBCMH4_2Lan") = Math.Round(((diem.dsDiemThi.TBCMH_max(Hoc_ky, Nam_hoc) + 0.00001)), Lam_tron_TBCMH)
+                        rowDiem("TBCMH4_2Lan") = diem.dsDiemThi.Diem_so_max(Hoc_ky, Nam_hoc)
                         ' In this mode the row is labelled with the requested term and year rather
                         ' than with the first exam entry's.
                         rowDiem("Hoc_ky") = Hoc_ky

@@ -175,6 +175,8 @@ Public Class DiemTongKetTests
         For Each t In {S().BangDiemSinhVienToanKhoa("11", 0, ""), S().KetQuaHocTap("11", 0, ""), S().BangDiemSinhVienToanKhoa_HocKy("11", 1, NH)}
             Assert.Equal("TOAN:6.3:C,LY:5:D", String.Join(",", t.Rows.Cast(Of DataRow).Select(Function(x) Hang(x, "Ky_hieu", "TBCMH", "Diem_chu").Replace("|", ":"))))
         Next
+        ' for one term the 4-point column holds the 4-point mark (C = 2), not the 10-point 6.3
+        Assert.Equal("2", S().BangDiemSinhVienToanKhoa("11", 1, NH).Rows(0)("TBCMH4_2Lan").ToString)
     End Sub
 
     <Fact>
