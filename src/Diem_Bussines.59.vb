@@ -139,6 +139,7 @@ Partial Public Class Diem_Bussines
                                     r("TBCMH_L1") = Math.Round(diem.dsDiemThi.TBCMH_max_TongHop(, , , Hoc_ky_thanh_phan, Nam_hoc_thanh_phan, Ky_dang_ky_thanh_phan, Diem_so_lan_2) + 0.00001, Lam_tron_TBCMH).ToString
                                     r("TBCMH_L2") = DBNull.Value
                                 Else
+                                    diem.dsDiemThi.TBCMH_max_TongHop(Hoc_ky, Nam_hoc, , Hoc_ky_thanh_phan, Nam_hoc_thanh_phan, Ky_dang_ky_thanh_phan, Diem_so_lan_2)
                                     If Math.Round(diem.dsDiemThi.TBCMH_lan(1, diem.dsDiemThi(0).Hoc_ky_thi, diem.dsDiemThi(0).Nam_hoc_thi, diem.dsDiemThi(0).Ky_dang_ky), Lam_tron_TBCMH, MidpointRounding.AwayFromZero) >= 0 Then
                                         r("TBCMH_L1") = Math.Round(diem.dsDiemThi.TBCMH_lan(1, diem.dsDiemThi(0).Hoc_ky_thi, diem.dsDiemThi(0).Nam_hoc_thi, diem.dsDiemThi(0).Ky_dang_ky), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     Else
@@ -189,6 +190,7 @@ Partial Public Class Diem_Bussines
                                     r("TBCMH_L1") = Math.Round(diem.dsDiemThi.TBCMH_max_TongHop(, , , Hoc_ky_thanh_phan, Nam_hoc_thanh_phan, Ky_dang_ky_thanh_phan, Diem_so_lan_2) + 0.00001, Lam_tron_TBCMH).ToString
                                     r("TBCMH_L2") = DBNull.Value
                                 Else
+                                    diem.dsDiemThi.TBCMH_max_TongHop(Hoc_ky, Nam_hoc, , Hoc_ky_thanh_phan, Nam_hoc_thanh_phan, Ky_dang_ky_thanh_phan, Diem_so_lan_2)
                                     If Math.Round(diem.dsDiemThi.TBCMH_lan(1, diem.dsDiemThi(0).Hoc_ky_thi, diem.dsDiemThi(0).Nam_hoc_thi, diem.dsDiemThi(0).Ky_dang_ky), Lam_tron_TBCMH, MidpointRounding.AwayFromZero) >= 0 Then
                                         r("TBCMH_L1") = Math.Round(diem.dsDiemThi.TBCMH_lan(1, diem.dsDiemThi(0).Hoc_ky_thi, diem.dsDiemThi(0).Nam_hoc_thi, diem.dsDiemThi(0).Ky_dang_ky), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     Else
@@ -198,7 +200,7 @@ Partial Public Class Diem_Bussines
                                 End If
                                 r("TBCMH_2Lan") = Math.Round(diem.dsDiemThi.TBCMH_max(Hoc_ky, Nam_hoc) + 0.00001, Lam_tron_TBCMH)
                                 r("TBCMH_2Lan_DiemChu") = diem.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_hoc)
-                                r("TBCMH4_2Lan") = Math.Round(diem.dsDiemThi.TBCMH_max(Hoc_ky, Nam_hoc) + 0.00001, Lam_tron_TBCMH)
+                                r("TBCMH4_2Lan") = diem.dsDiemThi.Diem_so_max(Hoc_ky, Nam_hoc)
                                 For ie As Integer = 0 To diem.dsDiemThanhPhan.Count - 1 Step 1
                                     Dim tp As Objects.TELVILIODiemThanhPhan = diem.dsDiemThanhPhan(ie)
                                     If tp.Hoc_ky_TP = Hoc_ky_thanh_phan And tp.Nam_hoc_TP = Nam_hoc_thanh_phan And tp.Ky_dang_ky = Ky_dang_ky_thanh_phan And tp.ID_thanh_phan = 1 Then r("Diem_KT") = tp.Diem
