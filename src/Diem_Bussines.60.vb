@@ -123,7 +123,7 @@ Partial Public Class Diem_Bussines
                             drNewRow("TBCMH1") = Math.Round(objDiem.dsDiemThi.TBCMH_lan(1, Hoc_ky, Nam_hoc, 0), Lam_tron_TBCMH)
                             drNewRow("TBCMH_2Lan") = Math.Round(objDiem.dsDiemThi.TBCMH_max(Hoc_ky, Nam_hoc, False) + 0.00001, Lam_tron_TBCMH)
                             drNewRow("TBCMH_2Lan_DiemChu") = objDiem.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_hoc)
-                            drNewRow("TBCMH4_2Lan") = objDiem.dsDiemThi.TBCMH_max(Hoc_ky, Nam_hoc, False)
+                            drNewRow("TBCMH4_2Lan") = objDiem.dsDiemThi.Diem_so_max(Hoc_ky, Nam_hoc, False)
                             drNewRow("Hoc_ky") = objDiem.dsDiemThi(0).Hoc_ky_thi
                             drNewRow("Nam_hoc") = objDiem.dsDiemThi(0).Nam_hoc_thi
                             If objDiem.dsDiemThi.TBCMH_max(Hoc_ky, Nam_hoc, False) >= 0 Then

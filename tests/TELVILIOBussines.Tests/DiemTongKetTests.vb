@@ -178,6 +178,7 @@ Public Class DiemTongKetTests
         ' for one term the 4-point column holds the 4-point mark (C = 2), not the 10-point 6.3
         Assert.Equal("2", S().BangDiemSinhVienToanKhoa("11", 1, NH).Rows(0)("TBCMH4_2Lan").ToString)
         Assert.Equal("2", S().KetQuaHocTap("11", 1, NH).Rows(0)("TBCMH4_2Lan").ToString)
+        Assert.Equal("2", S().BangDiemSinhVienToanKhoa_HocKy("11", 1, NH).Rows(0)("TBCMH4_2Lan").ToString)
         ' LY resat in term 2 (B = 3): term 1 shows each course's own best attempt of that term
         TestDb.Run("INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi, Ghi_chu) VALUES (5, 2, 7, 7, 'B', 3, 2, '2024-2025', 0, '')")
         Assert.Equal("TOAN:6.3:2,LY:5:1", String.Join(",", S().KetQuaHocTap("11", 1, NH).Rows.Cast(Of DataRow).Select(Function(x) Hang(x, "Ky_hieu", "TBCMH", "Diem_thi").Replace("|", ":"))))
