@@ -216,6 +216,8 @@ Partial Public Class Diem_Bussines
                             diem.TBCMH = dTBCMH
                             diem.Diem_so = dsDiemQuyDoi.QuyDoiDiemSo(dTBCMH, ds_chi_tiet_diem.ThongTu_QuyChe)
                             diem.Diem_chu = dsDiemQuyDoi.QuyDoiDiemChu(dTBCMH, ds_chi_tiet_diem.ThongTu_QuyChe)
+                        ElseIf dDiem_chu = "DC" Then
+                            diem.Diem_so = 0
                         ElseIf dDiem_chu = "V" Then
                             diem.Ghi_chu = dDiem_chu
                             diem.Diem_chu = "F"

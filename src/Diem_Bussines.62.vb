@@ -115,6 +115,8 @@ Partial Public Class Diem_Bussines
                         lstDiemThi.Diem_thi = 0
                         TBCMH = 0
                         lstDiemThi.TBCMH = TBCMH
+                    ElseIf DiemChuCTD = "DC" Then
+                        TBCMH = 0
                     ElseIf DiemChuCTD <> "" And lstDiemThi.Diem_thi < 0 Then
                         lstDiemThi.Ghi_chu = DiemChuCTD
                         lstDiemThi.Diem_chu = ""

@@ -165,6 +165,11 @@ Public Class DiemTinhDiemTests
         ' An's exam comes from its parts again (6.6), Chi's attempts stay as they were
         Assert.Equal("6.6 7.0 B,3.0 5.4 D,7.0 7.8 B", String.Join(",", TestDb.Rows("SELECT Diem_thi || ' ' || TBCMH || ' ' || Diem_chu FROM MARK_DiemThi WHERE ID_diem IN (100, 102) ORDER BY ID_diem, Lan_thi").Rows.Cast(Of DataRow).Select(Function(x) x(0).ToString)))
         Assert.Equal(4, TestDb.Rows("SELECT * FROM MARK_DiemThi").Rows.Count)
+        ' An's sitting noted DC (suspended) is stored as failed, although its parts pass
+        Dim an As TELVILIODiem = bs(bs.Tim_idx("10", 5))
+        an.dsDiemThi(an.dsDiemThi.idx_diem_thi(1, NH, 1, 0)).Ghi_chu = "DC"
+        bs.LuuDiemThi_Pro(1, 1, NH, ds.DefaultView, 0, False, False, False, 0, "gv")
+        Assert.Equal("0 0 F 0 D", String.Join(" ", TestDb.Rows("SELECT Diem_thi, TBCMH, Diem_chu, Diem_so, Ghi_chu FROM MARK_DiemThi WHERE ID_diem = 100").Rows(0).ItemArray))
     End Sub
 
     Private Shared Function Lan(ByVal ID_diem As Integer, ByVal Lan_thi As Integer) As String
@@ -193,6 +198,11 @@ Public Class DiemTinhDiemTests
         ' the partner save is an empty stub
         bs.LuuDiemThi_Pro_LienKet(1, 1, NH, DanhSach().DefaultView, 0, False, False, 0, False)
         Assert.Equal("8 6.1 C", Lan(101, 1))
+        ' An's sitting noted DC (suspended) is stored as failed, although its parts pass
+        Dim an As TELVILIODiem = bs(bs.Tim_idx("10", 5))
+        an.dsDiemThi(an.dsDiemThi.idx_diem_thi(1, NH, 1, 0)).Ghi_chu = "DC"
+        bs.LuuDiemThi(1, 1, NH, DanhSach().DefaultView, 0, False, False)
+        Assert.Equal("0 0 F", Lan(100, 1))
     End Sub
 
     <Fact>
