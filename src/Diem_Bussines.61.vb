@@ -46,6 +46,7 @@ Partial Public Class Diem_Bussines
                         diem = ds_chi_tiet_diem.dsDiemThi.TELVILIODiemThi(Idx_Diem_thi)
                     Else
                         'Selected index is -1
+                        diem.Ky_dang_ky = Ky_dang_ky
                     End If
 
                     ' The parent record is created before the emptiness check, so it exists even

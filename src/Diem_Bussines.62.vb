@@ -184,6 +184,7 @@ Partial Public Class Diem_Bussines
                     lstDiemThi = objDiem.dsDiemThi.get_TELVILIODiemThi(idx)
                 Else
                     lstDiemThi.Lan_thi = Lan_thi
+                    lstDiemThi.Ky_dang_ky = Ky_dang_ky
                     lstDiemThi.Diem_thi = -1
                 End If
                 'Đảm bảo được lưu đầy đủ
@@ -260,6 +261,7 @@ Partial Public Class Diem_Bussines
                     lstDiemThi = objDiem.dsDiemThi.get_TELVILIODiemThi(idx)
                 Else
                     lstDiemThi.Lan_thi = Lan_thi
+                    lstDiemThi.Ky_dang_ky = Ky_dang_ky
                     lstDiemThi.Diem_thi = -1
                 End If
                 'Đảm bảo được lưu đầy đủ

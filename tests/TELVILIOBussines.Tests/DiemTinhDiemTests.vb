@@ -191,6 +191,10 @@ Public Class DiemTinhDiemTests
         chi.dsDiemThi(chi.dsDiemThi.idx_diem_thi(1, NH, 2, 0)).Diem_thi = 9
         bs.LuuDiemThi_CaiThien(2, DanhSach().DefaultView, 0, False)
         Assert.Equal("9 9 A", Lan(102, 2))
+        ' a save for registration term 1 touches no attempt of term 0
+        bs.LuuDiemThi_CaiThien(2, DanhSach().DefaultView, 1, False)
+        bs.LuuDiemThi_ImportExcel(2, 1, NH, 1)
+        Assert.Equal("9 9 A", Lan(102, 2))
         ' after an import Binh's exam reads 8: (125 + 480) / 100 = 6.05 -> 6.1
         binh.dsDiemThi(binh.dsDiemThi.idx_diem_thi(1, NH, 1, 0)).Diem_thi = 8
         bs.LuuDiemThi_ImportExcel(1, 1, NH, 0)
