@@ -547,7 +547,7 @@ Partial Public Class Diem_Bussines
                         dvGroup.RowFilter = "Nhom=" & objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(idx).Nhom.ToString
                         If dvGroup.Count = 1 Then
                             dvGroup(0).Item("Ty_le_nhom") = objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(idx).Ty_le_nhom
-                            dvGroup(0).Item("Tong_ty_le_nhom") += dsThanhPhanDiem.TELVILIOThanhPhanDiem(i).Ty_le
+                            dvGroup(0).Item("Tong_ty_le_nhom") += objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(idx).Ty_le
                             dvGroup(0).Item("Tong_diem_nhom") += objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(idx).Diem * objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(idx).Ty_le
                         Else
                             Dim newrow As DataRow = grp.NewRow

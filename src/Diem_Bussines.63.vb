@@ -44,7 +44,7 @@ Partial Public Class Diem_Bussines
                         vv_nhom.RowFilter = "Nhom=" & objDiem.dsDiemThanhPhan(idx).Nhom.ToString
                         If vv_nhom.Count = 1 Then
                             vv_nhom(0).Item("Ty_le_nhom") = objDiem.dsDiemThanhPhan(idx).Ty_le_nhom
-                            vv_nhom(0).Item("Tong_ty_le_nhom") += dsThanhPhanDiem(i).Ty_le
+                            vv_nhom(0).Item("Tong_ty_le_nhom") += objDiem.dsDiemThanhPhan(idx).Ty_le
                             vv_nhom(0).Item("Tong_diem_nhom") += objDiem.dsDiemThanhPhan(idx).Diem * objDiem.dsDiemThanhPhan(idx).Ty_le
                         Else
                             Dim row As DataRow = arr_nhom.NewRow

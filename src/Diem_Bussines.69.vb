@@ -53,7 +53,7 @@ Partial Public Class Diem_Bussines
                         dvNhomDiem.RowFilter = "Nhom=" & objDiem.dsDiemThanhPhan(idx_diem_tp).Nhom.ToString
                         If dvNhomDiem.Count = 1 Then
                             dvNhomDiem.Item(0).Item("Ty_le_nhom") = objDiem.dsDiemThanhPhan(idx_diem_tp).Ty_le_nhom
-                            dvNhomDiem.Item(0).Item("Tong_ty_le_nhom") = dvNhomDiem.Item(0).Item("Tong_ty_le_nhom") + dsThanhPhanDiem(i_TP).Ty_le
+                            dvNhomDiem.Item(0).Item("Tong_ty_le_nhom") = dvNhomDiem.Item(0).Item("Tong_ty_le_nhom") + objDiem.dsDiemThanhPhan(idx_diem_tp).Ty_le
                             dvNhomDiem(0).Item("Tong_diem_nhom") = dvNhomDiem(0).Item("Tong_diem_nhom") + (objDiem.dsDiemThanhPhan(idx_diem_tp).Diem * objDiem.dsDiemThanhPhan(idx_diem_tp).Ty_le)
                         Else
                             Dim newRowItemCauTao As DataRow = tbNhomDiem.NewRow()
