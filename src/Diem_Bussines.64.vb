@@ -63,12 +63,12 @@ Partial Public Class Diem_Bussines
         Next
 
         dtNhom = dtDiemTP.DefaultView.ToTable(True, "Nhom")
-        dtNhom.Columns.Add("Nhom", GetType(Integer))
         dtNhom.Columns.Add("Tong_ty_le_nhom", GetType(Integer))
         dtNhom.Columns.Add("Tong_diem_nhom", GetType(Double))
         dtNhom.Columns.Add("Ty_le_nhom", GetType(Double))
         For Each drNhom As DataRow In dtNhom.Rows
-            drNhom("Nhom") = 100
+            drNhom("Tong_ty_le_nhom") = 0
+            drNhom("Tong_diem_nhom") = 0
         Next
 
         'Tinh diem nhom thanh phan con
@@ -78,7 +78,7 @@ Partial Public Class Diem_Bussines
         For i = 0 To dtNhomCon.Rows.Count - 1
             Dim rowsCon() As DataRow = dtDiemTP.Select("Nhom=" & dtNhomCon.Rows(i)("Nhom") & " AND Nhom_thanh_phan=" & dtNhomCon.Rows(i)("Nhom_thanh_phan") & " AND Nhom_tp_con=" & dtNhomCon.Rows(i)("Nhom_tp_con"))
             Dim Tong_diem_con As Double = 0
-            Dim Tong_he_so_con As Integer = 0
+            Dim Tong_he_so_con As Double = 0
             If rowsCon.Length > 0 Then
                 For j As Integer = 0 To rowsCon.Length - 1
                     Tong_diem_con += rowsCon(j)("Diem") * rowsCon(j)("He_so_tp_con")
@@ -100,7 +100,7 @@ Partial Public Class Diem_Bussines
         For i = 0 To dtNhomThanhPhan.Rows.Count - 1
             Dim rowsTP() As DataRow = dtNhomCon.Select("Nhom=" & dtNhomThanhPhan.Rows(i)("Nhom") & " AND Nhom_thanh_phan=" & dtNhomThanhPhan.Rows(i)("Nhom_thanh_phan"))
             Dim Tong_diem_nhom_tp As Double = 0
-            Dim Tong_he_so_nhom_tp As Integer = 0
+            Dim Tong_he_so_nhom_tp As Double = 0
             For j As Integer = 0 To rowsTP.Length - 1
                 Tong_diem_nhom_tp += rowsTP(j)("Diem_nhom_con") * rowsTP(j)("Tong_he_so_nhom_con")
                 Tong_he_so_nhom_tp += rowsTP(j)("Tong_he_so_nhom_con")
@@ -145,6 +145,12 @@ Partial Public Class Diem_Bussines
             ' Group totals always use the configured component rounding, whatever the sub-group
             ' number.
             dtTongNhom.Rows(i)("Tong_diem_nhom_tp") = Math.Round(Tong_diem_nhom / Tong_he_so_nhom, Lam_tron_diem_thanh_phan, MidpointRounding.AwayFromZero)
+            Dim rowsTong() As DataRow = dtNhom.Select("Nhom=" & dtTongNhom.Rows(i)("Nhom"))
+            If rowsTong.Length > 0 Then
+                rowsTong(0)("Ty_le_nhom") = dtTongNhom.Rows(i)("Ty_le_nhom")
+                rowsTong(0)("Tong_ty_le_nhom") = rowsTong(0)("Tong_ty_le_nhom") + dtTongNhom.Rows(i)("Ty_le")
+                rowsTong(0)("Tong_diem_nhom") = rowsTong(0)("Tong_diem_nhom") + dtTongNhom.Rows(i)("Tong_diem_nhom_tp") * dtTongNhom.Rows(i)("Ty_le")
+            End If
         Next
 
         'Diem thanh phan thi

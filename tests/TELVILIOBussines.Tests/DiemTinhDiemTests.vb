@@ -115,6 +115,7 @@ Public Class DiemTinhDiemTests
         Assert.Equal(7.05, Math.Round(bs.Tinh_TBCHP(an, 1, 1, NH, tp, 0), 4))
         ' coursework average first (7.7), then 40/60 and rounded: 3.08 + 3.96 = 7.04 -> 7.0
         Assert.Equal(7.0, bs.Tinh_TBCHP_NhomTPCon(an, 1, 1, NH, tp, 0))
+        Assert.Equal(7.0, bs.Tinh_TBCHP_NhomTPConV2(an, 1, 1, NH, tp, 0))
         ' plain component mean (90 + 70 + 75) / 30 = 7.8, then 40/60: 3.12 + 3.96 = 7.08 -> 7.1
         Assert.Equal(7.1, bs.Tinh_TBCHP_Pro(an, 1, 1, NH, tp, 0))
         ' the partner formula has no case for the engine's rule 43 and gives 0
@@ -123,6 +124,19 @@ Public Class DiemTinhDiemTests
         Assert.Equal(7.8, bs.Tinh_TBCHP_NhomTPCon(chi, 2, 1, NH, tp, 0))
         Assert.Equal(5.35, Math.Round(bs.Tinh_TBCHP(chi, 1, 1, NH, tp, 0), 4))
         Assert.Equal(7.75, Math.Round(bs.Tinh_TBCHP(chi, 0, 1, NH, tp, 0), 4))
+    End Sub
+
+    <Fact>
+    Public Sub FractionalSubComponentWeightsKeepTheirShare()
+        TestDb.Run("UPDATE MARK_ThanhPhanMon SET He_so_tp_con = 2.5 WHERE ID_thanh_phan = 2", "UPDATE MARK_ThanhPhanMon SET He_so_tp_con = 0.5 WHERE ID_thanh_phan = 3")
+        Dim bs = Lop()
+        Dim an As TELVILIODiem = bs(bs.Tim_idx("10", 5))
+        ' KT (7*2.5 + 7.5*0.5) / 3 = 7.08 -> 7.1, (90 + 213) / 40 = 7.575 -> 7.6
+        Dim tbcbp As Double
+        bs.Tinh_TBCHP_NhomTPCon(an, 1, 1, NH, bs.TELVILIOThanhPhanDiem, 0, tbcbp)
+        Assert.Equal(7.6, tbcbp)
+        bs.Tinh_TBCHP_NhomTPConV2(an, 1, 1, NH, bs.TELVILIOThanhPhanDiem, 0, tbcbp)
+        Assert.Equal(7.6, tbcbp)
     End Sub
 
     <Fact>
