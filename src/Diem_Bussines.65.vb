@@ -68,7 +68,7 @@ Partial Public Class Diem_Bussines
         For i = 0 To dtNhomCon.Rows.Count - 1
             Dim rows As DataRow() = dtDiemTP.Select("Nhom=" & dtNhomCon.Rows(i)("Nhom") & " AND Nhom_thanh_phan=" & dtNhomCon.Rows(i)("Nhom_thanh_phan") & " AND Nhom_tp_con=" & dtNhomCon.Rows(i)("Nhom_tp_con"))
             Dim TongDiemCon As Double = 0
-            Dim TongHeSoCon As Integer = 0
+            Dim TongHeSoCon As Double = 0
             If rows.Length > 0 Then
                 For j As Integer = 0 To rows.Length - 1
                     TongDiemCon = TongDiemCon + rows(j)("Diem") * rows(j)("He_so_tp_con")
@@ -87,7 +87,7 @@ Partial Public Class Diem_Bussines
         For i = 0 To dtNhomTP.Rows.Count - 1
             Dim rows As DataRow() = dtNhomCon.Select("Nhom=" & dtNhomTP.Rows(i)("Nhom") & " AND Nhom_thanh_phan=" & dtNhomTP.Rows(i)("Nhom_thanh_phan"))
             Dim TongDiemNhom As Double = 0
-            Dim TongHeSoNhom As Integer = 0
+            Dim TongHeSoNhom As Double = 0
             For j As Integer = 0 To rows.Length - 1
                 TongDiemNhom = TongDiemNhom + rows(j)("Diem_nhom_con") * rows(j)("Tong_he_so_nhom_con")
                 TongHeSoNhom = TongHeSoNhom + rows(j)("Tong_he_so_nhom_con")
