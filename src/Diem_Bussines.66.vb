@@ -89,7 +89,7 @@ Partial Public Class Diem_Bussines
         i = 0
         Do While i <= dtNhomTPCha.Rows.Count - 1
             Dim dr_nhom_con() As DataRow = dtTPDuocChon.Select("Nhom=" & dtNhomTPCha.Rows(i).Item("Nhom") & " AND Nhom_thanh_phan=" & dtNhomTPCha.Rows(i).Item("Nhom_thanh_phan") & " AND Nhom_tp_con=" & dtNhomTPCha.Rows(i).Item("Nhom_tp_con"))
-            Dim tongDiem As Double = 0, tongHeSo As Integer = 0
+            Dim tongDiem As Double = 0, tongHeSo As Double = 0
             If dr_nhom_con.Length > 0 Then
                 For k As Integer = 0 To dr_nhom_con.Length - 1
                     tongDiem += (dr_nhom_con(k).Item("Diem") * dr_nhom_con(k).Item("He_so_tp_con"))
@@ -113,7 +113,7 @@ Partial Public Class Diem_Bussines
         i = 0
         Do While i <= dtNhomTP.Rows.Count - 1
             Dim dr_nhom As DataRow() = dtNhomTPCha.Select("Nhom=" & dtNhomTP.Rows(i).Item("Nhom") & " AND Nhom_thanh_phan=" & dtNhomTP.Rows(i).Item("Nhom_thanh_phan"))
-            Dim tongDiem As Double = 0, tongHeSo As Integer = 0
+            Dim tongDiem As Double = 0, tongHeSo As Double = 0
             For k As Integer = 0 To dr_nhom.Length - 1
                 tongDiem += (dr_nhom(k).Item("Diem_nhom_con") * dr_nhom(k).Item("Tong_he_so_nhom_con"))
                 tongHeSo += dr_nhom(k).Item("Tong_he_so_nhom_con")
@@ -267,7 +267,7 @@ Partial Public Class Diem_Bussines
                             ' Each later member of the group adds its weight and weighted score to
                             ' the existing group row, and its Ty_le_nhom overwrites the stored
                             ' share, so the last member's share is the one used.
-                            dvTPNhom(0)("Tong_ty_le_nhom") += dsThanhPhanDiem(i).Ty_le
+                            dvTPNhom(0)("Tong_ty_le_nhom") += objDiem.dsDiemThanhPhan(idx).Ty_le
                             dvTPNhom(0)("Tong_diem_nhom") += objDiem.dsDiemThanhPhan(idx).Diem * objDiem.dsDiemThanhPhan(idx).Ty_le
                         Else
                             Dim R As DataRow = dtTPNhom.NewRow

@@ -137,6 +137,7 @@ Public Class DiemTinhDiemTests
         Assert.Equal(7.6, tbcbp)
         bs.Tinh_TBCHP_NhomTPConV2(an, 1, 1, NH, bs.TELVILIOThanhPhanDiem, 0, tbcbp)
         Assert.Equal(7.6, tbcbp)
+        Assert.Equal(7.6, bs.Tinh_TBCBP_NhomTPCon(an, 1, 1, NH, bs.TELVILIOThanhPhanDiem, 0))
     End Sub
 
     <Fact>
