@@ -115,7 +115,7 @@ Partial Public Class Diem_Bussines
                         dv.RowFilter = "Nhom=" & objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(index).Nhom.ToString
                         If dv.Count = 1 Then
                             dv.Item(0)("Ty_le_nhom") = objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(index).Ty_le_nhom
-                            dv.Item(0)("Tong_ty_le_nhom") = dv.Item(0)("Tong_ty_le_nhom") + dsThanhPhanDiem.TELVILIOThanhPhanDiem(index).Ty_le
+                            dv.Item(0)("Tong_ty_le_nhom") = dv.Item(0)("Tong_ty_le_nhom") + objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(index).Ty_le
                             dv.Item(0)("Tong_diem_nhom") = dv.Item(0)("Tong_diem_nhom") + objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(index).Diem * objDiem.dsDiemThanhPhan.TELVILIODiemThanhPhan(index).Ty_le
                         Else
                             row = dt.NewRow
