@@ -171,8 +171,7 @@ Partial Public Class Diem_Bussines
                 dataTable_add.Columns.Add("Diem10", GetType(Double))
                 dataTable_add.Columns.Add("So_tc", GetType(Double))
 
-                ' Per-student accumulators restart here. The _Ky and _Ky_Truoc values are set
-                ' inside the term loop instead.
+                ' Per-student accumulators restart here, the _Ky and _Ky_Truoc values too.
                 TBCTL = 0
                 TBCHT = 0
                 TBCTL10 = 0
@@ -195,6 +194,19 @@ Partial Public Class Diem_Bussines
                 ID_dt = 0
                 So_tin_chi_No = 0
                 Xet_DiemF = False
+                So_tin_chi_No_Ky = 0
+                So_tin_chi_HT_Ky = 0
+                So_tin_chi_TL_Ky = 0
+                TBCTL_Ky = 0
+                TBCHT_Ky = 0
+                TBCTL10_Ky = 0
+                TBCHT10_Ky = 0
+                So_tin_chi_HT_Ky_Truoc = 0
+                So_tin_chi_TL_Ky_Truoc = 0
+                TBCHT_Ky_Truoc = 0
+                TBCTL_Ky_Truoc = 0
+                TBCHT10_Ky_Truoc = 0
+                TBCTL10_Ky_Truoc = 0
 
                 ' First pass: cumulative totals over the programme's courses. A course with no
                 ' attempt (IDx < 0), or with no term returned by Hoc_ky_Nam_hoc_xet_hoc_vu_max,
@@ -325,12 +337,12 @@ Partial Public Class Diem_Bussines
                         TBCHT10_Ky_Hien_Tai += dataTable_add.DefaultView(i)("Diem10")
                         TBCHT_Ky_Hien_Tai += dataTable_add.DefaultView(i)("Diem")
                         So_tin_chi_HT_Ky_Hien_Tai += dataTable_add.DefaultView(i)("So_TC")
-                        If dataTable_add.DefaultView(i)("Diem") >= 1 Then
+                        If dataTable_add.DefaultView(i)("Diem") >= dataTable_add.DefaultView(i)("So_TC") Then
                             TBCTL_Ky_Hien_Tai += dataTable_add.DefaultView(i)("Diem")
                             TBCTL10_Ky_Hien_Tai += dataTable_add.DefaultView(i)("Diem10")
                             So_tin_chi_TL_Ky_Hien_Tai += dataTable_add.DefaultView(i)("So_TC")
                         End If
-                        If dataTable_add.DefaultView(i)("Diem") >= 0 And dataTable_add.DefaultView(i)("Diem") < 1 Then
+                        If dataTable_add.DefaultView(i)("Diem") >= 0 And dataTable_add.DefaultView(i)("Diem") < dataTable_add.DefaultView(i)("So_TC") Then
                             So_tin_chi_No_Ky_Hien_Tai += dataTable_add.DefaultView(i)("So_TC")
                         End If
                     Next
@@ -339,7 +351,7 @@ Partial Public Class Diem_Bussines
                     ' values kept for Nam_hoc come from its last row.
                     dataTable_add.DefaultView.RowFilter = "Nam_hoc='" & dataTable_ThoiGian.Rows(cntK)("Nam_hoc") & "'"
                     For j As Integer = 0 To dataTable_add.DefaultView.Count - 1
-                        If dataTable_add.DefaultView(j)("Diem") >= 0 And dataTable_add.DefaultView(j)("Diem") < 1 Then
+                        If dataTable_add.DefaultView(j)("Diem") >= 0 And dataTable_add.DefaultView(j)("Diem") < dataTable_add.DefaultView(j)("So_TC") Then
                             So_tin_chi_No_Nam_Hien_Tai += dataTable_add.DefaultView(j)("So_TC")
                         End If
                         So_tin_chi_HT_Nam_Hien_Tai += dataTable_add.DefaultView(j)("So_TC")
@@ -451,10 +463,9 @@ Partial Public Class Diem_Bussines
                 dataTableKHDT.Columns.Add("Tu_tin_chi", GetType(Double))
                 dataTableKHDT.Columns.Add("Den_tin_chi", GetType(Double))
 
-                ' tin_chi_lui is an Integer, so each step's fractional part is rounded away when
-                ' it is stored back, using banker's rounding. With a step of 32.5, year 1 covers 0
-                ' to 32.5, then tin_chi_lui becomes 32, so year 2 covers 32 to 64.5.
-                Dim tin_chi_lui As Integer = 0
+                ' tin_chi_lui keeps each step's fractional part. With a step of 32.5, year 1
+                ' covers 0 to 32.5 and year 2 covers 32.5 to 65.
+                Dim tin_chi_lui As Double = 0
                 For cntNam As Integer = 1 To ThoiGianDaoTao
                     Dim row_tk As DataRow = dataTableKHDT.NewRow
                     row_tk("Nam_thu") = cntNam
