@@ -188,6 +188,19 @@ Partial Public Class Diem_Bussines
                 SOTC_No_NAM_xet = 0
                 Id_dt = 0
                 So_tin_chi_xep_lop_no = 0
+                TBCHT_KY = 0
+                TBCTL_KY = 0
+                TBCHT10_KY = 0
+                TBCTL10_KY = 0
+                SOTCHT_KY = 0
+                SOTCTL_KY = 0
+                So_TC_No_KY = 0
+                TBCHT_KY_truoc = 0
+                TBCTL_KY_truoc = 0
+                TBCHT10_KY_truoc = 0
+                TBCTL10_KY_truoc = 0
+                SODSTCCHT_KY_truoc = 0
+                SODSTCCTL_KY_truoc = 0
 
                 ' First pass: the best result per curriculum subject up to the reviewed term. A
                 ' negative index means the student has no score record and the subject is skipped.
@@ -342,12 +355,12 @@ Partial Public Class Diem_Bussines
                         Tong_diem_TBC_tich_luy_he4 += tb_Ky.DefaultView(K)("Diem")
                         Tong_So_tin_chi_xep_lop_N2 += tb_Ky.DefaultView(K)("So_TC")
 
-                        If tb_Ky.DefaultView(K)("Diem") >= 1 Then
+                        If tb_Ky.DefaultView(K)("Diem") >= tb_Ky.DefaultView(K)("So_TC") Then
                             SODSTC_KY_TL += tb_Ky.DefaultView(K)("Diem")
                             SODSTC_KY_TL10 += tb_Ky.DefaultView(K)("Diem10")
                             Tong_So_tin_chi_tich_luy_N2 += tb_Ky.DefaultView(K)("So_TC")
                         End If
-                        If tb_Ky.DefaultView(K)("Diem") >= 0 And tb_Ky.DefaultView(K)("Diem") < 1 Then
+                        If tb_Ky.DefaultView(K)("Diem") >= 0 And tb_Ky.DefaultView(K)("Diem") < tb_Ky.DefaultView(K)("So_TC") Then
                             So_tin_tin_chi_No_Ky += tb_Ky.DefaultView(K)("So_TC")
                         End If
 
@@ -357,7 +370,7 @@ Partial Public Class Diem_Bussines
                     ' counts both terms of that year.
                     tb_Ky.DefaultView.RowFilter = "Nam_hoc='" & tb_Nam.Rows(Rwo)("Nam_hoc") & "'"
                     For K = 0 To tb_Ky.DefaultView.Count - 1
-                        If tb_Ky.DefaultView(K)("Diem") >= 0 And tb_Ky.DefaultView(K)("Diem") < 1 Then
+                        If tb_Ky.DefaultView(K)("Diem") >= 0 And tb_Ky.DefaultView(K)("Diem") < tb_Ky.DefaultView(K)("So_TC") Then
                             SODSTC_KY_HT += tb_Ky.DefaultView(K)("So_TC")
                         End If
                         SODSTC_KY_nho += tb_Ky.DefaultView(K)("So_TC")
@@ -470,7 +483,8 @@ Partial Public Class Diem_Bussines
                 Dim so_hoc_trinh_nam As Double
                 Dim Thoi_Gian_Dao_Tao As Double
                 Dim dsDiemNamTL As DataTable
-                Dim Tong_tinchi, SoKyDaoTaoNew As Integer
+                Dim Tong_tinchi As Double
+                Dim SoKyDaoTaoNew As Integer
                 Dim objDiem_DataAccess As Diem_DataAccess
                 Dim KiemTraKyLuat As KyLuat_Bussines
                 Dim sKy1 As String
