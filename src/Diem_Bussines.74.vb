@@ -164,6 +164,19 @@ Partial Public Class Diem_Bussines
             diem_so_hs10_nam_HT = 0
             ID_dt = 0
             tong_so_TC_No = 0
+            TBCHT_ky = 0
+            TBCTL_ky = 0
+            diem_so_hs10_ky = 0
+            diem_so_hs4_ky = 0
+            tong_so_TC_HT_ky = 0
+            tong_so_TC_TL_ky = 0
+            tong_so_TC_DiemF_ky = 0
+            TBCHT_ky_truoc = 0
+            TBCTL_ky_truoc = 0
+            diem_so_hs10_ky_truoc = 0
+            diem_so_hs4_ky_truoc = 0
+            tong_so_TC_HT_ky_truoc = 0
+            tong_so_TC_TL_ky_truoc = 0
             ' This is the first pass over the programme's courses and builds the cumulative sums.
             ' A negative index from Tim_idx_hoc_ky means the student has no score row for the
             ' course, which is then skipped.
@@ -285,14 +298,14 @@ Partial Public Class Diem_Bussines
                     DiemChi_TC_Tich_Luy_Ket_Chuyen += dtChiTietDiem.DefaultView.Item(j).Item("Diem10")
                     DiemChi_TC_Tich_Luy += dtChiTietDiem.DefaultView.Item(j).Item("Diem")
                     TC_DaHoc += dtChiTietDiem.DefaultView.Item(j).Item("So_TC")
-                    If dtChiTietDiem.DefaultView.Item(j).Item("Diem") >= 1 Then
+                    If dtChiTietDiem.DefaultView.Item(j).Item("Diem") >= dtChiTietDiem.DefaultView.Item(j).Item("So_TC") Then
                         DiemChi_TC_DaHoc += dtChiTietDiem.DefaultView.Item(j).Item("Diem")
                         DiemChi_TC_Tich_Luy_No += dtChiTietDiem.DefaultView.Item(j).Item("Diem10")
                         TC_TichLuy += dtChiTietDiem.DefaultView.Item(j).Item("So_TC")
                     End If
-                    ' Counts the current term's credits whose weighted points are at least 0 and
-                    ' below 1. The percentage rule later uses this count.
-                    If dtChiTietDiem.DefaultView.Item(j).Item("Diem") >= 0 And dtChiTietDiem.DefaultView.Item(j).Item("Diem") < 1 Then
+                    ' Counts the current term's credits whose score is at least 0 and below 1.
+                    ' The percentage rule later uses this count.
+                    If dtChiTietDiem.DefaultView.Item(j).Item("Diem") >= 0 And dtChiTietDiem.DefaultView.Item(j).Item("Diem") < dtChiTietDiem.DefaultView.Item(j).Item("So_TC") Then
                         TC_TL_No = TC_TL_No + dtChiTietDiem.DefaultView.Item(j).Item("So_TC")
                     End If
                 Next
