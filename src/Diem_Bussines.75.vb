@@ -121,6 +121,8 @@ Partial Public Class Diem_Bussines
             SoTCHT_Cty = 0
             TBCTL_tmp = 0
             TBCHT_Nam = 0
+            TBCHT_Cty = 0
+            TBCHT_Ky = 0 : TBCTL_Ky = 0 : SoTC = 0
             Dim NamThuHien As Integer = 0
             SoTC_No = 0
             For i As Integer = 0 To dsMonHoc.Count - 1
@@ -218,9 +220,9 @@ Partial Public Class Diem_Bussines
                     diemKySo += dtRetail.DefaultView(k)("Diem")
                     SoTCKy += dtRetail.DefaultView(k)("So_TC")
 
-                    ' Diem already holds score times credits, so this test and the TBCTL_Ky sums
-                    ' use the weighted value.
-                    If dtRetail.DefaultView(k)("Diem") >= 1 Then
+                    ' Diem already holds score times credits, so a score of at least 1 means Diem
+                    ' of at least So_TC.
+                    If dtRetail.DefaultView(k)("Diem") >= dtRetail.DefaultView(k)("So_TC") Then
                         diemKySo_Cty += dtRetail.DefaultView(k)("Diem")
                         SoTCKy_Cty += dtRetail.DefaultView(k)("So_TC")
                     End If

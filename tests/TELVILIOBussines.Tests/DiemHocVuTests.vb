@@ -295,6 +295,24 @@ Public Class DiemHocVuTests
         Assert.Equal(",1,", Cot(th, "TBCTL"))
     End Sub
     <Fact>
+    Public Sub TermReviewsOweAFailedCourseOfSeveralCredits()
+        ' Binh's 100 is F+ (0.5) on 3 credits, 1.5 weighted points: still failed, so only 101 (D on 2 credits) accumulates
+        Dim sv As DataTable = HocVu()
+        TestDb.Run("UPDATE MARK_DiemThi SET Diem_chu = 'F+', Diem_so = 0.5 WHERE ID_diem = 3")
+        For Each v In {"XetLenLop_QC913_ZalnoVan", "XetLenLop_New2023", "XetLenLop_V2021"}
+            Dim x As DataTable = CType(CallByName(New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv), v, CallType.Method, 1, NH), DataTable)
+            Assert.Equal("2:1", x.Rows(1)("So_TCTL_Ky") & ":" & x.Rows(1)("TBCTL_Ky"))
+        Next
+        Assert.Equal(1.0, New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv).XetLenLop(1, NH).Rows(1)("TBCTL_Ky"))
+    End Sub
+    <Fact>
+    Public Sub TermReviewGivesAStudentWithoutGradesNoAverage()
+        ' An (3.4) is reviewed first; Binh has no grade at all
+        Diem("1:10:100:1;2:10:101:1", "", "1:1:7:B:3;2:1:9:A:4")
+        TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, So_ky_toi_da) VALUES (5, 12)")
+        Assert.Equal("3.4,0", Cot(New Diem_Bussines("DV", 0, 1, NH, "1", 5, SinhVien(10, 11)).XetLenLop(1, NH), "TBCHT"))
+    End Sub
+    <Fact>
     Public Sub DismissalReviewSeesAFailFromAnEarlierTerm()
         ' Binh (100 F on 3 credits, 101 D on 2 in 2024-2025 term 1) reviewed in 2025-2026 term 2: only D accumulates, 1*2/2 = 1
         Dim sv As DataTable = HocVu()
