@@ -58,11 +58,10 @@ Partial Public Class Diem_Bussines
             Ky_1 = 0
             Ky_2 = 0
             For Each dr In mdtDanhSachSinhVien.Rows
-                ' Ky_1 and Ky_2 are set from the first row that yields a non-zero value. Every
-                ' later student reuses them, even one with a different ID_he, Khoa_hoc or
-                ' class.
-                If Ky_1 = 0 Then Ky_1 = Ky_thu(1, Nam_hoc, CInt(dr("ID_he")), CInt(dr("Khoa_hoc")), CStr(dr("ID_lop")))
-                If Ky_2 = 0 Then Ky_2 = Ky_thu(2, Nam_hoc, CInt(dr("ID_he")), CInt(dr("Khoa_hoc")), CStr(dr("ID_lop")))
+                ' Ky_1 and Ky_2 are worked out again for each student from that student's
+                ' ID_he, Khoa_hoc and class.
+                Ky_1 = Ky_thu(1, Nam_hoc, CInt(dr("ID_he")), CInt(dr("Khoa_hoc")), CStr(dr("ID_lop")))
+                Ky_2 = Ky_thu(2, Nam_hoc, CInt(dr("ID_he")), CInt(dr("Khoa_hoc")), CStr(dr("ID_lop")))
                 Dim So_TC_no As Double = 0
                 Dim So_mon_no As Integer = 0
                 Dim Nam_bat_dau As Integer = CInt(Left(CStr(dr("Nien_khoa")), 4))
@@ -189,12 +188,14 @@ Partial Public Class Diem_Bussines
                     ' Keeps only the requested year and the two terms found in Ky_1/Ky_2. The
                     ' sums go into TBCHT_Nam, which is declared outside the k loop.
                     dtDiem.DefaultView.RowFilter = "Nam_hoc='" & Nam_hoc & "' AND (Ky_thu= " & Ky_1 & " OR Ky_thu=" & Ky_2 & ")"
+                    If dtNam.Rows(k)("Nam_hoc").ToString() = Nam_hoc Then
                     For h As Integer = 0 To dtDiem.DefaultView.Count - 1
                         If dtDiem.DefaultView(h)("Diem_Nam").ToString() <> "" AndAlso dtDiem.DefaultView(h)("Diem_Nam") >= 0 Then
                             TBCHT_Nam = TBCHT_Nam + dtDiem.DefaultView(h)("Diem_Nam")
                             Tong_TC_Nam = Tong_TC_Nam + dtDiem.DefaultView(h)("So_TC_Nam")
                         End If
                     Next
+                    End If
                     Tong_diem_SauXNam += sumDiem
                     Tong_TC_SauXNam += sumTC
                     ' If a year has no counted credits, its TBCHT_Nam is 0 instead of a

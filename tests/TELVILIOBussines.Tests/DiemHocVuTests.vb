@@ -338,6 +338,10 @@ Public Class DiemHocVuTests
         ' year by year for An, with a year-2 course (term 3) of 6: year 2 = 6, cumulative 67/9
         TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (103, 'SINH', 'Sinh')", "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh) VALUES (5, 103, 4, 3, 2)")
         Diem("9:10:103:1", "", "9:1:6:B:3")
+        ' An took 103 (a year-2 course) this year: his 2024-2025 average stays 55/7
+        Dim tiep2 As DataTable = Nothing
+        Call New Diem_Bussines("DV", 0, 0, "", "1", 5, SinhVien(10)).XetLenLop_NC(lop, NH, tiep2, ngung, thoi)
+        Assert.Equal("10:7.86", tiep2.Rows(0)("ID_sv") & ":" & tiep2.Rows(0)("TBCHT_Nam"))
         Dim nam As DataTable = New Diem_Bussines("DV", "10", 5).TongHopDiem_TungNam_NC("10", "2024-2028")
         Assert.Equal("2024-2025:7.86:7.86,2025-2026:6:7.44", String.Join(",", nam.Rows.Cast(Of DataRow).Select(Function(r) r("Nam_hoc") & ":" & r("TBCHT_Nam") & ":" & r("TBCHT_SauXNam"))))
         ' rule table: a year below 3.5 dismisses, [3.5, 5) suspends, cumulative after year 2 below 4 dismisses
