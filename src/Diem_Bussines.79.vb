@@ -204,7 +204,7 @@ Partial Public Class Diem_Bussines
                     TBC_tl = Math.Round(TBCTL / So_tin_chi_tich_luy + 0.000001, LamTron_Diem_TongHop)
                     ' So_tin_chi_hoc_ky includes every credit counted in So_tin_chi_tich_luy,
                     ' so it is non-zero here.
-                    TBCHT = Math.Round(TBCTL / So_tin_chi_hoc_ky + 0.000001, LamTron_Diem_TongHop)
+                    TBCHT = Math.Round(TBCHT_Ky / So_tin_chi_hoc_ky + 0.000001, LamTron_Diem_TongHop)
                     If NamXet_TBCHT_Active = True AndAlso TBCHT < NamXet_TBCHT Then
                         If Ly_do.Trim <> "" Then
                             Ly_do = Ly_do & ", Năm xét có TBCHT là " & TBCHT & "< " & NamXet_TBCHT.ToString
