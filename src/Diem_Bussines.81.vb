@@ -331,7 +331,7 @@ Partial Public Class Diem_Bussines
         Next
         ' A student is kept only when all five conditions hold. STT, Xep_hang details and the
         ' approval columns are not filled in by this method.
-        dtKetQua.DefaultView.RowFilter = "TBCHT>=" & TBCTL & " AND So_mon_no=0 AND So_tin_chi>=" & So_tin_chi_TL & " AND No_mon_thuc_tap_TN='' AND Ly_do=''"
+        dtKetQua.DefaultView.RowFilter = "TBCHT>=" & TBCTL.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND So_mon_no=0 AND So_tin_chi>=" & So_tin_chi_TL.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND No_mon_thuc_tap_TN='' AND Ly_do=''"
         ' ToTable returns a new table holding only the filtered rows.
         Return dtKetQua.DefaultView.ToTable
     End Function

@@ -390,6 +390,21 @@ Public Class DiemHocVuTests
     End Sub
 
     <Fact>
+    Public Sub ThesisEligibilityUnderADecimalCommaCulture()
+        Dim cu As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("vi-VN")
+        Try
+            Dim rl As DataTable = Nothing
+            Dim sv As DataTable = TotNghiep(rl)
+            Dim Mo = Function() New Diem_Bussines("DV", 0, 0, "", "1", 5, sv)
+            ' fractional thresholds: An 3.29 (7.57), Binh 3.5 (5.43)
+            Assert.Equal("10", Cot(Mo().XetLuanVan(2.5, 5), "ID_sv"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cu
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GraduationExamAndDebtSummary()
         Dim rl As DataTable = Nothing
         Dim sv As DataTable = TotNghiep(rl)
