@@ -7,7 +7,7 @@ Partial Public Class Diem_Bussines
 
     ''' <summary>
     ''' TBCTL is passed ByVal, so the bonus added to it below changes only the local copy. The
-    ''' final row filter uses whatever value TBCTL holds after the loop ends.
+    ''' final row filter uses the value TBCTL had on entry.
     ''' </summary>
     Public Function XetNhanDoAn_TotNghiep(ByVal TBCTL As Double, ByVal So_tin_chi_TL As Double, ByVal So_mon_no_tl As Integer, ByVal dtRL As DataTable) As DataTable
         Dim dt As New DataTable, ID_mon As Integer, r As DataRow
@@ -18,6 +18,7 @@ Partial Public Class Diem_Bussines
         Dim diem_thuong As Double = 0, xep_loai_RL As String = "", id_xep_loai_rl As Integer = 0
         Dim No_mon_thuc_tap_TN As String = ""
         Dim da As New DanhSachXetTotNghiep_DataAccess
+        Dim TBCTL_goc As Double = TBCTL
         ' The copy keeps every student row and column. The computed columns and one "M" column
         ' per course are added to it.
         dt = mdtDanhSachSinhVien.Copy 'Tạo mới cấu trúc bảng kết quả từ cấu trúc bảng add sv và thêm cột cho môn học
@@ -498,9 +499,9 @@ Partial Public Class Diem_Bussines
         Next
         ' A student is returned only if every condition holds. An empty Ly_do is required, so
         ' any reason recorded above excludes the student. TBCTL and So_tin_chi_TL are
-        ' concatenated into the expression using the current culture, so they must print with
+        ' concatenated into the expression using the invariant culture, so they print with
         ' a dot as the decimal separator. A DBNull TBCHT never satisfies the comparison.
-        dt.DefaultView.RowFilter = "TBCHT>=" & TBCTL & " AND So_tin_chi>=" & So_tin_chi_TL & " AND So_mon_no_mon_do_an=0 AND So_mon_no <= " & So_mon_no_tl & " AND No_mon_thuc_tap_TN=''" & " AND Ly_do=''"
+        dt.DefaultView.RowFilter = "TBCHT>=" & TBCTL_goc.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND So_tin_chi>=" & So_tin_chi_TL.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND So_mon_no_mon_do_an=0 AND So_mon_no <= " & So_mon_no_tl & " AND No_mon_thuc_tap_TN=''" & " AND Ly_do=''"
         ' ToTable returns a new table holding only the rows that pass the filter.
         Return dt.DefaultView.ToTable
     End Function

@@ -387,6 +387,9 @@ Public Class DiemHocVuTests
         Dim ct As DataView = Mo().ChuyenThi_LuanVan("11").DefaultView
         Assert.Equal("11:3.5:1:4", ct(0)("ID_sv") & ":" & ct(0)("TBCHT") & ":" & ct(0)("So_mon_no") & ":" & ct(0)("So_hoc_trinh"))
         Assert.Equal(1, ct.Count)
+        ' a bonus lifts its own student's average, not the threshold for the others
+        rl.Rows(0)("Diem_thuong") = 0.3
+        Assert.Equal("10,11", Cot(Mo().XetNhanDoAn_TotNghiep(3.3, 5, 1, rl), "ID_sv"))
     End Sub
 
     <Fact>
@@ -399,6 +402,7 @@ Public Class DiemHocVuTests
             Dim Mo = Function() New Diem_Bussines("DV", 0, 0, "", "1", 5, sv)
             ' fractional thresholds: An 3.29 (7.57), Binh 3.5 (5.43)
             Assert.Equal("10", Cot(Mo().XetLuanVan(2.5, 5), "ID_sv"))
+            Assert.Equal("10,11", Cot(Mo().XetNhanDoAn_TotNghiep(2.5, 5, 1, rl), "ID_sv"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cu
         End Try
