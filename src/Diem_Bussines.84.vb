@@ -389,7 +389,7 @@ Partial Public Class Diem_Bussines
         Next
         ' A row is returned only if all of these hold. Any text in Ly_do excludes the student, so
         ' students whose Ly_do was set to "Chưa có điểm TBCHT" never pass.
-        dtDanhSachTotNghiep_tam.DefaultView.RowFilter = "TBCHT10>=" & TBCTL & " AND So_mon_no<= " & So_mon_no_tl & " AND So_mon_no_mon_do_an=0" & " AND So_tin_chi>=" & So_tin_chi_TL & " AND No_mon_thuc_tap_TN=''" & " AND Ly_do=''"
+        dtDanhSachTotNghiep_tam.DefaultView.RowFilter = "TBCHT10>=" & TBCTL.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND So_mon_no<= " & So_mon_no_tl & " AND So_mon_no_mon_do_an=0" & " AND So_tin_chi>=" & So_tin_chi_TL.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND No_mon_thuc_tap_TN=''" & " AND Ly_do=''"
         Return dtDanhSachTotNghiep_tam.DefaultView.ToTable
     End Function
 

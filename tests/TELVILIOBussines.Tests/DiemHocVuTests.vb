@@ -403,6 +403,7 @@ Public Class DiemHocVuTests
             ' fractional thresholds: An 3.29 (7.57), Binh 3.5 (5.43)
             Assert.Equal("10", Cot(Mo().XetLuanVan(2.5, 5), "ID_sv"))
             Assert.Equal("10,11", Cot(Mo().XetNhanDoAn_TotNghiep(2.5, 5, 1, rl), "ID_sv"))
+            Assert.Equal("10", Cot(Mo().XetNhanDoAn_TotNghiep_NC(5.5, 5, 1, rl), "ID_sv"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cu
         End Try
