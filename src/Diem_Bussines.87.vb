@@ -316,7 +316,8 @@ Partial Public Class Diem_Bussines
 
             ' The whole result is gated on Tong_HT_4 rather than Tong_so_HT1. With no course
             ' holding TBCMH >= 0, the failure counts and credits are reset to 0 even when
-            ' missing required courses were found above. Ly_do keeps the text built earlier.
+            ' missing required courses were found above. Ly_do keeps the text built earlier and
+            ' notes that there is no average yet.
             If Tong_HT_4 > 0 Then
                 If Tong_so_HT1 > 0 Then
                     ' The 4-scale average only includes courses with Diem_so >= 1, so it can
@@ -353,6 +354,7 @@ Partial Public Class Diem_Bussines
                 Else
                     sMonNo_TT = sMonNo_TT + "- Chưa có điểm TBCHT"
                 End If
+                drKQ("Ly_do") = If(drKQ("Ly_do").ToString = "", sMonNo_TT, "Môn nợ: " + sMonNo_TT)
             End If
 
 

@@ -425,6 +425,9 @@ Public Class DiemHocVuTests
         Dim nc As DataTable = Mo().TongHop_XetThiNoThiTotNghiep_NC()
         Assert.Equal("|Môn nợ: TOAN - Toan(2)|Môn nợ: HOA-Hoa", String.Join("|", nc.Rows.Cast(Of DataRow).Select(Function(r) r("Ly_do"))))
         Assert.Equal("7,2,9", Cot(nc, "M100"))
+        ' without marks Chi has no average yet
+        TestDb.Run("DELETE FROM MARK_Diem WHERE ID_sv = 12")
+        Assert.Equal("Môn nợ: TOAN-Toan" & vbCrLf & "LY-Ly" & vbCrLf & "HOA-Hoa- Chưa có điểm TBCHT", Mo().TongHop_XetThiNoThiTotNghiep_NC().Rows(2)("Ly_do"))
     End Sub
     <Fact>
     Public Sub DropsSurplusElectiveScores()
