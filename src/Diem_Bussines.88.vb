@@ -85,8 +85,10 @@ Partial Public Class Diem_Bussines
                     ' This is a weighted mean of the component scores: 6 at weight 30 and 8 at
                     ' weight 70 give (180+560)/100 = 7.4. Rounding to 2 places happens before the
                     ' comparison with MucDiem_Tran.
-                    diemmh += CType(arrDiem(j), TELVILIODiem).dsDiemThanhPhan.Diem * CType(arrDiem(j), TELVILIODiem).dsDiemThanhPhan.Ty_le
-                    total_tp += CType(arrDiem(j), TELVILIODiem).dsDiemThanhPhan.Ty_le
+                    For k As Integer = 0 To CType(arrDiem(j), TELVILIODiem).dsDiemThanhPhan.Count - 1
+                        diemmh += CType(arrDiem(j), TELVILIODiem).dsDiemThanhPhan.TELVILIODiemThanhPhan(k).Diem * CType(arrDiem(j), TELVILIODiem).dsDiemThanhPhan.TELVILIODiemThanhPhan(k).Ty_le
+                        total_tp += CType(arrDiem(j), TELVILIODiem).dsDiemThanhPhan.TELVILIODiemThanhPhan(k).Ty_le
+                    Next
                     ' When several records match, the semester and year come from the last one in
                     ' arrDiem.
                     hocky = CType(arrDiem(j), TELVILIODiem).Hoc_ky

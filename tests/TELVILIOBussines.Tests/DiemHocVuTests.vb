@@ -78,6 +78,8 @@ Public Class DiemHocVuTests
         Dim tc As New Diem_Bussines("DV", 1, NH, 100, 0, 0, SinhVien(10, 11, 12))
         Dim tran As DataTable = tc.DanhSachKhongDuDieuKienDuThi(100, 5)
         Assert.Equal("12:Do điểm kiểm tra 2.25", String.Join(",", tran.Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ly_do"))))
+        ' the class sheet holds one record a student with its components: the same list
+        Assert.Equal("12:Do điểm kiểm tra 2.25", String.Join(",", d.DanhSachKhongDuDieuKienDuThi(100, 5).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ly_do"))))
         ' fees owed in the term (NHP), and absentees of the exam
         TestDb.Run("INSERT INTO BSKT_DangKyMon (ID_sv, ID_mon, ID_lop_tc, Hoc_ky, Nam_hoc, Ky_dang_ky, So_tin_chi, No_hoc_phi) VALUES (11, 100, 0, 1, '2024-2025', 0, 3, 1), (12, 100, 0, 1, '2024-2025', 0, 3, 0)",
                    "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Ghi_chu, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES (3, 1, 'K', 1, '2024-2025', 0)")
