@@ -401,9 +401,9 @@ Partial Public Class Diem_Bussines
                                 End If
                             Else
                                 ' This filter compares the score's own term with the planned
-                                ' term, not with the requested Hoc_ky and Nam_hoc. The
-                                ' certificate filter further down checks all three.
-                                If aDiem.Hoc_ky = HK1 And aDiem.Nam_hoc = NK1 Then
+                                ' term and with the requested Hoc_ky and Nam_hoc, as the
+                                ' certificate filter further down does.
+                                If aDiem.Hoc_ky = Hoc_ky And Hoc_ky = HK1 And aDiem.Nam_hoc = Nam_hoc And Nam_hoc = NK1 Then
                                     tichDiem += DiemHe4 * dsMonHoc(i).So_hoc_trinh
                                     tong_he_so += dsMonHoc(i).So_hoc_trinh
                                     tichDiem_thangdiem_10 += DiemThap_thangdiem_10 * dsMonHoc(i).So_hoc_trinh

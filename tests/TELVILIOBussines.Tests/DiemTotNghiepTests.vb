@@ -360,6 +360,8 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal("4:3.5", Cot(dt, "M5", "M8").Split(","c)(0))
         Assert.Equal(Cot(dt, "ID_sv", "TBCHT", "Xep_loai"), Cot(Lop(1, "2024-2025").TongHopDiemHocKy_XetHocBong_PRIRIZA(1, 1, True, False, 1, "2024-2025", True, False), "ID_sv", "TBCHT", "Xep_loai"))
         Assert.Equal(",1", Cot(Lop(1, "2024-2025").TongHopDiemHocKy_XetHocBong_KhongChinQuy(1, 1, True, False, 1, "2024-2025", True, False), "So_mon_duoi_C"))
+        ' with the whole programme loaded, term 2 weighs only its own LY (B+ 3.5 for An), not TOAN taken on schedule in term 1
+        Assert.Equal("10:3.5", Cot(Lop().TongHopDiemHocKy_XetHocBong_KhongChinQuy(1, 1, True, False, 2, "2024-2025", True, False), "ID_sv", "TBCHT").Split(","c)(0))
         Assert.Equal("True,False", Cot(Lop(1, "2024-2025").TongHopDiemHocKy_XetHocBong_Old(1, 1, True, False, 1, "2024-2025", True), "Dat_tien_do"))
     End Sub
 End Class
