@@ -294,10 +294,16 @@ Partial Public Class Diem_Bussines
         For di As Integer = 0 To dt.Rows.Count - 1
             If dt.Rows(di)(Field_SBD).ToString() = "" Then
             Else
-                ' The candidate number is inserted unquoted, so it is compared as a number, and
-                ' only the first matching student is used. The filter stays set on dt_thi's
-                ' default view after this method returns.
-                dt_thi.DefaultView.RowFilter = "So_bao_danh=" & dt.Rows(di)(Field_SBD)
+                ' A numeric candidate number is inserted unquoted, so it is compared as a number;
+                ' any other is compared as text. Only the first matching student is used. The
+                ' filter stays set on dt_thi's default view after this method returns.
+                Dim sbd As String = dt.Rows(di)(Field_SBD).ToString()
+                Dim sbdSo As Double
+                If Double.TryParse(sbd, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, sbdSo) Then
+                    dt_thi.DefaultView.RowFilter = "So_bao_danh=" & sbd
+                Else
+                    dt_thi.DefaultView.RowFilter = "Convert(So_bao_danh, 'System.String')='" & Replace(sbd, "'", "''") & "'"
+                End If
                 If dt_thi.DefaultView.Count > 0 Then
                     dt.Rows(di)("Ma_sv_sbd") = dt_thi.DefaultView(0)("Ma_sv")
                     dt.Rows(di)("ID_dt_sbd") = dt_thi.DefaultView(0)("ID_dt")

@@ -349,7 +349,7 @@ Public Class DiemTests
         phong.Rows.Add(101, "SV11", "5", "11", "Binh", "K60A")
         Dim sheet As New DataTable
         sheet.Columns.Add("SBD") : sheet.Columns.Add("Diem")
-        sheet.Rows.Add("101", "6") : sheet.Rows.Add("999", "6")
+        sheet.Rows.Add("101", "6") : sheet.Rows.Add("999", "6") : sheet.Rows.Add("A7", "6")
         d.CapNhat_ESSdata_Diem_SBD(phong, sheet, "DV", "1", NH, 1, 100, "SBD", "Diem", tonTai, moiTonTai, sai, moiChuan)
         Assert.Equal("SV11:2:Dữ liệu điểm trong CSDL", Dong(tonTai))
         Assert.Equal("SV11:6:Dữ liệu điểm đã có trong CSDL", Dong(moiTonTai))
