@@ -237,10 +237,12 @@ Partial Public Class Diem_Bussines
                 ' component with a blank Diem still counts in TyLe, so it takes weight from
                 ' the exam and adds nothing.
                 Diem += TELVILIODiemThi * (100 - TyLe)
-                ' When the weighted sum is 0, TBCMH is not assigned and keeps the value the
-                ' caller passed in.
+                ' When the weighted sum is 0, TBCMH is set to 0 rather than keeping the value
+                ' the caller passed in.
                 If Diem > 0 Then
                     TBCMH = Round(Diem / 100, 2)
+                Else
+                    TBCMH = 0
                 End If
             Else
                 ' With no stored components, or no ID_diem, the exam score alone is the

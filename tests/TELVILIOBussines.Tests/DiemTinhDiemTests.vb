@@ -156,6 +156,11 @@ Public Class DiemTinhDiemTests
         bs.TinhTBCMH_DiemChu(0, 8.456, tbcmh, chu)
         Assert.Equal(8.46, tbcmh)
         Assert.Equal("B", chu)
+        ' components and exam all 0: the average is 0, not the value left from the call before
+        TestDb.Run("INSERT INTO MARK_DiemThanhPhan (ID_diem, ID_thanh_phan, Diem, Lan_thi, Hoc_ky, Nam_hoc, Ky_phu) VALUES (103, 1, 0, 1, 1, '" & NH & "', 0), (103, 2, 0, 1, 1, '" & NH & "', 0)")
+        bs.TinhTBCMH_DiemChu(103, 0, tbcmh, chu)
+        Assert.Equal(0.0, tbcmh)
+        Assert.Equal("F", chu)
     End Sub
 
     <Fact>
