@@ -54,7 +54,7 @@ Partial Public Class Diem_Bussines
                         If So_lan_thi_lai = 1 Then
 
                         Else
-                            If diem.Thi_lai_duoi_5_SauLan1(Hoc_ky, Nam_hoc, 2, 0) Or (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(Idx).Khong_tinh_TBCHT And diem.Thi_lai_monchungchi_SauLan1(diem.Hoc_ky, diem.Nam_hoc, 2, 0)) Then
+                            If diem.Thi_lai_duoi_5_SauLan1(Hoc_ky, Nam_hoc, 2, 0) Or (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(Idx).Khong_tinh_TBCHT And diem.Thi_lai_monchungchi_SauLan1(Hoc_ky, Nam_hoc, 2, 0)) Then
                                 ' Find only works on the view's sort key, so Sort must be set
                                 ' before each Find. The view picks up rows added earlier, and Find
                                 ' returns -1 when the subject is absent. This keeps one row per
@@ -187,7 +187,7 @@ Partial Public Class Diem_Bussines
                         If So_lan_thi_lai = 1 Then
 
                         Else
-                            If diem.Thi_lai_duoi_5_SauLan1(Hoc_ky, Nam_hoc, 2, 0) Or (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(Idx).Khong_tinh_TBCHT And diem.Thi_lai_monchungchi_SauLan1(diem.Hoc_ky, diem.Nam_hoc, 2, 0)) Then
+                            If diem.Thi_lai_duoi_5_SauLan1(Hoc_ky, Nam_hoc, 2, 0) Or (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(Idx).Khong_tinh_TBCHT And diem.Thi_lai_monchungchi_SauLan1(Hoc_ky, Nam_hoc, 2, 0)) Then
                                 ' Sort before Find; the -1 result is what keeps each subject to a
                                 ' single row.
                                 dt.DefaultView.Sort = "ID_mon"

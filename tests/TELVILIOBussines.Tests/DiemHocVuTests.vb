@@ -138,6 +138,11 @@ Public Class DiemHocVuTests
         Dim c As New Diem_Bussines("DV", 1, NH, 100, "1", sv)
         Assert.Equal("10", Cot(c.TongHopDiemThiLai_ThieuDiem_SinhVien(100, False, 0, 1, NH), "ID_sv"))
         Assert.Equal("10,11", Cot(c.TongHopDiemThiLai_ThieuDiem_SinhVien(100, True, 0, 1, NH), "ID_sv"))
+        ' annual system, 101 as a certificate subject: its term-1 results are no retake of term 2
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Khong_tinh_TBCHT = 1 WHERE ID_mon = 101")
+        Dim cc As New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv)
+        Assert.Equal("", Mon(cc.TongHopDiemThiLai_NienChe(0, 2, NH)))
+        Assert.Equal("", Mon(cc.TongHopDiemThiLai_NienChe_ToanKhoa(0, 2, NH)))
     End Sub
     <Fact>
     Public Sub SecondProgrammeEligibilityAndCarriedGrades()
