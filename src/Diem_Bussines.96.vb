@@ -152,10 +152,10 @@ Partial Public Class Diem_Bussines
                         Else
                             dt_HienThi.Rows(Count)("SL" & dt_XepLoai.Rows(Count_XepLoai)("ID_xep_loai").ToString()) = 0
                         End If
-                        If dt_HienThi.Rows(Count)("So_sv_khoa").ToString <> "" AndAlso dt_HienThi.Rows(Count)("So_sv_khoa") >= 0 Then
+                        If dt_HienThi.Rows(Count)("So_sv_khoa").ToString <> "" AndAlso dt_HienThi.Rows(Count)("So_sv_khoa") > 0 Then
                             ' The ratio is So_sv over the faculty total So_sv_khoa, rounded to 4
                             ' places. For example, 12 of 80 gives 0.15.
-                            dt_HienThi.Rows(Count)("PT" & dt_XepLoai.Rows(Count_XepLoai)("ID_xep_loai").ToString()) = Math.Round(dt_data.DefaultView.Item(0)("So_sv") / dt_HienThi.Rows(Count)("So_sv_khoa"), 4)
+                            dt_HienThi.Rows(Count)("PT" & dt_XepLoai.Rows(Count_XepLoai)("ID_xep_loai").ToString()) = Math.Round(CDbl(dt_HienThi.Rows(Count)("SL" & dt_XepLoai.Rows(Count_XepLoai)("ID_xep_loai").ToString())) / dt_HienThi.Rows(Count)("So_sv_khoa"), 4)
                         Else
                             dt_HienThi.Rows(Count)("PT" & dt_XepLoai.Rows(Count_XepLoai)("ID_xep_loai").ToString()) = 0
                         End If
