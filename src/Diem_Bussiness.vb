@@ -371,9 +371,9 @@ Partial Public Class Diem_Bussines
                             End If
                         End If
 
-                        ' This check has no Active flag. With So_diem_kiem_tra_khong_dat at 0,
-                        ' every student matches, since 0 >= 0.
-                        If So_bai_kiem_tra_khong_dat >= So_diem_kiem_tra_khong_dat Then
+                        ' This check has no Active flag. A So_diem_kiem_tra_khong_dat of 0 or
+                        ' less turns it off.
+                        If So_diem_kiem_tra_khong_dat > 0 AndAlso So_bai_kiem_tra_khong_dat >= So_diem_kiem_tra_khong_dat Then
                             If ly_do = "" Then
                                 ly_do = " Có " & So_bai_kiem_tra_khong_dat & " bài KT không đạt phải HL"
                             Else
@@ -386,7 +386,7 @@ Partial Public Class Diem_Bussines
                             End If
                         End If
 
-                        If Diem_TBCKiemTra_ThanhPhan_Dat_Active AndAlso tbcbp < Diem_TBCKiemTra_ThanhPhan_Dat Then
+                        If Diem_TBCKiemTra_ThanhPhan_Dat_Active AndAlso tbcbp >= 0 AndAlso tbcbp < Diem_TBCKiemTra_ThanhPhan_Dat Then
                             If ly_do = "" Then
                                 ly_do = "Điểm TBCBP không đạt"
                             Else

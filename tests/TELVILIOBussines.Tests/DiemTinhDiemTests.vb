@@ -339,10 +339,13 @@ Public Class DiemTinhDiemTests
 
     <Fact>
     Public Sub ComponentSheetForAResitAttempt()
+        ThamSo("So_diem_kiem_tra_khong_dat", "0")
         Dim dt = Lop().DanhSachDiemThanhPhanLanThi(5, 2, 1, NH, False, 0)
         Assert.Equal("12", Ids(dt))
         Assert.Equal(8.5, dt.Rows(0)("Nhom2"))
         Assert.Equal("Tám, năm", dt.Rows(0)("Diem_chu_nhom2"))
         Assert.Equal("8.9", dt.Rows(0)("TBCBP"))
+        ' a failed-test count of 0 gives no repeat reason
+        Assert.Equal("", dt.Rows(0)("Ly_do"))
     End Sub
 End Class
