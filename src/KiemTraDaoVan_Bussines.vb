@@ -46,10 +46,10 @@ Public Class KiemTraDaoVan_Bussines
                 Ten_de_tai = Replace(Ten_de_tai, "'", "")
 
                 ' Each entry is removed as a substring, even inside longer words, and the title is
-                ' lowercased here. Entries are not trimmed, so "a, b" removes " b" with its space.
+                ' lowercased here. Entries are trimmed, so "a, b" removes "b" and not " b".
                 Dim Arr_tu_khong_lien_quan() As String = Tu_khong_lien_quan.Split(",")
                 For index_klq As Integer = 0 To Arr_tu_khong_lien_quan.Length - 1
-                    Ten_de_tai = Replace(Ten_de_tai.ToLower, Arr_tu_khong_lien_quan(index_klq), "")
+                    Ten_de_tai = Replace(Ten_de_tai.ToLower, Arr_tu_khong_lien_quan(index_klq).Trim.ToLower, "")
                 Next
                 Dim arrTukhongLQ() As String = Tu_lien_quan.Split(",")
 
@@ -61,7 +61,7 @@ Public Class KiemTraDaoVan_Bussines
                 If arrTukhongLQ.Length > 0 And Tu_lien_quan <> "" Then
                     IsLienQuan = False
                     For index_u As Integer = 0 To arrTukhongLQ.Length - 1
-                        If Ten_de_tai.ToLower.Contains(arrTukhongLQ(index_u).ToString) Then
+                        If Ten_de_tai.ToLower.Contains(arrTukhongLQ(index_u).ToString.Trim.ToLower) Then
                             IsLienQuan = True
                         End If
                     Next
@@ -117,7 +117,6 @@ Public Class KiemTraDaoVan_Bussines
                                 Format_CacVungGiongNhau.Tu_giong_nhau = num_count
                                 Arr_Return.Add(Format_CacVungGiongNhau)
                                 index_Name = 0
-                                indexTenDeTai = indexTenDeTai - 1
                                 IsStart = False
                                 num_count = 0
                                 Exit For

@@ -22,6 +22,10 @@ Public Class KiemTraDaoVanTests
         Assert.Equal("Xay dung " & Mo & "he thong quan ly</a>|4|57|7", Dong(dt.Rows(0)))
         Assert.Equal(Mo & "Quan ly</a> thu vien|2|29|7", Dong(dt.Rows(1)))
         Assert.Equal("Ung dung di dong|0|0|7", Dong(dt.Rows(2)))
+        ' unrelated words listed with spaces are left out without moving the highlight
+        Assert.Equal("Xay dung " & Mo & "he thong quan ly</a>|4|57|7", Dong(New KiemTraDaoVan_Bussines().KiemTraDaoVan("He thong quan ly ky tuc xa", 2, DeTai("Xay dung he thong quan ly"), "", "xay, dung").Rows(0)))
+        ' a run of single words ending the title
+        Assert.Equal("He thong " & Mo & "quan ly</a>|2|100|2", Dong(New KiemTraDaoVan_Bussines().KiemTraDaoVan("quan ly", 1, DeTai("He thong quan ly"), "", "").Rows(0)))
     End Sub
 
     <Fact>
@@ -29,6 +33,8 @@ Public Class KiemTraDaoVanTests
         Dim dt = New KiemTraDaoVan_Bussines().KiemTraDaoVan("He thong quan ly ky tuc xa", 2, DeTai("Xay dung he thong quan ly", "Quan ly thu vien"), "thong", "")
         Assert.Equal("4", dt.Rows(0)("So_tu"))
         Assert.Equal("Quan ly thu vien|0|0|7", Dong(dt.Rows(1)))
+        ' related words in capitals and after a space
+        Assert.Equal("4", New KiemTraDaoVan_Bussines().KiemTraDaoVan("He thong quan ly ky tuc xa", 2, DeTai("Xay dung he thong quan ly"), "vien, Thong", "").Rows(0)("So_tu"))
     End Sub
 
     <Fact>
