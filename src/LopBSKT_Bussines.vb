@@ -30,7 +30,7 @@ Public Class LopBSKT_Bussines
                         sv.So_sv_min = "0" + .Rows(iRow)("So_sv_min").ToString
                         sv.So_sv_max = "0" + .Rows(iRow)("So_sv_max").ToString
                         ' A non-numeric So_tin_chi is stored as 0 credits.
-                        sv.So_hoc_trinh = IIf(IsNumeric(.Rows(iRow)("So_tin_chi")), Convert.ToDouble(.Rows(iRow)("So_tin_chi")), 0)
+                        sv.So_hoc_trinh = If(IsNumeric(.Rows(iRow)("So_tin_chi")), Convert.ToDouble(.Rows(iRow)("So_tin_chi")), 0)
                         ' A blank So_tiet_tuan is stored as 0 rather than being converted.
                         If .Rows(iRow)("So_tiet_tuan").ToString.Trim <> "" Then
                             sv.So_tiet_tuan = .Rows(iRow)("So_tiet_tuan")
@@ -65,7 +65,7 @@ Public Class LopBSKT_Bussines
                         'Thêm Thông tin từ form Lập KHH-TKB
                         sv.ID_chuyen_nganhs = .Rows(iRow)("ID_chuyen_nganhs").ToString
                         sv.ID_mon = IIf(IsNumeric(.Rows(iRow)("ID_mon")), .Rows(iRow)("ID_mon"), 0)
-                        sv.He_so = IIf(IsNumeric(.Rows(iRow)("He_so")), Convert.ToDouble(.Rows(iRow)("He_so")), 0)
+                        sv.He_so = If(IsNumeric(.Rows(iRow)("He_so")), Convert.ToDouble(.Rows(iRow)("He_so")), 0)
 
                         ' Si_so is read only when the result set has that column.
                         If .Columns.Contains("Si_so") Then
@@ -80,6 +80,7 @@ Public Class LopBSKT_Bussines
             End With
         Catch ex As Exception
             Dim sMess As String = ex.Message
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -469,8 +470,7 @@ Public Class LopBSKT_Bussines
                 Return dt
             End With
         Catch ex As Exception
-            ' Errors are rethrown to the caller rather than being swallowed as in the
-            ' constructor.
+            ' Errors are rethrown to the caller, as in the constructor.
             Throw (ex)
         End Try
     End Function

@@ -187,6 +187,11 @@ Public Class LopBSKTTests
         Assert.Equal(13, bu.Tim_ID_lop("GT (N01)"))
         Assert.Equal("CTDL (N01.TH01)", bu.Tim_Ten_lop(12))
         Assert.Equal(0, New LopBSKT_Bussines(6).Count)
+        ' a subject with no credits or coefficient stored loads with 0
+        TestDb.Run("UPDATE BSKT_Mon SET So_tin_chi = NULL, He_so = NULL WHERE ID_mon_bskt = 2")
+        bu = New LopBSKT_Bussines(5)
+        Assert.Equal(3, bu.Count)
+        Assert.Equal("0|0|1", bu(2).So_hoc_trinh & "|" & bu(2).He_so & "|" & bu(0).So_nhom)
     End Sub
 
     <Fact>
