@@ -722,10 +722,10 @@ Public Class MonBSKT_Bussines
                     And dDenNgay1.DayOfWeek = DayOfWeek.Sunday Then
                         'Bo sung lop
                         If MyTable.Columns.Contains("T" & iTuanGoc.ToString) Then
-                            ' The scope cells are read with CInt, which throws on DBNull. A class
-                            ' whose subject had no scope entry therefore raises
-                            ' InvalidCastException as soon as one of its weeks has a term column.
-                            s_Loai_tuan = CheckKeHoachKhac(mdtKeHoachKhac, iTuanGoc, CInt(dr("ID_he")), CInt(dr("ID_khoa")), CInt(dr("Khoa_hoc")), CInt(dr("ID_nganh")), CInt(dr("ID_chuyen_nganh")))
+                            ' Empty scope cells are read as 0. A class whose subject had no scope
+                            ' entry therefore matches only the other-plan rows that apply to every
+                            ' scope.
+                            s_Loai_tuan = CheckKeHoachKhac(mdtKeHoachKhac, iTuanGoc, CInt(Val(dr("ID_he").ToString)), CInt(Val(dr("ID_khoa").ToString)), CInt(Val(dr("Khoa_hoc").ToString)), CInt(Val(dr("ID_nganh").ToString)), CInt(Val(dr("ID_chuyen_nganh").ToString)))
                             If s_Loai_tuan <> "" Then
                                 dr("T" & iTuanGoc.ToString) = s_Loai_tuan
                             Else
@@ -1108,7 +1108,7 @@ Public Class MonBSKT_Bussines
                     sukien.So_phong_th = String.Empty
                     sukien.So_tiet = Fix(sotiet / sobuoi)
                     '---KHi số tiết chưa bằng số tiết trong giai đoạn thì cộng dồn vào sự kiện cuối --'
-                    If sotiet - dathem < Fix(sotiet / sobuoi) Then
+                    If i = sobuoi Then
                         sukien.So_tiet = Fix(sotiet / sobuoi) + (sotiet - dathem)
                     End If
                     '--- Kết thúc phần thêm số tiết còn lẻ cuối giai đoạn vào sự kiện cuối Giai đoạn '--
@@ -1163,7 +1163,7 @@ Public Class MonBSKT_Bussines
                     sukien.So_phong_th = String.Empty
                     sukien.So_tiet = Fix(So_tiet_tuan / So_buoi_tuan)
                     '---KHi số tiết chưa bằng số tiết trong giai đoạn thì cộng dồn vào sự kiện cuối --'
-                    If So_tiet_tuan - dathem < Fix(So_tiet_tuan / So_buoi_tuan) Then
+                    If i = So_buoi_tuan Then
                         sukien.So_tiet = Fix(So_tiet_tuan / So_buoi_tuan) + (So_tiet_tuan - dathem)
                     End If
                     '--- Kết thúc phần thêm số tiết còn lẻ cuối giai đoạn vào sự kiện cuối Giai đoạn '--
@@ -1219,7 +1219,7 @@ Public Class MonBSKT_Bussines
                     sukien.So_phong_th = String.Empty
                     sukien.So_tiet = Fix(sotiet / sobuoi)
                     '---KHi số tiết chưa bằng số tiết trong giai đoạn thì cộng dồn vào sự kiện cuối --'
-                    If sotiet - dathem < Fix(sotiet / sobuoi) Then
+                    If i = sobuoi Then
                         sukien.So_tiet = Fix(sotiet / sobuoi) + (sotiet - dathem)
                     End If
                     '--- Kết thúc phần thêm số tiết còn lẻ cuối giai đoạn vào sự kiện cuối Giai đoạn '--
@@ -1263,7 +1263,7 @@ Public Class MonBSKT_Bussines
                     sukien.So_phong_th = String.Empty
                     sukien.So_tiet = Fix(So_tiet_tuan / So_buoi_tuan)
                     '---KHi số tiết chưa bằng số tiết trong giai đoạn thì cộng dồn vào sự kiện cuối --'
-                    If So_tiet_tuan - dathem < Fix(So_tiet_tuan / So_buoi_tuan) Then
+                    If i = So_buoi_tuan Then
                         sukien.So_tiet = Fix(So_tiet_tuan / So_buoi_tuan) + (So_tiet_tuan - dathem)
                     End If
                     '--- Kết thúc phần thêm số tiết còn lẻ cuối giai đoạn vào sự kiện cuối Giai đoạn '--
@@ -1472,23 +1472,24 @@ Public Class MonBSKT_Bussines
 
     Public Function ThemMoi_ESStkbPhamViDangKyLop(ByVal ID_lop_bskt As Integer, ByVal ID_lop As Integer) As Integer
 
-        ' An exception here is caught and dropped. The function then ends without a Return, so the
-        ' caller gets 0.
+        ' An exception here is passed on to the caller.
         Try
             Dim objDAO As New MonBSKT_DataAccess
             Return objDAO.ThemMoi_ESStkbPhamViDangKyLop(ID_lop_bskt, ID_lop)
         Catch ex As System.Exception
+            Throw (ex)
         End Try
 
     End Function
 
     Public Function CheckExist_tkbPhamViDangKyLop(ByVal ID_lop_bskt As Integer, ByVal ID_lop As Integer) As Boolean
 
-        ' On an exception the function ends without a Return, so the caller gets False.
+        ' An exception here is passed on to the caller.
         Try
             Dim objDAO As New MonBSKT_DataAccess
             Return objDAO.CheckExist_tkbPhamViDangKyLop(ID_lop_bskt, ID_lop)
         Catch ex As System.Exception
+            Throw (ex)
         End Try
 
     End Function
@@ -1499,6 +1500,7 @@ Public Class MonBSKT_Bussines
             Dim objDAO As New MonBSKT_DataAccess
             Return objDAO.Xoa_ESStkbPhamViDangKyLop(ID_lop_bskt, ID_lop)
         Catch ex As System.Exception
+            Throw (ex)
         End Try
 
     End Function
@@ -1509,6 +1511,7 @@ Public Class MonBSKT_Bussines
             Dim objDAO As New MonBSKT_DataAccess
             Return objDAO.ThemMoi_ESStkbPhamViDangKyHocPhan(ID_mon, ID_lop)
         Catch ex As System.Exception
+            Throw (ex)
         End Try
 
     End Function
@@ -1519,6 +1522,7 @@ Public Class MonBSKT_Bussines
             Dim objDAO As New MonBSKT_DataAccess
             Return objDAO.Xoa_ESStkbPhamViDangKyHocPhan(ID_Mon, ID_lop)
         Catch ex As System.Exception
+            Throw (ex)
         End Try
 
     End Function
@@ -1529,6 +1533,7 @@ Public Class MonBSKT_Bussines
             Dim objDAO As New MonBSKT_DataAccess
             Return objDAO.CheckExist_tkbPhamViDangKyHocPhan(ID_Mon, ID_lop)
         Catch ex As System.Exception
+            Throw (ex)
         End Try
 
     End Function

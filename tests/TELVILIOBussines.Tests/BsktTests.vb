@@ -320,6 +320,8 @@ Public Class MonBSKTTests
         Assert.Equal(0, bu.Tim_idx(1))
         Assert.Equal(1, bu.Tim_lop_idx("MA1", "GT"))
         Assert.Equal(1, bu.Tim_lop_tc_idx(0, 1, 11))
+        ' no registration scope: the weeks still show
+        Assert.Equal("H", bu.DanhSachLopTinChi().Rows(0)("T36"))
     End Sub
 
     <Fact>
@@ -428,6 +430,11 @@ Public Class MonBSKTTests
         Assert.Equal("4@44-47/-1/0,5@44-47/-1/0", Sessions(16))
         Assert.Equal(11, bu.SinhSuKienTuDongTuLopTinChi(11, gd.Skip(1).ToList(), 6, 2, 1, "9"))
         Assert.Equal("3@48-51/-1/0,3@48-51/-1/0", Sessions(11))
+        ' the last session takes the hours left over: 10 in 4, 8 a week in 3
+        Assert.Equal(17, bu.ThemMoi_TELVILIOLopBSKT_SinhSuKienTuDong(lop, New List(Of Giai_doan) From {New Giai_doan With {.Noi_dung = "10", .Tu_tuan = 44, .Den_tuan = 47}}))
+        Assert.Equal("2@44-47/-1/0,2@44-47/-1/0,2@44-47/-1/0,4@44-47/-1/0", Sessions(17))
+        Assert.Equal(13, bu.SinhSuKienTuDongTuLopTinChi(13, gd.Take(1).ToList(), 8, 3, 1, "9"))
+        Assert.Equal("2@44-47/-1/0,2@44-47/-1/0,4@44-47/-1/0", Sessions(13))
     End Sub
 
     <Fact>
