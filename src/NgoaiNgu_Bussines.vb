@@ -168,50 +168,50 @@ Public Class NgoaiNgu_Bussines
         End Try
     End Function
     ''' <summary>
-    ''' Any exception yields 0, so a data-layer failure looks the same as a result of 0.
+    ''' Any data-layer exception is rethrown, so a failure is distinct from a result of 0.
     ''' </summary>
     Public Function getIdDiemIelts(ByVal ID_sv As Integer, ByVal ID_mon As Integer, ByVal ID_dt As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As Integer
         Try
             Dim dao As NgoaiNgu_DataAccess = New NgoaiNgu_DataAccess()
             Return dao.getIdDiemIelts(ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc)
         Catch ex As Exception
-            Return 0
+            Throw (ex)
         End Try
 
     End Function
     ''' <summary>
-    ''' Exceptions are discarded, so the caller gets no sign of whether the row was deleted.
+    ''' Exceptions are rethrown, so the caller learns when the row was not deleted.
     ''' </summary>
     Public Sub XoaDiemIelts(ByVal ID_diem As Integer)
         Try
             Dim dao As NgoaiNgu_DataAccess = New NgoaiNgu_DataAccess()
             dao.XoaDiemIelts(ID_diem)
         Catch ex As Exception
-
+            Throw (ex)
         End Try
 
     End Sub
     ''' <summary>
-    ''' Exceptions are discarded, so the caller gets no sign of whether the update ran.
+    ''' Exceptions are rethrown, so the caller learns when the update did not run.
     ''' </summary>
     Public Sub CapNhatDiemIelts(ByVal Diem_thi As Double, ByVal Diem_so As Integer, ByVal Diem_chu As String, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String, ByVal ID_diem As Integer)
         Try
             Dim dao As NgoaiNgu_DataAccess = New NgoaiNgu_DataAccess()
             dao.CapNhatDiemIelts(Diem_thi, Diem_so, Diem_chu, Hoc_ky, Nam_hoc, ID_diem)
         Catch ex As Exception
-
+            Throw (ex)
         End Try
 
     End Sub
     ''' <summary>
-    ''' On an exception the empty Catch falls through, and the function returns the Integer default,
-    ''' 0.
+    ''' On an exception the Catch rethrows it, so a failure is distinct from a result of 0.
     ''' </summary>
     Public Function xoa_DiemNgoaiNgu(ByVal ID_sv As Integer, ByVal ID_loai_ngoai_ngu As Integer, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String) As Integer
         Try
             Dim dao As NgoaiNgu_DataAccess = New NgoaiNgu_DataAccess()
             Return dao.xoa_DiemNgoaiNgu(ID_sv, ID_loai_ngoai_ngu, Hoc_ky, Nam_hoc)
         Catch ex As Exception
+            Throw (ex)
         End Try
     End Function
 
