@@ -82,7 +82,7 @@ Public Class Scheduling_TC_Bussines
 
     ''' <summary>
     ''' Builds one row per class in lps (of subject ID_mon_bskt, when given) for the printed class notice. Needs the constructor that
-    ''' takes ID_dot_tuyen. With the parameterless one, lps is Nothing and this returns Nothing.
+    ''' takes ID_dot_tuyen. With the parameterless one, lps is Nothing and this throws.
     ''' </summary>
     Function Baocao_TKB_Lop_GiayBao(Optional ID_mon_bskt = Nothing) As DataTable
         Dim idx As Integer = 0
@@ -261,7 +261,7 @@ Public Class Scheduling_TC_Bussines
 
         Catch ex As Exception
             idx = idx
-            Return Nothing
+            Throw
         End Try
     End Function
 

@@ -29,7 +29,7 @@ Public Class SchedulingTests
         Assert.Equal("1.5,1.5,1", Col(dt, "He_so"))
         Assert.Equal("1,0,0", Col(dt, "So_nhom"))
         Assert.Equal("13", Col(New Scheduling_TC_Bussines(5).Baocao_TKB_Lop_GiayBao(2), "ID_lop_bskt"))
-        Assert.Null(New Scheduling_TC_Bussines().Baocao_TKB_Lop_GiayBao())
+        Assert.Throws(Of NullReferenceException)(Function() New Scheduling_TC_Bussines().Baocao_TKB_Lop_GiayBao())
     End Sub
 
     <Fact>
