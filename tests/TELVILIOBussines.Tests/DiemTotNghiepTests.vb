@@ -277,6 +277,18 @@ Public Class DiemXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub TheReviewsCountAnElectiveGroupsCourses()
+        ' elective group 1 asks for one of TC1 and TC2; An passed TC1 with a B+
+        TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (12, 'TC1', 'Tu chon 1'), (13, 'TC2', 'Tu chon 2')",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Tu_chon, Nhom_tu_chon) VALUES (7, 12, 5, 2, 1, 1, 1), (7, 13, 6, 2, 1, 1, 1)",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoNhomTuChon (ID_dt, Nhom_tu_chon, So_mon_tu_chon, So_mon_dang_ky, So_tin_chi_tu_chon) VALUES (7, 1, 2, 1, 1)",
+                   "INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, Hoc_ky, Nam_hoc, ThongTu_QuyChe) VALUES (12, 'P1', 10, 12, 7, 2, '2024-2025', '')",
+                   "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES (12, 1, 8, 8, 'B+', 3.5, 2, '2024-2025', 0)")
+        Assert.Equal("10:3.75:", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), "ID_sv", "TBCHT", "Ly_do").Split(","c)(0))
+        Assert.Equal("10:8.5:", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing), "ID_sv", "TBCHT10", "Ly_do").Split(","c)(0))
+    End Sub
+
+    <Fact>
     Public Sub TheFourPointReviewAveragesGraduationCoursesOnTheFourPointScale()
         ' Ly as a graduation course: An's B+ gives TBCDA 3.5, not the 10-point 8
         TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1, He_so_diem = 1 WHERE ID_mon = 6")
