@@ -451,6 +451,7 @@ Partial Public Class Diem_Bussines
                 End If
             End If
         Next
+        dtDanhSachSinhVien.AcceptChanges()
         If dtDanhSachSinhVien.Rows.Count > 0 Then
             dtDanhSachSinhVien.Rows(dtDanhSachSinhVien.Rows.Count - 1)("Tong_SV_Du_DKDT") = ""
             dtDanhSachSinhVien.Rows(dtDanhSachSinhVien.Rows.Count - 1)("Tong_SV_KoDu_DKDT") = ""
@@ -464,8 +465,7 @@ Partial Public Class Diem_Bussines
             dtDanhSachSinhVien.Rows(dtDanhSachSinhVien.Rows.Count - 1)("Tong_SV_X") = dtDanhSachSinhVien.Rows.Count
         End If
         ' Renumbers the remaining rows from 1 in table order, replacing the reversed count set in
-        ' the loop. Writing to a row marked Deleted throws. This relies on Delete having removed
-        ' rows outright, as it does for rows still in the Added state.
+        ' the loop. The rows deleted in the loop are already gone after AcceptChanges above.
         For li As Integer = 0 To dtDanhSachSinhVien.Rows.Count - 1
             dtDanhSachSinhVien.Rows(li)("STT") = li + 1
         Next

@@ -298,7 +298,7 @@ Public Class DiemTinhDiemTests
         ' a list read from the database (rows unchanged) whose last student, An, is not admitted
         Dim ds = DanhSach() : ds.ImportRow(ds.Rows(0)) : ds.Rows.RemoveAt(0) : ds.AcceptChanges()
         Dim sv As New Diem_Bussines("DV", 1, NH, 5, "1", ds)
-        For Each t In {sv.DanhSachDiemThiLan_KhaoThi1(2, 5, 1, 1, NH), sv.DanhSachDiemThiLan_LienKet(2, 5, 1, 1, NH, False)}
+        For Each t In {sv.DanhSachDiemThiLan(2, 5, 1, 1, NH, False), sv.DanhSachDiemThiLan_KhaoThi1(2, 5, 1, 1, NH), sv.DanhSachDiemThiLan_LienKet(2, 5, 1, 1, NH, False)}
             Assert.Equal("12:1", Ids(t) & ":" & t.Rows(0)("Tong_SV_X").ToString)
         Next
         ' rule 0 admits B as well; An's passed exam part (VD 8) is kept read-only, VIET 6 is
