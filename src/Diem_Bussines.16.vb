@@ -326,7 +326,7 @@ Partial Public Class Diem_Bussines
                         End If
                     End If
                     'số bài KT không đạt thì phải học lại
-                    If so_bai_kt_khong_dat >= So_diem_kiem_tra_khong_dat Then
+                    If So_diem_kiem_tra_khong_dat > 0 AndAlso so_bai_kt_khong_dat >= So_diem_kiem_tra_khong_dat Then
                         If ly_do = "" Then
                             ly_do = " Có " & CStr(so_bai_kt_khong_dat) & " bài KT không đạt phải HL"
                         Else
@@ -337,9 +337,8 @@ Partial Public Class Diem_Bussines
                         End If
                     End If
 
-                    ' A TBCBP of -1 (not computed) is below any positive threshold, so it also
-                    ' adds this reason.
-                    If Diem_TBCKiemTra_ThanhPhan_Dat_Active AndAlso TBCBP < Diem_TBCKiemTra_ThanhPhan_Dat Then
+                    ' A TBCBP of -1 (not computed) adds no reason.
+                    If Diem_TBCKiemTra_ThanhPhan_Dat_Active AndAlso TBCBP >= 0 AndAlso TBCBP < Diem_TBCKiemTra_ThanhPhan_Dat Then
                         If ly_do = "" Then
                             ly_do = "Điểm TBCBP không đạt"
                         Else

@@ -335,6 +335,9 @@ Public Class DiemTinhDiemTests
         Assert.Equal("3.1", Hang(dt, "11")("TBCBP"))
         Assert.Equal("", Hang(dt, "12")("Ly_do"))
         Assert.Equal(7.3, Hang(bs.DanhSachDiemThanhPhan_LienKet(5, 1, NH, False, 0), "10")("Nhom2"))
+        ' a failed-test count of 0 gives Chi, who failed no test, no repeat reason
+        TestDb.Run("UPDATE HT_ThamSoHeThong SET Gia_tri = '0' WHERE ID_tham_so = 'So_diem_kiem_tra_khong_dat'")
+        Assert.Equal("", Hang(Lop().DanhSachDiemThanhPhan(5, 1, NH, False, 0), "12")("Ly_do"))
     End Sub
 
     <Fact>
