@@ -310,7 +310,7 @@ Partial Public Class Diem_Bussines
                                         ' IIf evaluates both of its branches every time.
                                         If .dsDiemThi.Diem_thi_lan(Hoc_ky, Nam_hoc, Lan_thi, 0) >= 0 Then dtbMark.Rows(I)("T" & ID_mon.ToString & "Thi") = IIf(Math.Round(.dsDiemThi.Diem_thi_lan(Hoc_ky, Nam_hoc, Lan_thi, 0) + 0.00001, Lam_tron_TBCMH) >= 0, Math.Round(.dsDiemThi.Diem_thi_lan(Hoc_ky, Nam_hoc, Lan_thi, 0) + 0.00001, Lam_tron_TBCMH), DBNull.Value)
                                     Else
-                                        If .dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) >= 0 Then dtbMark.Rows(I)("T" & ID_mon.ToString & "Thi") = IIf(Math.Round(.dsDiemThi.Diem_thi_max(0, "") + 0.00001, Lam_tron_TBCMH) >= 0, Math.Round(.dsDiemThi.Diem_thi_max(0, "") + 0.00001, Lam_tron_TBCMH), DBNull.Value)
+                                        If .dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) >= 0 Then dtbMark.Rows(I)("T" & ID_mon.ToString & "Thi") = IIf(Math.Round(.dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) + 0.00001, Lam_tron_TBCMH) >= 0, Math.Round(.dsDiemThi.Diem_thi_max(Hoc_ky, Nam_hoc) + 0.00001, Lam_tron_TBCMH), DBNull.Value)
                                     End If
                                 End If
                             End If
