@@ -50,6 +50,9 @@ Partial Public Class Diem_Bussines
 
         Dim Diem_chu As String
         Dim TBCMH10_nLan As String = ""
+        Dim Lam_tron_TBCMH_Chung_chi_Goc As Integer = Lam_tron_TBCMH_Chung_chi
+        Dim Lam_tron_TBCMH_Goc As Integer = Lam_tron_TBCMH
+        Dim Lam_tron_TBCMH_TotNghiep_Goc As Integer = Lam_tron_TBCMH_TotNghiep
         ' Rows are walked from last to first because a row may be deleted at the end of its own
         ' pass, and walking backward keeps the remaining indices valid.
         For i As Integer = mdt.Rows.Count - 1 To 0 Step -1
@@ -80,8 +83,12 @@ Partial Public Class Diem_Bussines
                 Dim ObjDiem As TELVILIODiem = CType(arrDiem(i_mh), TELVILIODiem)
 
 
-                ' These are class fields, so the rounding set here stays in force for every later
-                ' subject and student, and for later calls.
+                ' These are class fields. They are set back to their values at entry for each
+                ' subject and when the function ends, so whole-number rounding applies only to
+                ' records with ID_he 2, 3 or 4.
+                Lam_tron_TBCMH_Chung_chi = Lam_tron_TBCMH_Chung_chi_Goc
+                Lam_tron_TBCMH = Lam_tron_TBCMH_Goc
+                Lam_tron_TBCMH_TotNghiep = Lam_tron_TBCMH_TotNghiep_Goc
                 Select Case ObjDiem.ID_he
                     Case 2, 3, 4
                         Lam_tron_TBCMH_Chung_chi = 0
@@ -414,6 +421,9 @@ End_chuyen_mon:
                 End If
             End If
         Next
+        Lam_tron_TBCMH_Chung_chi = Lam_tron_TBCMH_Chung_chi_Goc
+        Lam_tron_TBCMH = Lam_tron_TBCMH_Goc
+        Lam_tron_TBCMH_TotNghiep = Lam_tron_TBCMH_TotNghiep_Goc
         ' This drops the rows marked deleted by the score filter, so the returned table only holds
         ' the students kept.
         mdt.AcceptChanges()

@@ -84,6 +84,7 @@ Public Class DiemTongKetTests
         ' SV11's TOAN record under programme 2 rounds to whole numbers; SV10, summed after it, does not
         TestDb.Run("UPDATE MARK_Diem SET ID_he = 2 WHERE ID_diem = 4")
         Assert.Equal("7.13", V(Ky(0).TongHopDiemNamHoc_NEW_NienChe_TienDo(0, NH, 1, 2, True, False), "10", "TBCHT10"))
+        Assert.Equal("7.13", V(Ky(0).TongHopDiemNamHoc_NEW_NienChe(0, NH, 1, 2, True, False), "10", "TBCHT10"))
     End Sub
 
     <Fact>
