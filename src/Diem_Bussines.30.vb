@@ -357,7 +357,7 @@ Partial Public Class Diem_Bussines
                         ' display cells.
                         If flag Then
                             SoLanThi_Max = d.dsDiemThi.Count
-                            Diem_so_lan1 = Math.Round(d.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                            Diem_so_lan1 = Math.Round(d.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_lan1 = d.dsDiemThi.Diem_chu_lan1
                             Diem_so_max = Math.Round(d.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                             Diem_chu_max = d.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
