@@ -333,7 +333,7 @@ Partial Public Class Diem_Bussines
                             If bLayDiemTichLuy Then
                                 demmonHK = .dsDiemThi.Count
 
-                                Diem_so_lan1 = Math.Round(.dsDiemThi.Diem_so_lan1, MidpointRounding.AwayFromZero)
+                                Diem_so_lan1 = Math.Round(.dsDiemThi.Diem_so_lan1, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 Diem_chu_lan1 = .dsDiemThi.Diem_chu_lan1
                                 Diem_so_max = Math.Round(.dsDiemThi.Diem_so_max_TongHop(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                 Diem_chu_max = .dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
