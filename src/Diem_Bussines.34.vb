@@ -372,7 +372,7 @@ Partial Public Class Diem_Bussines
                             ' totals and cells for an elective.
                             So_lan_thi = oDiem.dsDiemThi.Count
                             'Tính toán kết quả cho lần thi 1 
-                            Diem_so_lan1 = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), MidpointRounding.AwayFromZero)
+                            Diem_so_lan1 = Math.Round(oDiem.dsDiemThi.Diem_so_lan1(), CType(Lam_tron_TBCMH, Integer), MidpointRounding.AwayFromZero)
                             sDiem_chu_lan1 = oDiem.dsDiemThi.Diem_chu_lan1()
                             Diem_so = Math.Round(oDiem.dsDiemThi.Diem_so_max_TongHop(0), CType(Lam_tron_TBCMH, Integer), MidpointRounding.AwayFromZero)
                             sDiem_chu = oDiem.dsDiemThi.Diem_chu_max_TongHop(0, "", 0, False)
