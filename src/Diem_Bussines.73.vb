@@ -310,15 +310,15 @@ Partial Public Class Diem_Bussines
                         Tong_ngoac_TBCHT10_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem10")
                         Tong_ngoac_TBCHT_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem")
                         Sum_So_hoc_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("So_TC")
-                        ' Entries whose stored Diem is at least 1 go to the earned term totals.
-                        ' Entries from 0 up to under 1 add to the not-passed credits that the
-                        ' percentage rule uses.
-                        If DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem") >= 1 Then
+                        ' Entries whose stored Diem is at least their So_TC (a score of 1 or more)
+                        ' go to the earned term totals. Entries from 0 up to under So_TC add to
+                        ' the not-passed credits that the percentage rule uses.
+                        If DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem") >= DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("So_TC") Then
                             Tong_ngoac_TBCTL_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem")
                             Tong_ngoac_TBCTL10_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem10")
                             sum_So_hoc_1_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("So_TC")
                         End If
-                        If DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem") >= 0 And DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem") < 1 Then
+                        If DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem") >= 0 And DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("Diem") < DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("So_TC") Then
                             sum_all_So_hoc_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(c)("So_TC")
                         End If
                     Next
@@ -329,7 +329,7 @@ Partial Public Class Diem_Bussines
                     ' the last of its rows that had credits.
                     DT_hoc_ky_ghi_nhan_diem_thi.DefaultView.RowFilter = "Nam_hoc='" & DT_sv_di_hoc.Rows(b)("Nam_hoc") & "'"
                     For d As Integer = 0 To DT_hoc_ky_ghi_nhan_diem_thi.DefaultView.Count - 1
-                        If DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(d)("Diem") >= 0 And DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(d)("Diem") < 1 Then
+                        If DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(d)("Diem") >= 0 And DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(d)("Diem") < DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(d)("So_TC") Then
                             sum_all_So_hoc_ky_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(d)("So_TC")
                         End If
                         sum_So_hoc_1_ky_ky += DT_hoc_ky_ghi_nhan_diem_thi.DefaultView(d)("So_TC")
@@ -437,15 +437,14 @@ Partial Public Class Diem_Bussines
                 DT_so_tin_chi_ky_thu.Columns.Add("Nam_thu", GetType(Integer))
                 DT_so_tin_chi_ky_thu.Columns.Add("Tu_tin_chi", GetType(Double))
                 DT_so_tin_chi_ky_thu.Columns.Add("Den_tin_chi", GetType(Double))
-                Dim Sum_tich_luy As Integer = 0
+                Dim Sum_tich_luy As Double = 0
                 For nam_thu As Integer = 1 To So_nam_toi_da
                     Dim dr As DataRow = DT_so_tin_chi_ky_thu.NewRow
                     dr("Nam_thu") = nam_thu
                     dr("Tu_tin_chi") = Sum_tich_luy
                     dr("Den_tin_chi") = Sum_tich_luy + So_hoc_trinh_1_ky
-                    ' Sum_tich_luy is an Integer, so each addition is rounded back to a whole
-                    ' number while Den_tin_chi keeps the fraction. With 31.3 per year the bands
-                    ' come out as 0–31.3, 31–62.3, 62–93.3 and 93–124.3, which overlap slightly.
+                    ' Sum_tich_luy keeps each step's fraction. With 31.3 per year the bands
+                    ' come out as 0–31.3, 31.3–62.6, 62.6–93.9 and 93.9–125.2.
                     Sum_tich_luy += So_hoc_trinh_1_ky
                     DT_so_tin_chi_ky_thu.Rows.Add(dr)
                 Next

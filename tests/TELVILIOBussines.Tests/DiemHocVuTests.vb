@@ -306,7 +306,7 @@ Public Class DiemHocVuTests
         ' Binh's 100 is F+ (0.5) on 3 credits, 1.5 weighted points: still failed, so only 101 (D on 2 credits) accumulates
         Dim sv As DataTable = HocVu()
         TestDb.Run("UPDATE MARK_DiemThi SET Diem_chu = 'F+', Diem_so = 0.5 WHERE ID_diem = 3")
-        For Each v In {"XetLenLop_QC913_ZalnoVan", "XetLenLop_New2023", "XetLenLop_V2021"}
+        For Each v In {"XetLenLop_QC913_ZalnoVan", "XetLenLop_New2023", "XetLenLop_V2021", "XetLenLop_QCChung_IXLAVIO"}
             Dim x As DataTable = CType(CallByName(New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv), v, CallType.Method, 1, NH), DataTable)
             Assert.Equal("2:1", x.Rows(1)("So_TCTL_Ky") & ":" & x.Rows(1)("TBCTL_Ky"))
         Next
