@@ -27,6 +27,9 @@ Partial Public Class Diem_Bussines
         Dim dtHT, dtNH, dtTH As DataTable
         Dim Nam, Ky_1, Ky_2 As Integer
         Dim dt As DataTable
+        Dim Lam_tron_TBCMH_Chung_chi_Goc As Integer = Lam_tron_TBCMH_Chung_chi
+        Dim Lam_tron_TBCMH_Goc As Integer = Lam_tron_TBCMH
+        Dim Lam_tron_TBCMH_TotNghiep_Goc As Integer = Lam_tron_TBCMH_TotNghiep
         Try
             dtHT = New DataTable
             dtNH = New DataTable
@@ -93,8 +96,12 @@ Partial Public Class Diem_Bussines
                             Dim Nam_hoc_mon As String = ""
                             HocKy_Nam_Hoc(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Ky_thu, CStr(dr("Nien_khoa")), Hoc_ky, Nam_hoc_mon)
                             Dim objDiem As TELVILIODiem = CType(arrDiem(idx), TELVILIODiem)
-                            ' For ID_he 2, 3 or 4 these fields are overwritten and keep the
-                            ' new values for every later student in the loop.
+                            ' For ID_he 2, 3 or 4 these fields are overwritten. They are set
+                            ' back to their values at entry for each course and when the
+                            ' students are done.
+                            Lam_tron_TBCMH_Chung_chi = Lam_tron_TBCMH_Chung_chi_Goc
+                            Lam_tron_TBCMH = Lam_tron_TBCMH_Goc
+                            Lam_tron_TBCMH_TotNghiep = Lam_tron_TBCMH_TotNghiep_Goc
                             Select Case objDiem.ID_he
                                 Case 2, 3, 4
                                     Lam_tron_TBCMH_Chung_chi = 0
@@ -317,6 +324,9 @@ Partial Public Class Diem_Bussines
                     dtHT.Rows.Add(drHT)
                 End If
             Next
+            Lam_tron_TBCMH_Chung_chi = Lam_tron_TBCMH_Chung_chi_Goc
+            Lam_tron_TBCMH = Lam_tron_TBCMH_Goc
+            Lam_tron_TBCMH_TotNghiep = Lam_tron_TBCMH_TotNghiep_Goc
             dt = New DataTable
             ' The copy leaves the caller's dtLop unchanged. The count columns are added as
             ' String, so counts are stored as text.

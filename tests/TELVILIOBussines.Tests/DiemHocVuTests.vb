@@ -356,6 +356,10 @@ Public Class DiemHocVuTests
         nam.Rows(1)("TBCHT_Nam") = 4 : nam.Rows(1)("TBCHT_SauXNam") = 3.9
         d.DieukienThoihoc_Ngunghoc_TheoNam(nam, "2025-2026", ngh, th1, th2)
         Assert.Equal("3.5<=4<5.0||Điểm tích luỹ đến năm thứ 2 có 3.9<4.0", ngh & "|" & th1 & "|" & th2)
+        ' An's 100 under programme 2 rounds to whole numbers; his 101 of 8.6, summed after it, does not: 54.2/7
+        TestDb.Run("UPDATE MARK_Diem SET ID_he = 2 WHERE ID_diem = 1", "UPDATE MARK_DiemThi SET TBCMH = 8.6 WHERE ID_diem = 2")
+        Call New Diem_Bussines("DV", 0, 0, "", "1", 5, SinhVien(10)).XetLenLop_NC(lop, NH, tiep2, ngung, thoi)
+        Assert.Equal("7.74", tiep2.Rows(0)("TBCHT_Nam").ToString)
     End Sub
     ''' <summary>Whole programme: An B, A, B; Binh F, A, B; Chi A, A and 102 not taken; graduation ranks on the 4-point scale; conduct table.</summary>
     Private Shared Function TotNghiep(ByRef dtRL As DataTable) As DataTable
