@@ -18,6 +18,9 @@ Partial Public Class Diem_Bussines
             Dim TBCHT_Nam As Double
             Dim TBCHT_SauXNam As Double
             Dim TBCMH_nam, TBCMH_kythu As Double
+            Dim Lam_tron_TBCMH_Chung_chi_Goc As Integer = Lam_tron_TBCMH_Chung_chi
+            Dim Lam_tron_TBCMH_Goc As Integer = Lam_tron_TBCMH
+            Dim Lam_tron_TBCMH_TotNghiep_Goc As Integer = Lam_tron_TBCMH_TotNghiep
             Nam1 = Microsoft.VisualBasic.Left(Nien_khoa, 4)
             Nam2 = Microsoft.VisualBasic.Right(Nien_khoa, 4)
 
@@ -52,9 +55,12 @@ Partial Public Class Diem_Bussines
                         HocKy_Nam_Hoc(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(iK_thu).Ky_thu, Nien_khoa, Hoc_ky, Nam_hoc_temp)
 
                         With CType(arrDiem(idx), TELVILIO.Objects.TELVILIODiem)
-                            ' These assignments write to fields, so for programmes 2, 3 and 4
-                            ' the rounding stays changed for every later subject and later
-                            ' call on this instance.
+                            ' These assignments write to fields. They are set back to their
+                            ' values at entry for each subject and when the subjects are
+                            ' done, so the change holds only for programmes 2, 3 and 4.
+                            Lam_tron_TBCMH_Chung_chi = Lam_tron_TBCMH_Chung_chi_Goc
+                            Lam_tron_TBCMH = Lam_tron_TBCMH_Goc
+                            Lam_tron_TBCMH_TotNghiep = Lam_tron_TBCMH_TotNghiep_Goc
                             Select Case .ID_he
                                 Case 2, 3, 4
                                     Lam_tron_TBCMH_Chung_chi = 0
@@ -105,6 +111,9 @@ Partial Public Class Diem_Bussines
                     End If
                 End If
             Next
+            Lam_tron_TBCMH_Chung_chi = Lam_tron_TBCMH_Chung_chi_Goc
+            Lam_tron_TBCMH = Lam_tron_TBCMH_Goc
+            Lam_tron_TBCMH_TotNghiep = Lam_tron_TBCMH_TotNghiep_Goc
             ' "#" brackets each year already emitted, e.g. "#2023-2024#2024-2025#", so each
             ' distinct year gets exactly one summary row.
             Nam_hoc_temp = "#"

@@ -360,6 +360,7 @@ Public Class DiemHocVuTests
         TestDb.Run("UPDATE MARK_Diem SET ID_he = 2 WHERE ID_diem = 1", "UPDATE MARK_DiemThi SET TBCMH = 8.6 WHERE ID_diem = 2")
         Call New Diem_Bussines("DV", 0, 0, "", "1", 5, SinhVien(10)).XetLenLop_NC(lop, NH, tiep2, ngung, thoi)
         Assert.Equal("7.74", tiep2.Rows(0)("TBCHT_Nam").ToString)
+        Assert.Equal("7.74", New Diem_Bussines("DV", "10", 5).TongHopDiem_TungNam_NC("10", "2024-2028").Rows(0)("TBCHT_Nam").ToString)
     End Sub
     ''' <summary>Whole programme: An B, A, B; Binh F, A, B; Chi A, A and 102 not taken; graduation ranks on the 4-point scale; conduct table.</summary>
     Private Shared Function TotNghiep(ByRef dtRL As DataTable) As DataTable
