@@ -229,10 +229,10 @@ Partial Public Class Diem_Bussines
                         If So_lan_thi_lai = 1 Then
                             Continue For
                         End If
-                        ' The normal retake test uses the caller's Hoc_ky and Nam_hoc, but the
-                        ' certificate test uses the record's own term and year. AndAlso limits the
-                        ' certificate test to courses with Khong_tinh_TBCHT set.
-                        If objDiem.Thi_lai_SauLan1(Hoc_ky, Nam_hoc, 2, 0, False) Or (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = True AndAlso objDiem.Thi_lai_monchungchi_SauLan1(objDiem.Hoc_ky, objDiem.Nam_hoc, 2, 0)) Then
+                        ' The normal retake test and the certificate test both use the caller's
+                        ' Hoc_ky and Nam_hoc. AndAlso limits the certificate test to courses with
+                        ' Khong_tinh_TBCHT set.
+                        If objDiem.Thi_lai_SauLan1(Hoc_ky, Nam_hoc, 2, 0, False) Or (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = True AndAlso objDiem.Thi_lai_monchungchi_SauLan1(Hoc_ky, Nam_hoc, 2, 0)) Then
                             ' DataView.Find searches the Sort key, so Sort must be ID_mon before
                             ' the lookup. The check keeps one row per course however many students
                             ' qualify.
@@ -346,9 +346,9 @@ Partial Public Class Diem_Bussines
                             Continue For
                         End If
                         ' As in TongHopDiemThiLai_mon, the certificate test here reads the
-                        ' record's own term and year, and AndAlso limits it to courses with
+                        ' caller's term and year, and AndAlso limits it to courses with
                         ' Khong_tinh_TBCHT set.
-                        If objDiem.Thi_lai_SauLan1(Hoc_ky, Nam_hoc, 2, 0, False) Or (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = True AndAlso objDiem.Thi_lai_monchungchi_SauLan1(objDiem.Hoc_ky, objDiem.Nam_hoc, 2, 0)) Then
+                        If objDiem.Thi_lai_SauLan1(Hoc_ky, Nam_hoc, 2, 0, False) Or (dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = True AndAlso objDiem.Thi_lai_monchungchi_SauLan1(Hoc_ky, Nam_hoc, 2, 0)) Then
                             mdtResult.DefaultView.Sort = "ID_mon"
                             If mdtResult.DefaultView.Find(ID_mon) < 0 Then
                                 Dim Row_temp As DataRow = mdtResult.NewRow

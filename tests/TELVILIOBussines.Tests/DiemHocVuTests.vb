@@ -143,6 +143,8 @@ Public Class DiemHocVuTests
         Dim cc As New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv)
         Assert.Equal("", Mon(cc.TongHopDiemThiLai_NienChe(0, 2, NH)))
         Assert.Equal("", Mon(cc.TongHopDiemThiLai_NienChe_ToanKhoa(0, 2, NH)))
+        Assert.Equal("", Mon(cc.TongHopDiemThiLai(0, 2, NH)))
+        Assert.Equal("", Mon(cc.TongHopDiemThiLai_ToanKhoa(0, 2, NH)))
     End Sub
     <Fact>
     Public Sub SecondProgrammeEligibilityAndCarriedGrades()
