@@ -229,31 +229,31 @@ Partial Public Class Diem_Bussines
                                 ' 0 fills the first-attempt fields and index 1 fills the
                                 ' second-attempt fields.
                                 If nSoLanThi >= 1 Then
-                                    DiemSoLanCuoi = Math.Round(.dsDiemThi.Diem_so_lan_idx(0), MidpointRounding.AwayFromZero)
+                                    DiemSoLanCuoi = Math.Round(.dsDiemThi.Diem_so_lan_idx(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     DiemChuLanCuoi = .dsDiemThi.Diem_chu_lan_idx(0)
                                     TBCMH_lan1 = Math.Round(.dsDiemThi.TBCMH_lan_idx(0), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanCuoi = .dsDiemThi.Ghi_chu_lan_idx(0)
                                 End If
                                 If nSoLanThi >= 2 Then
-                                    DiemMax_sau = Math.Round(.dsDiemThi.Diem_so_lan_idx(1), MidpointRounding.AwayFromZero)
+                                    DiemMax_sau = Math.Round(.dsDiemThi.Diem_so_lan_idx(1), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     DiemChuMax_sau = .dsDiemThi.Diem_chu_lan_idx(1)
                                     TBCMH_sau = Math.Round(.dsDiemThi.TBCMH_lan_idx(1), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanThi2 = .dsDiemThi.Ghi_chu_lan_idx(1)
                                 End If
                                 If nSoLanThi >= 3 Then
-                                    DiemLanThi3 = Math.Round(.dsDiemThi.Diem_so_lan_idx(2), MidpointRounding.AwayFromZero)
+                                    DiemLanThi3 = Math.Round(.dsDiemThi.Diem_so_lan_idx(2), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     DiemChuLanThi3 = .dsDiemThi.Diem_chu_lan_idx(2)
                                     TBCMH_lan3 = Math.Round(.dsDiemThi.TBCMH_lan_idx(2), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanThi3 = .dsDiemThi.Ghi_chu_lan_idx(2)
                                 End If
                                 If nSoLanThi >= 4 Then
-                                    DiemLanThi4 = Math.Round(.dsDiemThi.Diem_so_lan_idx(3), MidpointRounding.AwayFromZero)
+                                    DiemLanThi4 = Math.Round(.dsDiemThi.Diem_so_lan_idx(3), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     DiemChuLanThi4 = .dsDiemThi.Diem_chu_lan_idx(3)
                                     TBCMH_lan4 = Math.Round(.dsDiemThi.TBCMH_lan_idx(3), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanThi4 = .dsDiemThi.Ghi_chu_lan_idx(3)
                                 End If
                                 If nSoLanThi >= 5 Then
-                                    DiemLanThi5 = Math.Round(.dsDiemThi.Diem_so_lan_idx(4), MidpointRounding.AwayFromZero)
+                                    DiemLanThi5 = Math.Round(.dsDiemThi.Diem_so_lan_idx(4), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     DiemChuLanThi5 = .dsDiemThi.Diem_chu_lan_idx(4)
                                     TBCMH_lan5 = Math.Round(.dsDiemThi.TBCMH_lan_idx(4), Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                                     GhiChuLanThi5 = .dsDiemThi.Ghi_chu_lan_idx(4)
