@@ -131,9 +131,12 @@ Public Class DiemTongKetTests
         For Each t In {S().TongHopDiemTinChiTichLuy_ThangDiem10(1, True), S().TongHopDiemTinChiTichLuy_ThangDiem4(1, True)}
             Assert.Equal("0.5|3.0", V(t, "12", "M1_100") & "|" & V(t, "12", "M2_100"))
         Next
-        ' TOAN as an elective: the attempt-by-attempt sheet shows 0.5 too
+        ' TOAN as an elective: the attempt-by-attempt and best-attempt sheets show 0.5 too
         TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Nhom_tu_chon = 1 WHERE ID_mon = 100")
-        Assert.Equal("0.5", V(S().TongHopDiemTinChiTichLuy_CacLanHoc_ThangDiem10(1, True), "12", "M1_100"))
+        For Each t In {S().TongHopDiemTinChiTichLuy_CacLanHoc_ThangDiem10(1, True), S().TongHopDiemTinChiTichLuy_ThangDiem10_CaiThien(1, True),
+                       S().TongHopDiemTinChiTichLuy_ThangDiem4_CaiThien(1, True), S().TongHopDiemTinChiTichLuy_ThangDiem4_CaiThien_V2(False, 1, True)}
+            Assert.Equal("0.5", V(t, "12", "M1_100"))
+        Next
     End Sub
 
     Private Shared Function Hang(ByVal r As DataRow, ByVal ParamArray cots() As String) As String
