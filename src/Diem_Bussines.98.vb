@@ -269,7 +269,7 @@ Partial Public Class Diem_Bussines
             If Lydo_ChualoadiemMonBatBuoc.Trim = "" Then
                 Lydo_ChualoadiemMonBatBuoc = Lydo_ChualoadiemMonMHTT
             Else
-                If Lydo_ChualoadiemMonBatBuoc <> "" Then
+                If Lydo_ChualoadiemMonMHTT.Trim <> "" Then
                     Lydo_ChualoadiemMonBatBuoc = Lydo_ChualoadiemMonBatBuoc & ", " & Chr(&HD) & Chr(&HA) & Lydo_ChualoadiemMonMHTT
                 End If
             End If
@@ -1147,7 +1147,7 @@ Partial Public Class Diem_Bussines
                 If Diem_thuong > 0 Then
                     TBCHT += Diem_thuong
                     If TBCHT > 4 Then
-                        TBCHT = 0
+                        TBCHT = 4
                     End If
                 End If
 

@@ -274,6 +274,7 @@ Public Class DiemXetTotNghiepTests
         rl.Rows.Add("10", 0.5)
         Assert.Equal("10:4:1", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", rl.DefaultView), "ID_sv", "TBCHT", "ID_xep_loai").Split(","c)(0))
         Assert.Equal("10:4", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", rl.DefaultView), "ID_sv", "TBCHT").Split(","c)(0))
+        Assert.Equal("10:4:,11:1:GDTC1 - The chat 1", Cot(Lop().TongHopDiem_XetTotNghiep_TheoPhamViSinhVien("2028", rl.DefaultView), "ID_sv", "TBCHT", "LyDo_mon_batbuoc"))
     End Sub
 
     <Fact>
