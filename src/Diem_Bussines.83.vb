@@ -20,6 +20,7 @@ Partial Public Class Diem_Bussines
 		Dim mSo_mon_no_mon_do_an As Integer
 		Dim mSo_mon_no_khac, mSo_mon_chua_hoc As Integer
 		Dim dtMon_bat_buoc_khong_dat, dtMon_do_an As DataTable
+		Dim TBCTL_goc As Double = TBCTL
 
 
 		' Copy leaves mdtDanhSachSinhVien unchanged. All added columns and per-student results
@@ -510,7 +511,7 @@ Partial Public Class Diem_Bussines
 		' A student is returned only when TBCHT10 >= TBCTL and So_tin_chi >= So_tin_chi_TL. There
 		' must be no design-course debt, So_mon_no must be <= So_mon_no_tl, and No_mon_thuc_tap_TN
 		' and Ly_do must both be empty. ToTable returns a new table holding only those rows.
-		dtDanhSachSinhVien_new.DefaultView.RowFilter = "TBCHT10>=" & TBCTL & " AND So_tin_chi>=" & So_tin_chi_TL & " AND So_mon_no_mon_do_an=0 AND So_mon_no <= " & So_mon_no_tl & " AND No_mon_thuc_tap_TN=''" & " AND Ly_do=''"
+		dtDanhSachSinhVien_new.DefaultView.RowFilter = "TBCHT10>=" & TBCTL_goc.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND So_tin_chi>=" & So_tin_chi_TL.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND So_mon_no_mon_do_an=0 AND So_mon_no <= " & So_mon_no_tl & " AND No_mon_thuc_tap_TN=''" & " AND Ly_do=''"
 		Return dtDanhSachSinhVien_new.DefaultView.ToTable()
 	End Function
 

@@ -404,6 +404,7 @@ Public Class DiemHocVuTests
         ' a bonus lifts its own student's average, not the threshold for the others
         rl.Rows(0)("Diem_thuong") = 0.3
         Assert.Equal("10,11", Cot(Mo().XetNhanDoAn_TotNghiep(3.3, 5, 1, rl), "ID_sv"))
+        Assert.Equal("10", Cot(Mo().XetNhanDoAn_TotNghiep_ThangDiem10(6, 5, 1, rl), "ID_sv"))
     End Sub
 
     <Fact>
@@ -418,6 +419,7 @@ Public Class DiemHocVuTests
             Assert.Equal("10", Cot(Mo().XetLuanVan(2.5, 5), "ID_sv"))
             Assert.Equal("10,11", Cot(Mo().XetNhanDoAn_TotNghiep(2.5, 5, 1, rl), "ID_sv"))
             Assert.Equal("10", Cot(Mo().XetNhanDoAn_TotNghiep_NC(5.5, 5, 1, rl), "ID_sv"))
+            Assert.Equal("10", Cot(Mo().XetNhanDoAn_TotNghiep_ThangDiem10(5.5, 5, 1, rl), "ID_sv"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cu
         End Try
