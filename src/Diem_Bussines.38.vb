@@ -405,13 +405,13 @@ Partial Public Class Diem_Bussines
         ' Failing rows are those below the threshold or whose reason is anything other than empty
         ' or "M". A row without a TBCHT fails the comparison but still carries a reason.
         If Khong_dat Then
-            mdtTongHop.DefaultView.RowFilter = "ID_chung_chi=" & ID_chung_chi & " AND (TBCHT < " & TBCHT_Dieu_Kien & " or (Ly_do<>'' AND Ly_do<>'M'))"
+            mdtTongHop.DefaultView.RowFilter = "ID_chung_chi=" & ID_chung_chi & " AND (TBCHT < " & TBCHT_Dieu_Kien.ToString(System.Globalization.CultureInfo.InvariantCulture) & " or (Ly_do<>'' AND Ly_do<>'M'))"
             ' ToTable returns a new table. The filter stays set on mdtTongHop's default view.
             Return mdtTongHop.DefaultView.ToTable
         Else
             ' Rows marked "M" pass without any score check. An empty reason also needs TBCHT at or
             ' above the threshold unless isXac_dinh_diem_dat is set.
-            mdtTongHop.DefaultView.RowFilter = "Ly_do='M' Or (Ly_do='' " & IIf(Not isXac_dinh_diem_dat, " AND TBCHT>=" & TBCHT_Dieu_Kien, "") & ")"
+            mdtTongHop.DefaultView.RowFilter = "Ly_do='M' Or (Ly_do='' " & IIf(Not isXac_dinh_diem_dat, " AND TBCHT>=" & TBCHT_Dieu_Kien.ToString(System.Globalization.CultureInfo.InvariantCulture), "") & ")"
             Return mdtTongHop.DefaultView.ToTable
         End If
 

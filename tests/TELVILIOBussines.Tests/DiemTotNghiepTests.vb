@@ -251,6 +251,16 @@ Public Class DiemXetTotNghiepTests
         ' exempt from GDTC2 too, Binh still owes GDTC1
         TestDb.Run("INSERT INTO Mark_HocPhanMien (ID_sv, ID_mon, ID_dt) VALUES (11, 9, 7)")
         Assert.Equal("11:Nợ môn: The chat 1: TBCMH =3; ;", Cot(New Diem_Bussines("P1", 0, 0, "", "1", 7, sv, "", True).TongHopDiemMonChungChi(7, 1, 5, 5, dtMonCC, True, True), "ID_sv", "Ly_do"))
+        ' a fractional threshold under a decimal-comma culture: An's 8 reaches 7.5, not 8.5
+        Dim cu As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("vi-VN")
+        Try
+            sv.Locale = Threading.Thread.CurrentThread.CurrentCulture
+            Assert.Equal("10", Cot(New Diem_Bussines("P1", 0, 0, "", "1", 7, sv, "", True).TongHopDiemMonChungChi(7, 1, 5, 7.5, dtMonCC, False), "ID_sv"))
+            Assert.Equal("10,11", Cot(New Diem_Bussines("P1", 0, 0, "", "1", 7, sv, "", True).TongHopDiemMonChungChi(7, 1, 5, 8.5, dtMonCC, True, True), "ID_sv"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cu
+        End Try
     End Sub
 
     <Fact>
