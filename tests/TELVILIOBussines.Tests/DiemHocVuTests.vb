@@ -66,7 +66,7 @@ Public Class DiemHocVuTests
         Diem("1:10:100:1;2:11:100:1;3:12:100:1", "1:1:8;1:2:6;2:1:0;2:2:7;3:1:9;3:2:0")
         Dim d As New Diem_Bussines("DV", 1, NH, 100, "1", SinhVien(10, 11, 12))
         Assert.Equal("10", Cot(d.DanhSachDuDieuKienDuThi(100), "ID_sv"))
-        ' component rules (.51): attendance 0 < 5, KT 0 < 4; An's average 6 passes
+        ' component rules (Diem_Bussines.DanhSachKhongDuDieuKienDuThi.vb): attendance 0 < 5, KT 0 < 4; An's average 6 passes
         Dim ko As DataTable = d.DanhSachKhongDuDieuKienDuThi(100, 5, SinhVien())
         Assert.Equal("11,12", Cot(ko, "ID_sv"))
         Assert.Equal("Điểm chuyên cần không đạt", ko.Rows(0)("Ly_do"))
