@@ -223,11 +223,11 @@ Partial Public Class Diem_Bussines
                                             End If
 
                                             If objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.Count >= 2 Then
-                                            If objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).ID_thanh_phan_thi = 1 Then
-                                                diem_lythuyet = objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).Diem
-                                            ElseIf objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).ID_thanh_phan_thi = 2 Then
-                                                diem_thuchanh = objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).Diem
-                                            End If
+                                                If objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).ID_thanh_phan_thi = 1 Then
+                                                    diem_lythuyet = objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).Diem
+                                                ElseIf objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).ID_thanh_phan_thi = 2 Then
+                                                    diem_thuchanh = objDiem.dsDiemThi.TELVILIODiemThi(idex).dsDiemThanhPhanThi.TELVILIODiemThanhPhanThi(1).Diem
+                                                End If
                                             End If
                                         End If
                                     End If
