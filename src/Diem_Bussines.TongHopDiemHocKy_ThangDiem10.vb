@@ -174,7 +174,7 @@ Partial Public Class Diem_Bussines
                                 ' and credit totals but still get their display columns below.
                                 If Not dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(J).Khong_tinh_TBCHT Then
                                     If Ghi_chu <> "P" Then
-                                        Tong_tich_luy = Tong_tich_luy + TBCMH * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(J).So_hoc_trinh
+                                        Tong_tich_luy = Tong_tich_luy + Diem_tong_tinh_TBC * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(J).So_hoc_trinh
                                         So_hoc_trinh = So_hoc_trinh + dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(J).So_hoc_trinh
                                         Diem_tong_tich_luy = Diem_tong_tich_luy + TBCMH * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(J).So_hoc_trinh
                                         ' And binds tighter than Or here, so a subject counts as

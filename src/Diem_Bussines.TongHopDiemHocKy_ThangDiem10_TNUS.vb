@@ -213,7 +213,7 @@ Partial Public Class Diem_Bussines
                             If (isMonNoDiem And mDiem_NT_T >= 0 And mDiem_so_HP >= 0 Or M_ghichu = "P") And Not bFlag Then
                                 If Not dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).Khong_tinh_TBCHT Then
                                     If M_ghichu <> "P" Then
-                                        mTong_TBCHT += mDiem_NT_T * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).So_hoc_trinh
+                                        mTong_TBCHT += mDiem_so_HP * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).So_hoc_trinh
                                         M_no += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).So_hoc_trinh
                                         mTong_TBCHT10 += mDiem_NT_T * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).So_hoc_trinh
                                     Else

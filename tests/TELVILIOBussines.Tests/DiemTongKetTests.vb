@@ -67,8 +67,18 @@ Public Class DiemTongKetTests
             Assert.Equal("8.04,3.86", V(t, "10", "TBCHT10") & "," & V(t, "11", "TBCHT10"))
             Assert.Equal("9:Gioi,6:Yeu", V(t, "10", "ID_xep_loai") & ":" & V(t, "10", "Xep_loai") & "," & V(t, "11", "ID_xep_loai") & ":" & V(t, "11", "Xep_loai"))
         Next
-        ' the 10-point term summaries store the 10-point average and band
+        ' the year-plan term summaries, saved last, store the 10-point average and band
         Assert.Equal("10:9:8.04,11:6:3.86", Col(TestDb.Rows("SELECT ID_sv || ':' || ID_xep_loai || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemKy ORDER BY ID_sv"), "k"))
+    End Sub
+
+    <Fact>
+    Public Sub TenPointTermSummariesAverageTheFourPointMarksInTBCHT()
+        ' TBCHT is (3*3 + 4*2)/5 = 3.4 and (0*3 + 1*2)/5 = 0.4, not the 10-point 8.04 and 3.86
+        For Each t In {Ky(1).TongHopDiemHocKy_ThangDiem10(0, 1, 2, True, False, 1, NH), Ky(1).TongHopDiemHocKy_ThangDiem10_TNUS(0, 1, 2, True, False, 1, NH)}
+            Assert.Equal("3.4|0.4|17|2", V(t, "10", "TBCHT") & "|" & V(t, "11", "TBCHT") & "|" & V(t, "10", "Tong_diem4") & "|" & V(t, "11", "Tong_diem4"))
+        Next
+        ' the 10-point sheet saves that 4-point average
+        Assert.Equal("10:3.4,11:0.4", Col(TestDb.Rows("SELECT ID_sv || ':' || TBCHT_KY_Max AS k FROM MARK_TongHopDiemKy ORDER BY ID_sv"), "k"))
     End Sub
 
     <Fact>
