@@ -302,7 +302,7 @@ Partial Public Class Diem_Bussines
                         If objDiem.dsDiemThi.Kiem_tra_mon_khong_tinh_diem(Ghi_chu_mien_hoc, 0, "") Then Tong_so_hoc_trinh_mien_hoc += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                         If Not dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT Then
                             If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Mon_tot_nghiep Then
-                                If Diem_ThiLan_max >= 0 And Not Mon_nhom_tu_chon Then
+                                If Diem_ThiLan_max >= 0 And Diem_TBCMH >= 0 And Not Mon_nhom_tu_chon Then
                                     Tong_diem_tich_luy += Diem_ThiLan_max * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i), TELVILIOMonHoc).He_so_diem
                                     Tong_diem_HT += Diem_TBCMH * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i), TELVILIOMonHoc).He_so_diem
                                     Tong_hoc_trinh_tinh_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh

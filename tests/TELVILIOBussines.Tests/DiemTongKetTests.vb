@@ -370,6 +370,12 @@ Public Class DiemTongKetTests
         Assert.Equal("8.04|8.04|3.4", Hang(New Diem_Bussines("DV", "10", 5).TongHopDiemTheoKy("10", 5, 1, NH), "TBCHT10", "TBCTL10", "TBCHT4"))
     End Sub
     <Fact>
+    Public Sub TermSummaryOfOneStudentLeavesOutAGraduationCourseWithoutAnAverage()
+        ' TOAN, a graduation course, is incomplete (I, no average: -1): only LY (9.0, A = 4) counts
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1 WHERE ID_mon = 100", "UPDATE MARK_DiemThi SET Diem_thi = -1, TBCMH = -1, Diem_chu = '', Diem_so = NULL, Ghi_chu = 'I' WHERE ID_diem = 1")
+        Assert.Equal("9|4", Hang(New Diem_Bussines("DV", "10", 5).TongHopDiemTheoKy("10", 5, 1, NH), "TBCHT10", "TBCHT4"))
+    End Sub
+    <Fact>
     Public Sub ImprovementTranscriptsTakeAListThatAlreadyHasCreditColumns()
         Dim sv = SinhVien(10, 11)
         sv.Columns.Add("So_hoc_trinh", GetType(Double)) : sv.Columns.Add("So_hoc_trinh_tl", GetType(Double))
