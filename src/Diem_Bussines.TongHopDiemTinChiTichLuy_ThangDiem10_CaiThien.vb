@@ -534,7 +534,7 @@ Partial Public Class Diem_Bussines
                                             dt_result.Rows(sv)("M1_" & ID_mon.ToString) = IIf(Diem_so_lan1 >= 0, Diem_so_lan1, DBNull.Value)
                                             dt_result.Rows(sv)("M2_" & ID_mon.ToString) = Diem_so_max.ToString()
                                         Else
-                                            dt_result.Rows(sv)("M2_" & ID_mon.ToString) = IIf(Diem_so_lan1 >= 0, Diem_so_max, DBNull.Value)
+                                            dt_result.Rows(sv)("M2_" & ID_mon.ToString) = IIf(Diem_so_max >= 0, Diem_so_max, DBNull.Value)
                                         End If
 
                                     End If

@@ -501,7 +501,7 @@ Partial Public Class Diem_Bussines
                                                 dt.Rows(i)("M1_" & ID_mon.ToString) = IIf(Diem_so_lan1 >= 0, Diem_so_lan1, DBNull.Value)
                                                 dt.Rows(i)("M2_" & ID_mon.ToString) = Diem_so_max.ToString
                                             Else
-                                                dt.Rows(i)("M2_" & ID_mon.ToString) = IIf(Diem_so_lan1 >= 0, Diem_so_max, DBNull.Value)
+                                                dt.Rows(i)("M2_" & ID_mon.ToString) = IIf(Diem_so_max >= 0, Diem_so_max, DBNull.Value)
                                             End If
                                         End If
                                     Else

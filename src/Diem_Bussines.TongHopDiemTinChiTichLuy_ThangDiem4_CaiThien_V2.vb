@@ -570,7 +570,7 @@ Partial Public Class Diem_Bussines
                                             dt_Luu.Rows(j)("M2_" & id_monhoc.ToString) = Diem_so.ToString
                                         Else
                                             'Chỉ lưu lần cuối 
-                                            dt_Luu.Rows(j)("M2_" & id_monhoc.ToString) = IIf(Diem_so_lan1 >= 0, Diem_so, DBNull.Value)
+                                            dt_Luu.Rows(j)("M2_" & id_monhoc.ToString) = IIf(Diem_so >= 0, Diem_so, DBNull.Value)
                                         End If
                                     End If
                                 Else

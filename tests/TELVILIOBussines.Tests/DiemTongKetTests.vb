@@ -149,6 +149,18 @@ Public Class DiemTongKetTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ImprovementSheetsShowTheBestMarkOfAnElectiveWhoseFirstAttemptHasNone()
+        ' SV12: elective TOAN, first attempt without a mark (-1), then B 3 (7.4): M2_ shows the 3
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Nhom_tu_chon = 1 WHERE ID_mon = 100",
+                   "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (12, 'SV12', 'Cuong', 1)",
+                   "INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, ID_he, Hoc_ky, Nam_hoc, Tinh_tich_luy, ThongTu_QuyChe) VALUES (6, 'DV', 12, 100, 5, 1, 1, '2024-2025', 1, '1323')",
+                   "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi, Ghi_chu) VALUES (6, 1, -1, -1, '', -1, 1, '2024-2025', 0, ''), (6, 2, 7, 7.4, 'B', 3, 1, '2024-2025', 0, '')")
+        Dim S = Function() New Diem_Bussines("DV", 0, 0, NH, "1", 5, SinhVien(12))
+        Assert.Equal("|3,|3,|3", String.Join(",", {S().TongHopDiemTinChiTichLuy_ThangDiem10_CaiThien(1, True), S().TongHopDiemTinChiTichLuy_ThangDiem4_CaiThien(1, True),
+                                                    S().TongHopDiemTinChiTichLuy_ThangDiem4_CaiThien_V2(False, 1, True)}.Select(Function(t) V(t, "12", "M1_100") & "|" & V(t, "12", "M2_100"))))
+    End Sub
+
     Private Shared Function Hang(ByVal r As DataRow, ByVal ParamArray cots() As String) As String
         Return String.Join("|", cots.Select(Function(c) r(c).ToString))
     End Function
