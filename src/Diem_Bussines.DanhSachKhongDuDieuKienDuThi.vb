@@ -164,7 +164,7 @@ Partial Public Class Diem_Bussines
         ' RowFilter only hides rows in DefaultView; it does not remove them from dtReturn. Rows
         ' are only added when Ly_Do is non-empty, so the filter keeps every row.
         dtReturn.DefaultView.RowFilter = "Ly_do<>''"
-        dt_DaNo.DefaultView.Sort = "Ten_lop, VanDau, Ten, Ho_ten"
+        dtReturn.DefaultView.Sort = "Ten_lop, VanDau, Ten, Ho_ten"
         Return dtReturn
     End Function
     ''' <summary>

@@ -73,6 +73,9 @@ Public Class DiemHocVuTests
         Assert.Equal("Điểm X không đạt: 0 chi tiết: 0*30", ko.Rows(1)("Ly_do"))
         ' students already listed as debtors are left out
         Assert.Equal("12", Cot(d.DanhSachKhongDuDieuKienDuThi(100, 5, SinhVien(11)), "ID_sv"))
+        ' the fee-debt list as debtors (no VanDau, Ten columns); a class listed out of order comes back sorted by name
+        Dim nguoc As New Diem_Bussines("DV", 1, NH, 100, "1", SinhVien(12, 11, 10))
+        Assert.Equal("11,12", Cot(nguoc.DanhSachKhongDuDieuKienDuThi(100, 5, nguoc.DanhSachKhongDuDieuKienDuThi_TheoHocPhi(100, 1, NH, 1, 0, 0)).DefaultView.ToTable, "ID_sv"))
         Assert.Equal("10", Cot(d.DanhSachDuDieuKienDuThi_TheoHocTap(100), "ID_sv"))
         ' credit-class session: weighted component average below 5 -> Chi (9*10 + 0*30)/40 = 2.25
         Dim tc As New Diem_Bussines("DV", 1, NH, 100, 0, 0, SinhVien(10, 11, 12))
