@@ -793,12 +793,12 @@ Partial Public Class Diem_Bussines
                     Rot("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(TBCHT_NAM)
                     Rot("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT_NAM)
                     Rot("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_NAM)
-                    Rot("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_NAM)
+                    Rot("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT_NAM)
                 Else
                     Rot("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(TBCHT_NAM)
                     Rot("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT_NAM)
                     Rot("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_NAM)
-                    Rot("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT_NAM)
+                    Rot("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT_NAM)
                 End If
 
                 Rot("So_TCTL") = SOTCTL_NAM

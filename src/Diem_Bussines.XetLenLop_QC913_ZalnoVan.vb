@@ -690,12 +690,12 @@ Partial Public Class Diem_Bussines
                     row("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(TBCHT)
                     row("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT)
                     row("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT)
-                    row("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT)
+                    row("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT)
                 Else
                     row("ID_xep_hang") = dsXepHangHocLuc.IDXepHangHocLuc(TBCHT)
                     row("Xep_hang") = dsXepHangHocLuc.TELVILIOXepHangHocLuc(TBCHT)
                     row("ID_xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT)
-                    row("Xep_loai") = dsXepLoaiHocTap.IDXepLoaiHocTap(TBCHT)
+                    row("Xep_loai") = dsXepLoaiHocTap.TELVILIOXepLoaiHocTap(TBCHT)
                 End If
 
                 row("So_TCTL") = So_tin_chi_TL

@@ -293,6 +293,7 @@ Public Class DiemHocVuTests
         Next
         ' 2023 regulation counts warnings from the start of the course
         Dim n As DataTable = Xet("XetLenLop_New2023")
+        Assert.Equal("Gioi,Kem,Kem", Cot(n, "Xep_loai"))
         Assert.Equal("|TBCHK < 0.8 kì 1|TBCHK < 0.8 kì 1, TBC tích luỹ là 0", LyDo(n))
         Assert.Equal("0,1,1", Cot(n, "Lan_canh_bao_khong_lien_tiep"))
         ' regulation 913: a student under a dismissal decision is left out
@@ -300,6 +301,7 @@ Public Class DiemHocVuTests
         Dim q As DataTable = Xet("XetLenLop_QC913_ZalnoVan")
         Assert.Equal("10,11", Cot(q, "ID_sv"))
         Assert.Equal("|TBCHK < 0.8 kì 1", LyDo(q))
+        Assert.Equal("Gioi,Kem", Cot(q, "Xep_loai"))
         ' dismissal review: only students stored at warning level 2 in the classes are reviewed
         TestDb.Run("INSERT INTO STU_DanhSach VALUES (10, 1), (11, 1), (12, 1)", "INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Lan_canh_bao) VALUES (11, 1, '2024-2025', 2), (12, 1, '2024-2025', 1)")
         Dim th As DataTable = New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv).XetLenLop_ThoiHoc(1, NH, 2, "1")
