@@ -391,8 +391,8 @@ Partial Public Class Diem_Bussines
             ' Owed total: required failures plus elective failures, minus project subjects, which
             ' are reported apart in So_mon_no_mon_do_an. For example, 3 required and 1 elective
             ' failing, one of them a project, gives 3 + 1 + 0 - 1 = 3. Rows from Check_MonDoAn_SV
-            ' also raise So_mon_do_an, so each of them lowers this total by one more.
-            So_mon_no_do_diem = So_mon_TN + So_mon_so_6 + So_mon_no_thieu - So_mon_do_an  ' Tổng số môn nợ
+            ' also raise So_mon_do_an but were never added here, so they are not taken off.
+            So_mon_no_do_diem = So_mon_TN + So_mon_so_6 + So_mon_no_thieu - (So_mon_do_an - dtMonThieuDoAn.Rows.Count)  ' Tổng số môn nợ
 
             ' The order of sections differs by branch. When strMonBB_NoDiem has content, the
             ' elective-group text comes before the elective failures. Otherwise it comes after

@@ -379,8 +379,9 @@ Partial Public Class Diem_Bussines
             dr("Ly_do") = ""
 
             ' The thesis count is subtracted from the sum. Example: 3 compulsory owed (1 of them
-            ' thesis) and 1 elective owed gives 3 + 1 + 0 - 1 = 3.
-            So_mon_no = So_mon_no_mon_do_an + So_mon_no_tu_chon + So_mon_chua_thi_thanh_cong - So_mon_no_khoa_luan
+            ' thesis) and 1 elective owed gives 3 + 1 + 0 - 1 = 3. The rows of Check_MonDoAn_SV were
+            ' never added to the sum, so they are not taken off.
+            So_mon_no = So_mon_no_mon_do_an + So_mon_no_tu_chon + So_mon_chua_thi_thanh_cong - (So_mon_no_khoa_luan - dt.Rows.Count)
 
             ' The order of Ly_do parts depends on whether the not-studied list is empty. With it:
             ' not studied, compulsory, groups, elective, improvement, thesis. Without it, elective

@@ -449,6 +449,11 @@ Public Class DiemHocVuTests
         ' without marks Chi has no average yet
         TestDb.Run("DELETE FROM MARK_Diem WHERE ID_sv = 12")
         Assert.Equal("Môn nợ: TOAN-Toan" & vbCrLf & "LY-Ly" & vbCrLf & "HOA-Hoa- Chưa có điểm TBCHT", Mo().TongHop_XetThiNoThiTotNghiep_NC().Rows(2)("Ly_do"))
+        ' a graduation project nobody has passed is counted apart and takes nothing off the owed courses
+        TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (103, 'DA', 'Do an')", "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Mon_tot_nghiep) VALUES (5, 103, 4, 2, 5, 1)")
+        For Each t In {Mo().TongHop_XetThiNoThiTotNghiep(rl.DefaultView), Mo().TongHop_XetThiNoThiTotNghiep_ThangDiem10(rl.DefaultView)}
+            Assert.Equal("0:1,1:1,0:0", String.Join(",", t.Rows.Cast(Of DataRow).Select(Function(r) r("So_mon_no") & ":" & r("So_mon_no_mon_do_an"))))
+        Next
     End Sub
     <Fact>
     Public Sub DropsSurplusElectiveScores()
