@@ -135,6 +135,9 @@ Partial Public Class Diem_Bussines
         Doc_tham_so_he_thong("", False)
         For i As Integer = 0 To dtDanhSachSinhVien.Rows.Count - 1
             drSV = dt.NewRow
+            drSV("ID_sv") = dtDanhSachSinhVien.Rows(i)("ID_sv")
+            drSV("Ho_ten") = dtDanhSachSinhVien.Rows(i)("Ho_ten")
+            drSV("Ma_sv") = dtDanhSachSinhVien.Rows(i)("Ma_sv")
             idx_diem = Tim_idx(dtDanhSachSinhVien.Rows(i)("ID_sv").ToString, ID_mon)
             drSV("Locked") = 0
             drSV("idx_diem") = -1
@@ -177,6 +180,7 @@ Partial Public Class Diem_Bussines
             Else
                 drSV("Diem_chu") = ""
             End If
+            dt.Rows.Add(drSV)
         Next
         Return dt
     End Function

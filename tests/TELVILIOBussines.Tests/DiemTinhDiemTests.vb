@@ -281,6 +281,10 @@ Public Class DiemTinhDiemTests
         Assert.Equal("P01", Hang(kt, "10")("So_phach1"))
         ' the exam-organisation sheet follows OrderBy
         Assert.Equal("12,11,10", Ids(bs.DanhSachDiemThiLan1_ToChucThi(5, 1, NH, 0)))
+        ' the second organisation list keeps the list's own order and names each student
+        Dim sai = bs.DanhSachDiemThiLan1_Sai(5, False, 1, NH, 0)
+        Assert.Equal("10,11,12", Ids(sai))
+        Assert.Equal("SV10 An 6.6 B", Hang(sai, "10")("Ma_sv") & " " & Hang(sai, "10")("Ho_ten") & " " & Hang(sai, "10")("Diem_thi") & " " & Hang(sai, "10")("Diem_chu"))
     End Sub
 
     <Fact>
