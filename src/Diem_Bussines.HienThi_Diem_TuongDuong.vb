@@ -227,10 +227,10 @@ Partial Public Class Diem_Bussines
                             diem_thi.Nam_hoc_thi = dr("Nam_hoc_thi")
                             diem_thi.Lan_thi = dr("Lan_thi")
                             diem_thi.Ky_dang_ky = dr("ky_phu")
-                            Double.TryParse(dr("TBCMH"), diem_thi.TBCMH)
-                            If dr.Table.Columns.Contains("Diem_thi") Then Double.TryParse(dr("Diem_thi"), diem_thi.Diem_thi)
-                            diem_thi.Diem_chu = dr("Diem_chu")
-                            Double.TryParse(dr("Diem_so"), diem_thi.Diem_so)
+                            Double.TryParse(dr("TBCMH").ToString, diem_thi.TBCMH)
+                            If dr.Table.Columns.Contains("Diem_thi") Then Double.TryParse(dr("Diem_thi").ToString, diem_thi.Diem_thi)
+                            diem_thi.Diem_chu = dr("Diem_chu").ToString
+                            Double.TryParse(dr("Diem_so").ToString, diem_thi.Diem_so)
                             diem.dsDiemThi.Add(diem_thi)
                             If dr.Table.Columns.Contains("Ghi_chu") Then diem_thi.Ghi_chu = dr("Ghi_chu").ToString
                             Dim ds As New List(Of TELVILIODiemThi)
@@ -277,10 +277,10 @@ Partial Public Class Diem_Bussines
                             diem_thi.Nam_hoc_thi = dr("Nam_hoc_thi")
                             diem_thi.Lan_thi = dr("Lan_thi")
                             diem_thi.Ky_dang_ky = dr("ky_phu")
-                            Double.TryParse(dr("TBCMH"), diem_thi.TBCMH)
-                            If dr.Table.Columns.Contains("Diem_thi") Then Double.TryParse(dr("Diem_thi"), diem_thi.Diem_thi)
-                            diem_thi.Diem_chu = dr("Diem_chu")
-                            Double.TryParse(dr("Diem_so"), diem_thi.Diem_so)
+                            Double.TryParse(dr("TBCMH").ToString, diem_thi.TBCMH)
+                            If dr.Table.Columns.Contains("Diem_thi") Then Double.TryParse(dr("Diem_thi").ToString, diem_thi.Diem_thi)
+                            diem_thi.Diem_chu = dr("Diem_chu").ToString
+                            Double.TryParse(dr("Diem_so").ToString, diem_thi.Diem_so)
 
                             If dr.Table.Columns.Contains("Ghi_chu") Then diem_thi.Ghi_chu = dr("Ghi_chu").ToString
                             diem.dsDiemThi.Add(diem_thi)

@@ -60,13 +60,16 @@ Public Class DiemTests
         ' by progress: the subjects of the programme's term 2; certificate subjects only: none here
         Assert.Equal("LY", New Diem_Bussines("DV", 0, HK, NH, "1", 5, SinhVien(10), "2").TELVILIOMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(0).Ky_hieu)
         Assert.Equal(0, New Diem_Bussines("DV", 0, HK, NH, "1", 5, SinhVien(10), "", True).TELVILIOMonHoc.Count)
-        TestDb.Run("INSERT INTO PLAN_MonTuongDuong (ID_dt, ID_mon, ID_mon_tuong_duong1) VALUES (5, 101, 100)")
+        ' An's sitting of the equivalent has no average, letter or 4-point mark yet
+        TestDb.Run("INSERT INTO PLAN_MonTuongDuong (ID_dt, ID_mon, ID_mon_tuong_duong1) VALUES (5, 101, 100)",
+                   "UPDATE MARK_DiemThi SET TBCMH = NULL, Diem_chu = NULL, Diem_so = NULL WHERE ID_diem = 1")
         ' programme by term: grades of the classes across all terms, subjects graded in the term,
         ' and subject 101 passed through its equivalent 100
         Dim p As New Diem_Bussines("DV", 0, HK, NH, "1", 5, SinhVien(10, 11))
         Assert.Equal("10:100,11:100,10:101,11:101", Ban(p))
         Assert.Equal("Toan (TOAN)", p(3).Mon_tuong_duong)
         Assert.Equal(3.1, p(3).dsDiemThi.TBCMH_lan(1, 0, ""))
+        Assert.Equal("0:", p(2).dsDiemThi.TBCMH_lan(1, HK, NH) & ":" & p(2).dsDiemThi.Diem_chu_lan(1, HK, NH))
         Assert.Equal("TOAN,LY", String.Join(",", p.DanhSachMonHoc().Rows.Cast(Of DataRow).Select(Function(x) x("Ky_hieu"))))
         ' several programmes (ID_dt as text): the classes' grades of the term, with equivalents
         Assert.Equal("10:100,11:100,10:101,11:101", Ban(New Diem_Bussines("DV", 0, HK, NH, "1", "5", SinhVien(10, 11))))
