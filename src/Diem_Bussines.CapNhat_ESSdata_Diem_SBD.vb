@@ -462,6 +462,27 @@ Partial Public Class Diem_Bussines
 
                                 ElseIf Lan_thi = 3 Then
 
+                                    ' Attempt 3 needs the scores of attempts 1 and 2; it then
+                                    ' joins the student's main record like attempt 2.
+                                    Dim Loi_lan_truoc As String = Check_DiemLanThi(Lan_thi, dtdiem)
+                                    If Loi_lan_truoc <> "" Then
+                                        dtDiem_MoiTonTai.DefaultView.Sort = "ID_sv"
+                                        dtDiem_MoiChuan.DefaultView.Sort = "ID_sv"
+                                        If dtDiem_MoiTonTai.DefaultView.Find(ID_sv) < 0 And dtDiem_MoiChuan.DefaultView.Find(ID_sv) < 0 Then
+                                            AddRowTable(dtDiem_Sai, ID_sv, Ma_sv, Hoc_ky, Nam_hoc, Lan_thi, _
+                                                ID_dv, ID_mon, ID_thanh_phan, Ty_le, TELVILIODiem, Loi_lan_truoc, ID_dt, Ho_ten, Ten_lop, _
+                                                0, 0, 0)
+                                        End If
+                                    Else
+                                        dtDiem_Sai.DefaultView.Sort = "ID_sv"
+                                        dtDiem_MoiTonTai.DefaultView.Sort = "ID_sv"
+                                        If dtDiem_Sai.DefaultView.Find(ID_sv) < 0 And dtDiem_MoiTonTai.DefaultView.Find(ID_sv) < 0 Then
+                                            AddRowTable(dtDiem_MoiChuan, ID_sv, Ma_sv, Hoc_ky, Nam_hoc, Lan_thi, _
+                                                ID_dv, ID_mon, ID_thanh_phan, Ty_le, TELVILIODiem, "Dữ liệu phù hợp", ID_dt, Ho_ten, Ten_lop, _
+                                                0, 0, dtdiem.Rows(0)("ID_diem_main").ToString)
+                                        End If
+                                    End If
+
                                 ElseIf Lan_thi = 1 Then
 
                                     dtdiem.DefaultView.RowFilter = "1=1"

@@ -118,7 +118,22 @@ Partial Public Class Diem_Bussines
                                         End If
                                     End If
                                 ElseIf Lan_thi = 3 Then
-
+                                    ' Attempt 3 needs the scores of attempts 1 and 2; it then
+                                    ' joins the student's main record like attempt 2.
+                                    Dim Loi_lan_truoc As String = Check_DiemLanThi(Lan_thi, dtDiem_tontai_sv)
+                                    If Loi_lan_truoc <> "" Then
+                                        dtDiem_MoiTonTai.DefaultView.Sort = "ID_sv"
+                                        dtDiem_MoiChuan.DefaultView.Sort = "ID_sv"
+                                        If dtDiem_MoiTonTai.DefaultView.Find(Ma_sv) < 0 And dtDiem_MoiChuan.DefaultView.Find(Ma_sv) < 0 Then
+                                            AddRowTable(dtDiem_Sai, Ma_sv, Ma_sv_find, Hoc_ky, Nam_hoc, Lan_thi, ID_dv, ID_mon, ID_thanh_phan, Ty_le, Diem_sv, Loi_lan_truoc, Ten_lop, ho_ten, Ten_khoa, 0, 0, 0)
+                                        End If
+                                    Else
+                                        dtDiem_Sai.DefaultView.Sort = "ID_sv"
+                                        dtDiem_MoiTonTai.DefaultView.Sort = "ID_sv"
+                                        If dtDiem_Sai.DefaultView.Find(Ma_sv) < 0 And dtDiem_MoiTonTai.DefaultView.Find(Ma_sv) < 0 Then
+                                            AddRowTable(dtDiem_MoiChuan, Ma_sv, Ma_sv_find, Hoc_ky, Nam_hoc, Lan_thi, ID_dv, ID_mon, ID_thanh_phan, Ty_le, Diem_sv, "Dữ liệu phù hợp", Ten_lop, ho_ten, Ten_khoa, 0, 0, CLng(dtDiem_tontai_sv.Rows(0)("ID_diem_main").ToString))
+                                        End If
+                                    End If
                                 ElseIf Lan_thi = 1 Then
                                     dtDiem_tontai_sv.DefaultView.RowFilter = "1=1"
                                     dtDiem_tontai_sv.DefaultView.RowFilter = "Lan_thi=1"

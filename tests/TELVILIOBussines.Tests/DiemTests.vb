@@ -336,6 +336,28 @@ Public Class DiemTests
     End Sub
 
     <Fact>
+    Public Sub ImportTakesAThirdAttemptOnlyAfterTwoScoredOnes()
+        ' An's second sitting has no score yet; Binh has scores for both
+        TestDb.Run("INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Hoc_ky_thi, Nam_hoc_thi) VALUES (1, 2, 1, '2024-2025')")
+        Dim d As New Diem_Bussines()
+        Dim tonTai, moiTonTai, sai, moiChuan As DataTable
+        d.CapNhat_ESSdata(Bang({"SV10", "5"}, {"SV11", "7"}), "DV", "1", NH, 3, 100, "Ma", "Diem", tonTai, moiTonTai, sai, moiChuan)
+        Assert.Equal("SV10:5:Chưa có điểm thi lần 2", Dong(sai))
+        Assert.Equal("SV11:7:Dữ liệu phù hợp", Dong(moiChuan))
+        Assert.Equal(2, CInt(moiChuan.Rows(0)("ID_diem_main")))
+        ' the same by exam number
+        Dim phong As New DataTable
+        phong.Columns.Add("So_bao_danh", GetType(Integer)) : phong.Columns.Add("Ma_sv") : phong.Columns.Add("ID_dt") : phong.Columns.Add("ID_sv") : phong.Columns.Add("Ho_ten") : phong.Columns.Add("Ten_lop")
+        phong.Rows.Add(100, "SV10", "5", "10", "An", "K60A") : phong.Rows.Add(101, "SV11", "5", "11", "Binh", "K60A")
+        Dim sheet As New DataTable
+        sheet.Columns.Add("SBD") : sheet.Columns.Add("Diem")
+        sheet.Rows.Add("100", "5") : sheet.Rows.Add("101", "7")
+        d.CapNhat_ESSdata_Diem_SBD(phong, sheet, "DV", "1", NH, 3, 100, "SBD", "Diem", tonTai, moiTonTai, sai, moiChuan)
+        Assert.Equal("SV10:5:Chưa có điểm thi lần 2", Dong(sai))
+        Assert.Equal("SV11:7:Dữ liệu phù hợp", Dong(moiChuan))
+    End Sub
+
+    <Fact>
     Public Sub ImportsComponentScoresAndScoresByExamNumber()
         Dim d As New Diem_Bussines()
         Dim tonTai, moiTonTai, sai, moiChuan As DataTable
