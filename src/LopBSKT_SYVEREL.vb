@@ -149,7 +149,7 @@ Public Class LopBSKT_SYVEREL
                 lopTinChi.Ten_lop_bskt &= "(Thực hành L:" & lopTinChi.STT_lop_lt & ")"
             End If
             lopTinChi.Ten_mon = dr("Ten_mon").ToString()
-            lopTinChi.So_sv = IIf(IsNumeric(dr("So_sv_min")), dr("So_sv_max"), 0) 'Column : Đã kiểm tra trong DB
+            lopTinChi.So_sv = IIf(IsNumeric(dr("So_sv_max")), dr("So_sv_max"), 0) 'Column : Đã kiểm tra trong DB
             ' Parses the comma-separated major ids into a list of positive integers.
             lopTinChi.ID_chuyen_nganhs = LopBSKTModel(dr("ID_chuyen_nganhs").ToString())
             lopTinChi.Ho_ten = dr("Ho_ten").ToString() 'Column : Đã kiểm tra trong DB

@@ -141,6 +141,9 @@ Public Class LopBSKTSyverelTests
         ky.ConvertToTuanInDB(lop)
         Assert.Equal("44-51", lop.Tu_tuan & "-" & lop.Den_tuan)
         Assert.Equal({1, 3}, ky.LopBSKTModel("1,x,-2,3"))
+        ' the size shown is the maximum, whether or not a minimum is set
+        TestDb.Run("UPDATE PLAN_LopTinChi_TC SET So_sv_min = NULL WHERE ID_lop_bskt = 11", "UPDATE PLAN_LopTinChi_TC SET So_sv_max = NULL WHERE ID_lop_bskt = 12")
+        Assert.Equal("11:40,12:0", String.Join(",", New LopBSKT_SYVEREL(5, 36, 40).GetListLopTinChi().Select(Function(x) x.ID_lop_bskt & ":" & x.So_sv)))
     End Sub
 
     <Fact>
