@@ -203,6 +203,7 @@ Partial Public Class Diem_Bussines
             '
             Dim mon_cu As Integer = 0
             Dim sv_cu As String = ""
+            Dim thi_cu As String = ""
             If dt.Rows.Count > 0 Then
 
                 For Each dr In dt.Rows
@@ -215,10 +216,10 @@ Partial Public Class Diem_Bussines
                     If Not index_diem < 0 Then
 
                         diem = TELVILIODiem(index_diem)
-                        ' Only the first of consecutive rows for the same student and subject adds
-                        ' an exam. Later rows only add components, so the rows must be grouped by
-                        ' student and subject.
-                        If mon_cu <> dr("ID_mon") Or Not sv_cu = dr("ID_sv").ToString Then
+                        ' Only the first of consecutive rows for the same student, subject and
+                        ' sitting adds an exam. Later rows only add components, so the rows must be
+                        ' grouped by student, subject and sitting.
+                        If mon_cu <> dr("ID_mon") Or Not sv_cu = dr("ID_sv").ToString Or Not thi_cu = dr("Nam_hoc_thi") & "|" & dr("Hoc_ky_thi") & "|" & dr("Lan_thi") & "|" & dr("ky_phu") Then
                             diem.Mon_tuong_duong = dr("Ten_mon_tuong_duong1").ToString & " (" & dr("Ky_hieu_tuong_duong1").ToString & ")"
                             If Not dr("Ten_mon_tuong_duong2").ToString = "" Then
                                 diem.Mon_tuong_duong += "; " & dr("Ten_mon_tuong_duong2").ToString & " (" & dr("Ky_hieu_tuong_duong2").ToString & ")"
@@ -297,6 +298,7 @@ Partial Public Class Diem_Bussines
                     End If
                     mon_cu = dr("ID_mon")
                     sv_cu = dr("ID_sv").ToString
+                    thi_cu = dr("Nam_hoc_thi") & "|" & dr("Hoc_ky_thi") & "|" & dr("Lan_thi") & "|" & dr("ky_phu")
                 Next
             End If
         Catch ex As Exception

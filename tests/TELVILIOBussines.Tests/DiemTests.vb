@@ -69,6 +69,8 @@ Public Class DiemTests
         Assert.Equal("10:100,11:100,10:101,11:101", Ban(p))
         Assert.Equal("Toan (TOAN)", p(3).Mon_tuong_duong)
         Assert.Equal(3.1, p(3).dsDiemThi.TBCMH_lan(1, 0, ""))
+        ' Binh's resit of the equivalent counts as well
+        Assert.Equal(6.3, p(3).dsDiemThi.TBCMH_max(0, ""))
         Assert.Equal("0:", p(2).dsDiemThi.TBCMH_lan(1, HK, NH) & ":" & p(2).dsDiemThi.Diem_chu_lan(1, HK, NH))
         Assert.Equal("TOAN,LY", String.Join(",", p.DanhSachMonHoc().Rows.Cast(Of DataRow).Select(Function(x) x("Ky_hieu"))))
         ' several programmes (ID_dt as text): the classes' grades of the term, with equivalents
