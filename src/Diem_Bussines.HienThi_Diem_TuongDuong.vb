@@ -209,6 +209,7 @@ Partial Public Class Diem_Bussines
                 For Each dr In dt.Rows
                     Dim diem As New TELVILIODiem
                     Dim diem_thi As New TELVILIODiemThi
+                    Dim thi As String = dr("Nam_hoc_thi") & "|" & dr("Hoc_ky_thi") & "|" & dr("Lan_thi") & "|" & dr("ky_phu")
                     ' A negative index means this student has no grade for the subject yet, and
                     ' one is created in the Else branch.
                     index_diem = Tim_idx(dr("ID_sv").ToString, dr("ID_mon"))
@@ -219,7 +220,7 @@ Partial Public Class Diem_Bussines
                         ' Only the first of consecutive rows for the same student, subject and
                         ' sitting adds an exam. Later rows only add components, so the rows must be
                         ' grouped by student, subject and sitting.
-                        If mon_cu <> dr("ID_mon") Or Not sv_cu = dr("ID_sv").ToString Or Not thi_cu = dr("Nam_hoc_thi") & "|" & dr("Hoc_ky_thi") & "|" & dr("Lan_thi") & "|" & dr("ky_phu") Then
+                        If mon_cu <> dr("ID_mon") Or Not sv_cu = dr("ID_sv").ToString Or Not thi_cu = thi Then
                             diem.Mon_tuong_duong = dr("Ten_mon_tuong_duong1").ToString & " (" & dr("Ky_hieu_tuong_duong1").ToString & ")"
                             If Not dr("Ten_mon_tuong_duong2").ToString = "" Then
                                 diem.Mon_tuong_duong += "; " & dr("Ten_mon_tuong_duong2").ToString & " (" & dr("Ky_hieu_tuong_duong2").ToString & ")"
@@ -298,7 +299,7 @@ Partial Public Class Diem_Bussines
                     End If
                     mon_cu = dr("ID_mon")
                     sv_cu = dr("ID_sv").ToString
-                    thi_cu = dr("Nam_hoc_thi") & "|" & dr("Hoc_ky_thi") & "|" & dr("Lan_thi") & "|" & dr("ky_phu")
+                    thi_cu = thi
                 Next
             End If
         Catch ex As Exception
