@@ -279,7 +279,7 @@ Partial Public Class Diem_Bussines
                             ' every label keeps the "YYYY-YYYY" form. From "2020-2021" onward the
                             ' configured thresholds apply. Before it, the fixed limits 5 and 4
                             ' apply.
-                            If Nam_hoc >= "2020-2021" Then
+                            If mSinhVien.Nam_hoc >= "2020-2021" Then
                                 If Diem_kiem_tra_bo_phan_dat_Active Then
                                     If mSinhVien.dsDiemThanhPhan(i_tp).Diem < Diem_kiem_tra_bo_phan_dat Then
                                         Dat_ve_X = True
@@ -302,7 +302,7 @@ Partial Public Class Diem_Bussines
                                 DiemX_ChiTiet &= "+" & mSinhVien.dsDiemThanhPhan(i_tp).Diem & "*" & mSinhVien.dsDiemThanhPhan(i_tp).Ty_le
                             End If
                         Else
-                            If Nam_hoc >= "2020-2021" Then
+                            If mSinhVien.Nam_hoc >= "2020-2021" Then
                                 If Diem_chuyen_can_dat_Active Then
                                     If mSinhVien.dsDiemThanhPhan(i_tp).Diem < Diem_chuyen_can_dat Then
                                         Dat_ve_Diem_Chuyen_Can = True
@@ -328,7 +328,7 @@ Partial Public Class Diem_Bussines
                 DiemKT = Math.Round(DiemKT / Ty_le, 1)
             End If
             Dim Ly_Do As String = ""
-            If Nam_hoc >= "2020-2021" Then
+            If mSinhVien.Nam_hoc >= "2020-2021" Then
                 If Diem_kiem_tra_bo_phan_dat_Active Then
                     If DiemKT < Diem_kiem_tra_bo_phan_dat Then
                         Ly_Do = "Điểm X không đạt: " & DiemKT & " chi tiết: " & DiemX_ChiTiet

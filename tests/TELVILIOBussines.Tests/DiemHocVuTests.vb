@@ -77,6 +77,10 @@ Public Class DiemHocVuTests
         Dim nguoc As New Diem_Bussines("DV", 1, NH, 100, "1", SinhVien(12, 11, 10))
         Assert.Equal("11,12", Cot(nguoc.DanhSachKhongDuDieuKienDuThi(100, 5, nguoc.DanhSachKhongDuDieuKienDuThi_TheoHocPhi(100, 1, NH, 1, 0, 0)).DefaultView.ToTable, "ID_sv"))
         Assert.Equal("10", Cot(d.DanhSachDuDieuKienDuThi_TheoHocTap(100), "ID_sv"))
+        ' a 2024-2025 class takes the configured limits: attendance 4.5 < 5 bars Binh from the eligible list
+        TestDb.Run("UPDATE MARK_DiemThanhPhan SET Diem = 4.5 WHERE ID_diem = 2 AND ID_thanh_phan = 1")
+        Assert.Equal("10", Cot(New Diem_Bussines("DV", 1, NH, 100, "1", SinhVien(10, 11, 12)).DanhSachDuDieuKienDuThi_TheoHocTap(100), "ID_sv"))
+        TestDb.Run("UPDATE MARK_DiemThanhPhan SET Diem = 0 WHERE ID_diem = 2 AND ID_thanh_phan = 1")
         ' credit-class session: weighted component average below 5 -> Chi (9*10 + 0*30)/40 = 2.25
         Dim tc As New Diem_Bussines("DV", 1, NH, 100, 0, 0, SinhVien(10, 11, 12))
         Dim tran As DataTable = tc.DanhSachKhongDuDieuKienDuThi(100, 5)
