@@ -304,7 +304,7 @@ Partial Public Class Diem_Bussines
                     ' skipped.
                     c_thanh_phan_cha = dsThanhPhanThi.Tim_idx(dsBang.Rows(i)("ID_thanh_phan_thi"))
                     If c_thanh_phan_cha >= 0 Then
-                        If dsID_TP_chon.IndexOf(c_thanh_phan_cha.ToString + ",") < 0 Then
+                        If ("," & dsID_TP_chon).IndexOf("," & c_thanh_phan_cha.ToString + ",") < 0 Then
                             dsID_TP_chon += c_thanh_phan_cha.ToString + ","
                             dsThanhPhanThi.TELVILIOThanhPhanThi(c_thanh_phan_cha).Ty_le = dsBang.Rows(i)("Ty_le")
                             dsThanhPhanThi.TELVILIOThanhPhanThi(c_thanh_phan_cha).Nhom = dsBang.Rows(i)("Nhom")

@@ -121,6 +121,12 @@ Public Class DiemTests
         Dim d As New Diem_Bussines("DV", HK, NH, 101, "1", SinhVien(10))
         Assert.Equal(2, d.So_thanh_phan_chon)
         Assert.Equal("QT,T12", String.Join(",", d.DanhSachThanhPhanChon().Rows.Cast(Of DataRow).Select(Function(x) x("Ky_hieu"))))
+        ' the exam components likewise: index 11 (ID 12) applied first does not hide index 1 (ID 2)
+        For k As Integer = 3 To 12
+            TestDb.Run(String.Format("INSERT INTO MARK_ThanhPhanThi (ID_thanh_phan_thi, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Chon_mac_dinh, Chuyen_can, Nhom, Ten_nhom, Ty_le_nhom, Diem_toi_da, DiemDatTu, ThiLai_KeThuaDiemDat) VALUES ({0}, {0}, 'E{0}', 'E{0}', 5, 0, 0, 1, 'Thi', 100, 10, 0, 0)", k))
+        Next
+        TestDb.Run("INSERT INTO MARK_ThanhPhanThi_Lop (ID_dv, Hoc_ky, Nam_hoc, ID_lop, ID_mon, Ky_dang_ky, ID_thanh_phan_thi, Ty_le, Nhom, Ty_le_nhom, Diem_toi_da, DiemDatTu, ThiLai_KeThuaDiemDat) VALUES ('DV', 1, '2024-2025', 1, 101, 0, 12, 30, 1, 100, 10, 0, 0), ('DV', 1, '2024-2025', 1, 101, 0, 2, 70, 1, 100, 10, 0, 0)")
+        Assert.Equal(2, New Diem_Bussines("DV", HK, NH, 101, "1", SinhVien(10)).So_thanh_phan_thi_chon)
     End Sub
 
     <Fact>
