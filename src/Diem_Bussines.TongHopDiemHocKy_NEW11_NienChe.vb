@@ -187,12 +187,12 @@ Partial Public Class Diem_Bussines
 
                                             So_mon_dat_duoc_trong_ky += 1
                                         End If
-                                    Case "C"
+                                    Case "D+", "C"
                                         If Diem_so < 2 Then
 
                                             So_mon_dat_duoc_trong_ky += 1
                                         End If
-                                    Case "B"
+                                    Case "C+", "B"
                                         If Diem_so < 2.5 Then
 
                                             So_mon_dat_duoc_trong_ky += 1

@@ -235,11 +235,11 @@ Partial Public Class Diem_Bussines
                                                 If Diem_He_4 < 1 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem_He_4 < 2 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem_He_4 < 2.5 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If

@@ -181,9 +181,9 @@ Partial Public Class Diem_Bussines
                                 End If
                             End If
                         End If
-                        ' Counts subjects below the chosen letter. D counts below 1, C below 2, B
-                        ' below 2.5, B+ below 3, A below 3.5 and A+ at or below 4. A letter
-                        ' outside the list counts nothing.
+                        ' Counts subjects below the chosen letter. D counts below 1, D+ and C below
+                        ' 2, C+ and B below 2.5, B+ below 3, A below 3.5 and A+ at or below 4. A
+                        ' letter outside the list counts nothing.
                         If Diem_chu_tu <> "" Then
                             'seach điểm chữ
                             If Diem_chu_tu = "D" Or Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Or Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Or Diem_chu_tu = "B+" Or Diem_chu_tu = "A" Or Diem_chu_tu = "A+" Then
@@ -192,13 +192,11 @@ Partial Public Class Diem_Bussines
                                         If TBCMH < 1 Then
                                             So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                         End If
-                                    Case "D+"
-                                    Case "C"
+                                    Case "D+", "C"
                                         If TBCMH < 2 Then
                                             So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                         End If
-                                    Case "C+"
-                                    Case "B"
+                                    Case "C+", "B"
                                         If TBCMH < 2.5 Then
                                             So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                         End If

@@ -157,20 +157,19 @@ Partial Public Class Diem_Bussines
                                         End If
                                     End If
                                     ' This counts subjects below the 4-point floor of the chosen
-                                    ' letter, for example below 2 for "C". "D+" and "C+" pass this
-                                    ' check but match no case, so they count nothing. "A+" counts
-                                    ' every score up to 4.
+                                    ' letter, for example below 2 for "C". "D+" counts as "C" and
+                                    ' "C+" as "B". "A+" counts every score up to 4.
                                     If Diem_chu_tu <> "" And (Diem_chu_tu = "D" Or Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Or Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Or Diem_chu_tu = "B+" Or Diem_chu_tu = "A" Or Diem_chu_tu = "A+") Then
                                         Select Case Diem_chu_tu
                                             Case "D"
                                                 If Diem_so < 1 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem_so < 2 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem_so < 2.5 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If

@@ -321,6 +321,10 @@ Public Class DiemTongKetTests
         ' subjects below C: SV11 has TOAN (0) and LY (1), SV10 none
         Dim t = Ky(1).TongHopDiemHocKy_ThangDiem4(0, 1, 1, True, False, 1, NH, Diem_chu_tu:="C")
         Assert.Equal("0,2", V(t, "10", "So_mon_dat_diem_D_xuong") & "," & V(t, "11", "So_mon_dat_diem_D_xuong"))
+        ' C+ counts as B, below 2.5: in the year sheets SV10's HOA (2) counts too
+        Dim dem = Function(dt As DataTable) V(dt, "10", "So_mon_dat_diem_D_xuong") & "," & V(dt, "11", "So_mon_dat_diem_D_xuong")
+        Assert.Equal("0,2|0,2|1,2|1,2", String.Join("|", {dem(Ky(1).TongHopDiemHocKy_ThangDiem4(0, 1, 1, True, False, 1, NH, Diem_chu_tu:="C+")), dem(Ky(1).TongHopDiemHocKy_NEW11_NienChe(0, 1, 2, True, False, 1, NH, Diem_chu_tu:="C+")),
+                                                         dem(Ky(0).TongHopDiemNamHoc_NEW_NienChe(0, NH, 1, 2, True, False, Diem_chu_tu:="C+")), dem(Ky(0).TongHopDiemNamHoc_NEW_NienChe_TienDo(0, NH, 1, 2, True, False, Diem_chu_tu:="C+"))}))
     End Sub
     <Fact>
     Public Sub LetterModeShowsTheLetterInEverySheet()
