@@ -367,9 +367,8 @@ Partial Public Class Diem_Bussines
                             DiemHe4 = Math.Round(aDiem.dsDiemThi.Diem_so_Xet_HB(1, Hoc_ky, Nam_hoc) + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         Else
                             ' Without isAllMon, the first-sitting score is read for the
-                            ' subject's planned term, not the requested one. Letter grade,
-                            ' 10-point score and note still use the requested term.
-                            DiemHe4 = Math.Round(aDiem.dsDiemThi.Diem_so_Xet_HB(1, HK1, NK1) + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
+                            ' requested term too, like the letter grade, 10-point score and note.
+                            DiemHe4 = Math.Round(aDiem.dsDiemThi.Diem_so_Xet_HB(1, Hoc_ky, Nam_hoc) + 0.00001, Lam_tron_TBCMH, MidpointRounding.AwayFromZero)
                         End If
                         DiemChu = aDiem.dsDiemThi.Diem_chu_lan_TH(1, Hoc_ky, Nam_hoc, 0, False)
                         DiemThap_thangdiem_10 = Math.Round(aDiem.dsDiemThi.TBCMH_lan_TH(1, Hoc_ky, Nam_hoc, 0) + 0.00001, Lam_tron_TBCMH)

@@ -385,6 +385,8 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal(",1", Cot(Lop(1, "2024-2025").TongHopDiemHocKy_XetHocBong_KhongChinQuy(1, 1, True, False, 1, "2024-2025", True, False), "So_mon_duoi_C"))
         ' with the whole programme loaded, term 2 weighs only its own LY (B+ 3.5 for An), not TOAN taken on schedule in term 1
         Assert.Equal("10:3.5", Cot(Lop().TongHopDiemHocKy_XetHocBong_KhongChinQuy(1, 1, True, False, 2, "2024-2025", True, False), "ID_sv", "TBCHT").Split(","c)(0))
+        ' and reads TOAN's 4-point mark in term 2, where it has none: Binh's term-1 D is not counted below C there
+        Assert.Equal("10::,11::1", Cot(Lop().TongHopDiemHocKy_XetHocBong_KhongChinQuy(1, 1, True, False, 2, "2024-2025", True, False), "ID_sv", "M5", "So_mon_duoi_C"))
         Assert.Equal("True,False", Cot(Lop(1, "2024-2025").TongHopDiemHocKy_XetHocBong_Old(1, 1, True, False, 1, "2024-2025", True), "Dat_tien_do"))
     End Sub
 End Class
