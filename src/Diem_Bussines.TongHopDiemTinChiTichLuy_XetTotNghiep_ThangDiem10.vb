@@ -764,7 +764,7 @@ Partial Public Class Diem_Bussines
                                     If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon).Mon_tot_nghiep Then
                                         TBCHT_Diemc_Max += TBC_he_10 * So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).He_so_diem
                                         TBCHT10_Diemc_Max += Diem_so_Diem_max * So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).He_so_diem
-                                        Trung_binh_lan_dau_Diem_so += Diem_so_Diem_max * So_hoc_trinh
+                                        Trung_binh_lan_dau_Diem_so += TBC_he_10 * So_hoc_trinh
                                         So_hoc_trinh_tl_He_so += So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).He_so_diem
                                         So_hoc_trinh_tl += So_hoc_trinh
                                         So_hoc_trinh_Trung_binh_lan_dau += So_hoc_trinh

@@ -835,7 +835,7 @@ Partial Public Class Diem_Bussines
                                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).Mon_tot_nghiep Then
                                             TSTG_Diem4 += DiemCDthang10 * So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
                                             TSTG_Diem10 += diemCD * So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
-                                            TSGT_Diem10 += diemCD * So_hoc_trinh
+                                            TSGT_Diem10 += DiemCDthang10 * So_hoc_trinh
                                             TSMS_Diem4 += So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
                                             TSMS_Diem10 += So_hoc_trinh
                                             TSHT_TN += So_hoc_trinh

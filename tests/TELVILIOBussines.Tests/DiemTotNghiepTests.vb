@@ -304,6 +304,9 @@ Public Class DiemXetTotNghiepTests
         ' Ly as a graduation course: An's B+ gives TBCDA 3.5, not the 10-point 8
         TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1, He_so_diem = 1 WHERE ID_mon = 6")
         Assert.Equal("10:3.5", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), "ID_sv", "TBCDA").Split(","c)(0))
+        ' as do the review by student scope and the 10-point review, whose other graduation-course paths add the 4-point mark
+        Assert.Equal("10:3.5", Cot(Lop().TongHopDiem_XetTotNghiep_TheoPhamViSinhVien("2028", Nothing), "ID_sv", "TBCDA").Split(","c)(0))
+        Assert.Equal("10:3.5", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing), "ID_sv", "TBCDA").Split(","c)(0))
     End Sub
 
     <Fact>
