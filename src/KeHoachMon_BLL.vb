@@ -120,8 +120,8 @@ Public Class KeHoachMon_BLL
     ''' <summary>
     ''' Rebuilds plan entries for one intake from the courses its admitted candidates must take.
     ''' Each course row is matched against the entries already held in this list. A match is updated
-    ''' in place; anything else is inserted. Load the list for the same intake first, or every row
-    ''' is treated as new.
+    ''' in place; anything else is inserted. Load the list for the same intake first: with another
+    ''' intake's list every row is treated as new, and with none the call throws.
     ''' </summary>
     Public Sub TaoKehoachChiTietMon(ByVal ID_dot_tuyen As Integer)
 
@@ -175,7 +175,7 @@ Public Class KeHoachMon_BLL
                 End If
             Next
         Catch ex As Exception
-
+            Throw (ex)
         End Try
 
     End Sub

@@ -521,6 +521,11 @@ Public Class KeHoachMonTests
     End Sub
 
     <Fact>
+    Public Sub GeneratingThePlanWithoutALoadedListReportsTheError()
+        Assert.Throws(Of NullReferenceException)(Sub() Call New KeHoachMon_BLL().TaoKehoachChiTietMon(5))
+    End Sub
+
+    <Fact>
     Public Sub SavesAnEntryAndAssignsTeacherAndRoom()
         Dim bu As New KeHoachMon_BLL()
         Assert.Equal(1, bu.Insert_KeHoachMon(New KeHoachMon With {.ID_dot_tuyen = 5, .Nam_hoc = "2025", .ID_he = 2, .ID_chuyen_nganh = 1000, .ID_mon = 51, .Ly_thuyet = 30, .So_hoc_trinh = 2}))
