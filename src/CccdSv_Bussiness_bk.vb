@@ -309,6 +309,7 @@ Public Class CccdSv_Bussiness_bk
 
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
 End Class

@@ -167,17 +167,18 @@ Public Class LuanAnDangKyYTuong_Bussines
     ''' </summary>
     Public Sub AddKhenThuong(ByRef dtDSSV As DataTable, ByVal Hoc_ky As Integer, ByVal Nam_hoc As String)
         Try
-            ' Throws if the column already exists, and the catch below then leaves the table
-            ' unchanged, so call this once per table.
+            ' Throws if the column already exists, leaving the table unchanged, so call this once
+            ' per table.
             dtDSSV.Columns.Add("Khen_thuong", GetType(String))
             For i As Integer = 0 To dtDSSV.Rows.Count - 1
                 ' A DBNull ID_xep_loai makes CInt throw. The loop stops there, with earlier rows
-                ' already filled.
+                ' already filled, and the error reaches the caller.
                 If CInt(dtDSSV.Rows(i)("ID_xep_loai")) > 0 And CInt(dtDSSV.Rows(i)("ID_xep_loai")) <= 3 Then
                     dtDSSV.Rows(i)("Khen_thuong") = "SV " & dtDSSV.Rows(i)("Xep_loai")
                 End If
             Next
         Catch exp As Exception
+            Throw exp
         End Try
     End Sub
 End Class

@@ -65,6 +65,15 @@ Public Class LuanAnTests
     End Sub
 
     <Fact>
+    Public Sub YTuong_AddKhenThuongReportsARowWithoutRank()
+        Dim dt As New DataTable
+        dt.Columns.Add("ID_xep_loai", GetType(Integer))
+        dt.Columns.Add("Xep_loai", GetType(String))
+        dt.Rows.Add(DBNull.Value, "")
+        Assert.Throws(Of InvalidCastException)(Sub() Call New LuanAnDangKyYTuong_Bussines().AddKhenThuong(dt, 1, "2025-2026"))
+    End Sub
+
+    <Fact>
     Public Sub ThongTinLuanAn_KeepsTheRecordAndFindsItByIdIdeaOrStudent()
         Dim b As New ThongTinLuanAn_Bussines
         Dim id = b.ThongTinLuanAn_Insert(New TELVILIOThongTinLuanAn With {.ID_sv = 10, .ID_luan_an_y_tuong = 5, .Ten_luan_an_VN = "Mang noron", .Ma_cb1 = "CB1"})
