@@ -245,7 +245,8 @@ Partial Public Class Diem_Bussines
 
 
                     If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_monhoc).Mon_tot_nghiep Then
-                        If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_monhoc).Mon_tot_nghiep Then
+                        ' Kien_thuc 7 marks the thesis and 6 a course taken in place of it.
+                        If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_monhoc).Kien_thuc = 7 Then
                             File_tot_nghiep = True
                             ' Only a score from 0 up to, but not including, 5 is listed as a
                             ' failed thesis. Negative scores are not reported.
@@ -257,7 +258,7 @@ Partial Public Class Diem_Bussines
                                 End If
                             End If
 
-                        ElseIf dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_monhoc).Mon_tot_nghiep Then
+                        ElseIf dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_monhoc).Kien_thuc = 6 Then
                             File_thay_the_tn = True
                             If dsDiem.dsDiemThi.TBCMH_max_TongHop(0) >= 0 And dsDiem.dsDiemThi.TBCMH_max_TongHop(0) < 5 Then
                                 If Ly_do_mon_thaythe_tn.Trim = "" Then

@@ -334,6 +334,13 @@ Public Class DiemXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub TheAnnualReviewReportsAFailedThesisSubstitute()
+        ' Ly taken in place of the thesis (Kien_thuc 6); An fails it with 4.2
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1, Kien_thuc = 6 WHERE ID_mon = 6", "UPDATE MARK_DiemThi SET TBCMH = 4.2, Diem_chu = 'D', Diem_so = 1 WHERE ID_diem = 2")
+        Assert.Equal("- Môn HP thay thế TN:Ly(4.2)", Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_New_NC("2028").Rows(0)("No_Chuan_Dau_Ra"))
+    End Sub
+
+    <Fact>
     Public Sub ThePartnerReviewUsesTheHundredPointScale()
         Dim dt As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing)
         ' on that scale An's 8 and 9 fail too; Binh's 3 in the certificate subject counts as not taken
