@@ -236,10 +236,9 @@ Partial Public Class Diem_Bussines
             xeploai = dsXepHangNamDaoTao.TELVILIOXepHangNamDaoTao(Tong_So_TC_TL)
             If Tong_So_TC_TL > 0 Then
                 TBCTL_KyTruoc = Math.Round(Tong_Diem_TL / Tong_So_TC_TL + 0.000001, LamTron_Diem_TongHop)
-                ' The numerator counts only subjects not graded I, X or F, while the denominator
-                ' counts every subject with a score of 0 or more. Passed credits are a subset of
-                ' these, so this divisor is at least Tong_So_TC_TL and is never zero here.
-                Diem_TBC = Math.Round(Tong_Diem_TL / So_TCHT_KyTruoc + 0.000001, LamTron_Diem_TongHop)
+                ' Both totals count only subjects not graded I, X or F, so a failed subject does
+                ' not lower the year's average.
+                Diem_TBC = Math.Round(Tong_Diem_TL / Tong_So_TC_TL + 0.000001, LamTron_Diem_TongHop)
 
                 If NamXet_TBCHT_Active Then
                     If Diem_TBC < NamXet_TBCHT Then

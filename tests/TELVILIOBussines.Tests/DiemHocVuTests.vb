@@ -248,6 +248,14 @@ Public Class DiemHocVuTests
         Assert.Equal(2, x.Rows(2)("So_lan_vi_pham"))
     End Sub
     <Fact>
+    Public Sub OlderRegulationYearAverageLeavesOutFailedSubjects()
+        ' year minimum 0.5: Binh's F (3 cr) and D (2 cr) average 1 on the D, not 2/5 = 0.4
+        Dim sv As DataTable = HocVu()
+        TestDb.Run("INSERT INTO HT_ThamSoHeThong (ID_nhom, ID_tham_so, Gia_tri, Active, ThongTu_QuyChe) VALUES ('12', 'NamXet_TBCHT', '0.5', 1, '')")
+        Dim x As DataTable = New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv).XetLenLop_QuyCheCu(1, NH)
+        Assert.Equal("HK đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2", x.Rows(1)("Ly_do").ToString.Replace(vbCrLf, ""))
+    End Sub
+    <Fact>
     Public Sub TermReviewPreviousTermIsEachStudentsOwn()
         ' 2025-2026 term 1: An (cohort 2024) had 100 = B in 2024-2025 term 2; Chi (cohort 2025) is in her first term
         Diem("1:10:100:2;2:10:101:1;3:12:100:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:7:B:3")
