@@ -111,7 +111,7 @@ Partial Public Class Diem_Bussines
                         ' fixed-width "YYYY-YYYY".
                         If Diem_SV.Nam_hoc <= Nam_hoc Then
                             Diemmax = Diem_SV.dsDiemThi.Diem_so_max(0, "", False)
-                            Diem_Chu = Diem_SV.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_hoc)
+                            Diem_Chu = Diem_SV.dsDiemThi.Diem_chu_max(0, "", False)
                             ' Grades I, X and F still count toward studied credits below, but not
                             ' toward accumulated credits or the accumulated average.
                             If Diem_Chu.ToUpper <> "I" And Diem_Chu.ToUpper <> "X" And Diem_Chu.ToUpper <> "F" And Diemmax >= 0 Then

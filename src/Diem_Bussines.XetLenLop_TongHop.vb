@@ -87,7 +87,7 @@ Partial Public Class Diem_Bussines
                             Continue For
                         End If
                         Diem = obj.dsDiemThi.Diem_so_max(0, "", False)
-                        Grade = obj.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_hoc)
+                        Grade = obj.dsDiemThi.Diem_chu_max(0, "", False)
 
                         ' I, X and F grades stay out of the cumulative average (TBCTL) but still
                         ' count toward TBCHT below. Negative scores count toward neither.

@@ -255,6 +255,16 @@ Public Class DiemHocVuTests
         Dim x As DataTable = New Diem_Bussines("DV", 0, 1, NH, "1", 5, sv).XetLenLop_QuyCheCu(1, NH)
         Assert.Equal("HK đầu khoá học có TBCHT kỳ 0.4 < 0.8,Năm thứ 1 có TBCTL là 1< 1.2", x.Rows(1)("Ly_do").ToString.Replace(vbCrLf, ""))
     End Sub
+
+    <Fact>
+    Public Sub OlderRegulationDoesNotAccumulateAnEarlierTermsFailure()
+        ' term 2 review: An failed Toan (3 cr) in term 1 and has a B in Hoa (2 cr) in term 2
+        Diem("1:10:100:1;2:10:102:2", "", "1:1:2:F:0;2:1:7:B:3")
+        Dim x As DataTable = New Diem_Bussines("DV", 0, 0, NH, "1", 5, SinhVien(10)).XetLenLop_QuyCheCu(2, NH)
+        Assert.Equal("2:3", x.Rows(0)("So_TCTL") & ":" & x.Rows(0)("TBCTL"))
+        x = New Diem_Bussines("DV", 0, 0, NH, "1", 5, SinhVien(10)).XetLenLop_TongHop(2, NH)
+        Assert.Equal("2:3", x.Rows(0)("Tong_so_hoc_trinh") & ":" & x.Rows(0)("TBCTL"))
+    End Sub
     <Fact>
     Public Sub TermReviewPreviousTermIsEachStudentsOwn()
         ' 2025-2026 term 1: An (cohort 2024) had 100 = B in 2024-2025 term 2; Chi (cohort 2025) is in her first term
