@@ -238,7 +238,7 @@ Partial Public Class Diem_Bussines
                                         str_nam_hoc2 = dt_sinhvien.Rows(1)("Nam_hoc")
                                         ly_do2 = dt_sinhvien.Rows(1)("Ly_do")
                                     Else
-                                        Found1_2 = True
+                                        Found1_2 = False
                                     End If
                                 Else
                                     If Found1_2 Then

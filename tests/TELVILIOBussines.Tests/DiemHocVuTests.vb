@@ -224,6 +224,14 @@ Public Class DiemHocVuTests
         TestDb.Run("UPDATE MARK_DiemThi SET Ghi_chu_thi = 'Quay cop' WHERE ID_diem = 1")
         Assert.Equal("10:Quay cop", String.Join(",", d.Tong_hop_Mark_SinhVienViPham("DV", 1, NH, 100, 5).Rows.Cast(Of DataRow).Select(Function(r) r("ID_sv") & ":" & r("Ghi_chu_thi"))))
     End Sub
+    <Fact>
+    Public Sub WarningListsOfATermLeaveOutAStudentNotWarnedInIt()
+        ' term 2 review: Chi was warned in 2024-2025 term 1, 2023-2024 term 2 and 2022-2023 term 2, not in 2024-2025 term 2
+        TestDb.Run("INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Lan_canh_bao, Thoi_hoc, Ly_do) VALUES (12, 1, '2024-2025', 3, 1, 'C1'), (12, 2, '2023-2024', 2, 0, 'C2'), (12, 2, '2022-2023', 1, 0, 'C3')")
+        Dim l1 As DataTable = Nothing, l2 As DataTable = Nothing, l3 As DataTable = Nothing
+        Call New Diem_Bussines().XetLenLop_TongHop_DanhSach(l1, l2, l3, 2, NH, 2, 60, 7)
+        Assert.Equal("0,0,0", String.Join(",", {l1, l2, l3}.Select(Function(t) t.Rows.Count)))
+    End Sub
     ''' <summary>First term of cohort 2024-2028: An B+A (3.4), Binh F+D, Chi F only; first-term, any-term and year-1 rules on.</summary>
     Private Shared Function HocVu() As DataTable
         Diem("1:10:100:1;2:10:101:1;3:11:100:1;4:11:101:1;5:12:100:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:2:F:0;4:1:4.5:D:1;5:1:1:F:0")
