@@ -236,9 +236,9 @@ Partial Public Class Diem_Bussines
             xeploai = dsXepHangNamDaoTao.TELVILIOXepHangNamDaoTao(Tong_So_TC_TL)
             If Tong_So_TC_TL > 0 Then
                 TBCTL_KyTruoc = Math.Round(Tong_Diem_TL / Tong_So_TC_TL + 0.000001, LamTron_Diem_TongHop)
-                ' Both totals count only subjects not graded I, X or F, so a failed subject does
-                ' not lower the year's average.
-                Diem_TBC = Math.Round(Tong_Diem_TL / Tong_So_TC_TL + 0.000001, LamTron_Diem_TongHop)
+                ' The year's average is the accumulated one, over subjects not graded I, X or F,
+                ' so a failed subject does not lower it.
+                Diem_TBC = TBCTL_KyTruoc
 
                 If NamXet_TBCHT_Active Then
                     If Diem_TBC < NamXet_TBCHT Then
