@@ -357,7 +357,7 @@ Partial Public Class Diem_Bussines
             Them_TELVILIOThanhPhanDiem.Checked = dsBang.Rows(i)("Chon_mac_dinh")
             Them_TELVILIOThanhPhanDiem.Chuyen_can = dsBang.Rows(i)("Chuyen_can")
             Them_TELVILIOThanhPhanDiem.Nhom = dsBang.Rows(i)("Nhom")
-            Them_TELVILIOThanhPhanDiem.Ten_nhom = dsBang.Rows(i)("Ten_nhom")
+            Them_TELVILIOThanhPhanDiem.Ten_nhom = dsBang.Rows(i)("Ten_nhom").ToString()
             Them_TELVILIOThanhPhanDiem.Ty_le_nhom = dsBang.Rows(i)("Ty_le_nhom")
 
             dsThanhPhanDiem.Add(Them_TELVILIOThanhPhanDiem)

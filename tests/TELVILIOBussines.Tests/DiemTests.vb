@@ -90,8 +90,10 @@ Public Class DiemTests
     <Fact>
     Public Sub OpensCreditClassAndSecondMajorSessions()
         TestDb.Run("INSERT INTO BSKT_DangKyMon (ID_sv, ID_mon, ID_lop_tc, Hoc_ky, Nam_hoc) VALUES (10, 100, 7, 1, '2024-2025'), (12, 100, 8, 1, '2024-2025')",
-                   "INSERT INTO MARK_ThanhPhanMon_Lop (ID_dv, Hoc_ky, Nam_hoc, ID_lop_tc, ID_mon, ID_thanh_phan, Ty_le, Nhom, Ty_le_nhom) VALUES ('DV', 1, '2024-2025', 7, 100, 1, 15, 1, 30)")
+                   "INSERT INTO MARK_ThanhPhanMon_Lop (ID_dv, Hoc_ky, Nam_hoc, ID_lop_tc, ID_mon, ID_thanh_phan, Ty_le, Nhom, Ty_le_nhom) VALUES ('DV', 1, '2024-2025', 7, 100, 1, 15, 1, 30)",
+                   "INSERT INTO MARK_ThanhPhanMon (ID_thanh_phan, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Chon_mac_dinh, Chuyen_can, Nhom, Ty_le_nhom) VALUES (4, 4, 'BT', 'Bai tap', 10, 0, 0, 3, 10)")
         ' credit class 7: its registered students' component scores and its own choice of components
+        ' (the catalogue's BT has no group name)
         Dim tc As New Diem_Bussines("DV", HK, NH, 100, 100, 7, SinhVien(10))
         Assert.Equal("10:100", Ban(tc))
         Assert.Equal(8.0, tc(0).dsDiemThanhPhan.Diem)
