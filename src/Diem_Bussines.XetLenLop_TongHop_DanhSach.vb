@@ -242,7 +242,7 @@ Partial Public Class Diem_Bussines
                                     End If
                                 Else
                                     If Found1_2 Then
-                                        Found1_2 = False
+                                        Found1_3 = False
                                     End If
                                 End If
                             End If

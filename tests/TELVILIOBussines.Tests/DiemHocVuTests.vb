@@ -232,6 +232,14 @@ Public Class DiemHocVuTests
         Call New Diem_Bussines().XetLenLop_TongHop_DanhSach(l1, l2, l3, 2, NH, 2, 60, 7)
         Assert.Equal("0,0,0", String.Join(",", {l1, l2, l3}.Select(Function(t) t.Rows.Count)))
     End Sub
+    <Fact>
+    Public Sub WarningListsOfATermKeepAStudentWarnedInItWhenTheEarlierWarningsBreakTheChain()
+        ' term 2 review: Binh was warned in 2024-2025 term 2, 2023-2024 term 1 and 2022-2023 term 2: list 1, as with two or four warnings
+        TestDb.Run("INSERT INTO MARK_XetLenLop (ID_sv, Hoc_ky, Nam_hoc, Lan_canh_bao, Thoi_hoc, Ly_do) VALUES (11, 2, '2024-2025', 3, 1, 'B1'), (11, 1, '2023-2024', 2, 0, 'B2'), (11, 2, '2022-2023', 1, 0, 'B3')")
+        Dim l1 As DataTable = Nothing, l2 As DataTable = Nothing, l3 As DataTable = Nothing
+        Call New Diem_Bussines().XetLenLop_TongHop_DanhSach(l1, l2, l3, 2, NH, 2, 60, 7)
+        Assert.Equal("11:B1,0,0", Cot(l1, "ID_sv") & ":" & Cot(l1, "Ly_do1") & "," & l2.Rows.Count & "," & l3.Rows.Count)
+    End Sub
     ''' <summary>First term of cohort 2024-2028: An B+A (3.4), Binh F+D, Chi F only; first-term, any-term and year-1 rules on.</summary>
     Private Shared Function HocVu() As DataTable
         Diem("1:10:100:1;2:10:101:1;3:11:100:1;4:11:101:1;5:12:100:1", "", "1:1:7:B:3;2:1:9:A:4;3:1:2:F:0;4:1:4.5:D:1;5:1:1:F:0")
