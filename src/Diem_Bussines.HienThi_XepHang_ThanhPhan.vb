@@ -243,7 +243,7 @@ Partial Public Class Diem_Bussines
                 Them_TELVILIOThanhPhanThi.Checked = dsBang.Rows(i)("Chon_mac_dinh")
                 Them_TELVILIOThanhPhanThi.Chuyen_can = dsBang.Rows(i)("Chuyen_can")
                 Them_TELVILIOThanhPhanThi.Nhom = dsBang.Rows(i)("Nhom")
-                Them_TELVILIOThanhPhanThi.Ten_nhom = dsBang.Rows(i)("Ten_nhom")
+                Them_TELVILIOThanhPhanThi.Ten_nhom = dsBang.Rows(i)("Ten_nhom").ToString()
                 Them_TELVILIOThanhPhanThi.Ty_le_nhom = dsBang.Rows(i)("Ty_le_nhom")
                 Them_TELVILIOThanhPhanThi.Diem_toi_da = dsBang.Rows(i)("Diem_toi_da")
 
@@ -264,7 +264,7 @@ Partial Public Class Diem_Bussines
                 Them_TELVILIOThanhPhanThi.Checked = dsBang.Rows(i)("Chon_mac_dinh")
                 Them_TELVILIOThanhPhanThi.Chuyen_can = dsBang.Rows(i)("Chuyen_can")
                 Them_TELVILIOThanhPhanThi.Nhom = dsBang.Rows(i)("Nhom")
-                Them_TELVILIOThanhPhanThi.Ten_nhom = dsBang.Rows(i)("Ten_nhom")
+                Them_TELVILIOThanhPhanThi.Ten_nhom = dsBang.Rows(i)("Ten_nhom").ToString()
                 Them_TELVILIOThanhPhanThi.Ty_le_nhom = dsBang.Rows(i)("Ty_le_nhom")
                 Them_TELVILIOThanhPhanThi.Diem_toi_da = dsBang.Rows(i)("Diem_toi_da")
 

@@ -7,6 +7,7 @@ Public Class DiemTests
 
     Public Sub New()
         Dim db As New TestDb()
+        ' the exam catalogue's VD has no group name
         TestDb.Run("INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, Khoa_hoc, ID_dt, Nien_khoa) VALUES (1, 'K60A', 1, 60, 5, '2023-2027'), (2, 'K60B', 1, 60, 5, '2023-2027')",
                    "INSERT INTO STU_HoSoSinhVien (ID_sv, Ma_sv, Ho_ten, ID_lop) VALUES (10, 'SV10', 'An', 1), (11, 'SV11', 'Binh', 1), (12, 'SV12', 'Chi', 2)",
                    "INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon, Ly_thuyet, Thuc_hanh) VALUES (100, 'TOAN', 'Toan', 30, 15), (101, 'LY', 'Ly', 30, 0)",
@@ -14,7 +15,7 @@ Public Class DiemTests
                    "INSERT INTO MARK_ThanhPhanMon (ID_thanh_phan, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Chon_mac_dinh, Chuyen_can, Nhom, Ten_nhom, Ty_le_nhom) VALUES (1, 1, 'CC', 'Chuyen can', 10, 1, 1, 1, 'Qua trinh', 30), (2, 2, 'QT', 'Qua trinh', 20, 1, 0, 1, 'Qua trinh', 30), (3, 3, 'TH', 'Thuc hanh', 50, 0, 0, 2, 'Thuc hanh', 20)",
                    "INSERT INTO MARK_ThanhPhanMon_Lop (ID_dv, Hoc_ky, Nam_hoc, ID_lop, ID_mon, Ky_dang_ky, ID_thanh_phan, Ty_le, Nhom, Ty_le_nhom) VALUES ('DV', 1, '2024-2025', 1, 100, 0, 2, 40, 1, 40)",
                    "INSERT INTO MARK_ThanhPhanThi_Lop (ID_dv, Hoc_ky, Nam_hoc, ID_lop, ID_mon, Ky_dang_ky, ID_thanh_phan_thi, Ty_le, Nhom, Ty_le_nhom) VALUES ('DV', 1, '2024-2025', 1, 100, 0, 1, 100, 1, 100)",
-                   "INSERT INTO MARK_ThanhPhanThi (ID_thanh_phan_thi, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Chon_mac_dinh, Chuyen_can, Nhom, Ten_nhom, Ty_le_nhom, Diem_toi_da, DiemDatTu, ThiLai_KeThuaDiemDat) VALUES (1, 1, 'TL', 'Tu luan', 60, 1, 0, 1, 'Thi', 100, 10, 4, 1), (2, 2, 'VD', 'Van dap', 40, 0, 0, 1, 'Thi', 100, 10, 0, 0)",
+                   "INSERT INTO MARK_ThanhPhanThi (ID_thanh_phan_thi, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Chon_mac_dinh, Chuyen_can, Nhom, Ten_nhom, Ty_le_nhom, Diem_toi_da, DiemDatTu, ThiLai_KeThuaDiemDat) VALUES (1, 1, 'TL', 'Tu luan', 60, 1, 0, 1, 'Thi', 100, 10, 4, 1), (2, 2, 'VD', 'Van dap', 40, 0, 0, 1, NULL, 100, 10, 0, 0)",
                    "INSERT INTO MARK_DiemQuyDoi (ID_xep_loai, Xep_loai, Diem_chu, Tu_diem, Den_diem, Tich_luy, Diem_so, ThongTu_QuyChe) VALUES (1, 'Kem', 'F', 0, 3.9, 0, 0, '1323'), (2, 'Trung binh', 'D', 4, 5.4, 1, 1, '1323'), (3, 'Kha', 'B', 5.5, 8.4, 1, 3, '1323'), (4, 'Gioi', 'A', 8.5, 10, 1, 4, '1323')",
                    "INSERT INTO MARK_Diem (ID_diem, ID_dv, ID_sv, ID_mon, ID_dt, ID_he, Hoc_ky, Nam_hoc, Tinh_tich_luy, ThongTu_QuyChe) VALUES (1, 'DV', 10, 100, 5, 1, 1, '2024-2025', 1, '1323'), (2, 'DV', 11, 100, 5, 1, 1, '2024-2025', 0, '1323'), (3, 'DV', 10, 101, 5, 1, 2, '2024-2025', 1, '1323'), (4, 'DV', 12, 100, 5, 1, 1, '2024-2025', 1, '1323')",
                    "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi, Locked) VALUES (1, 1, 7, 7.4, 'B', 3, 1, '2024-2025', 0, 0), (2, 1, 2, 3.1, 'F', 0, 1, '2024-2025', 0, 0), (2, 2, 6, 6.3, 'B', 3, 1, '2024-2025', 0, 0), (3, 1, 9, 9, 'A', 4, 2, '2024-2025', 0, 1)",
