@@ -312,7 +312,7 @@ Public Class SuKien_TinChi_SYVEREL
 
             Return TELVILIOConnect.Connect.SelectTableSP("BSKT_SuKien_SYVEREL_INSERT", prs).Rows(0)(0)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function
@@ -339,7 +339,7 @@ Public Class SuKien_TinChi_SYVEREL
             prs(13) = New SqlParameter("@Den_ngay", sk.Den_ngay)
             Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKienTinChi_PCQ_INSERT", prs)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function
@@ -364,7 +364,7 @@ Public Class SuKien_TinChi_SYVEREL
 
             Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKienTinChi_SYVEREL_INSERT", prs)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function
@@ -387,7 +387,7 @@ Public Class SuKien_TinChi_SYVEREL
             prs(10) = New SqlParameter("@ID_kh", ID_kh)
             Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKienTinChi_SYVEREL_INSERT_IMPORT_TKB", prs)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function
@@ -414,7 +414,7 @@ Public Class SuKien_TinChi_SYVEREL
 
             Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKien_SYVEREL_UPDATE", prs)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function
@@ -442,7 +442,7 @@ Public Class SuKien_TinChi_SYVEREL
             prs(15) = New SqlParameter("@Den_ngay", sk.Den_ngay)
             Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKienTinChi_PCQ_UPDATE", prs)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function
@@ -456,7 +456,7 @@ Public Class SuKien_TinChi_SYVEREL
             prs(1) = New SqlParameter("@ID", sk.ID)
             Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKiens_SYVEREL_UPDATE_PHONGHOC", prs)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function
@@ -470,7 +470,7 @@ Public Class SuKien_TinChi_SYVEREL
             prs(1) = New SqlParameter("@ID", sk.ID)
             Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKiens_SYVEREL_UPDATE_GIAOVIEN", prs)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function
@@ -483,7 +483,7 @@ Public Class SuKien_TinChi_SYVEREL
             prs(0) = New SqlParameter("@ID", sk.ID)
             Return TELVILIOConnect.Connect.ExecuteSP("BSKT_SuKien_SYVEREL_DELETE", prs)
         Catch ex As Exception
-
+            Throw ex
         End Try
 
     End Function

@@ -89,8 +89,13 @@ Public Class SuKienTinChiTests
         Assert.Equal("0|1|9|2026", Cell("SELECT Tiet || '|' || ID_phong || '|' || ID_cb || '|' || Tu_nam FROM BSKT_SuKien WHERE ID = 5"))
         Assert.Equal(1, bu.Delete(sk))
         Assert.Equal(0, bu.Delete(sk))
-        ' errors come back as 0: a session without a class row
+        ' a session not in the table changes no row
         Assert.Equal(0, bu.Update(New Su_kienModel With {.ID = 99}, 5))
+        ' a database error reaches the caller instead of coming back as 0
+        TestDb.Run("DROP TABLE BSKT_SuKien")
+        Assert.ThrowsAny(Of Exception)(Function() bu.Insert(sk))
+        Assert.ThrowsAny(Of Exception)(Function() bu.Update(sk, 5))
+        Assert.ThrowsAny(Of Exception)(Function() bu.Delete(sk))
     End Sub
 
     <Fact>
