@@ -619,7 +619,7 @@ Public Class ThoiKhoaBieu_SYVEREL
         For Each sk As Su_kienModel In mlistSuKien
             If sk.isXep Then
                 If sk.ID = 0 Then
-                    bllSuKienTinChi.Insert(sk)
+                    sk.ID = bllSuKienTinChi.Insert(sk)
                 Else
                     bllSuKienTinChi.Update(sk, mID_dot_tuyen)
                 End If

@@ -372,6 +372,9 @@ Public Class ThoiKhoaBieuTests
         tkb.SaveChanges("2025-2026")
         Assert.Equal("3/5/1", Cell("SELECT Thu || '/' || Tiet || '/' || Da_xep_lich FROM BSKT_SuKien WHERE ID = 4"))
         Assert.Equal("1", Cell("SELECT COUNT(*) FROM BSKT_SuKien WHERE ID_lop_bskt = 13 AND Thu = 4"))
+        ' saving again updates the new session instead of inserting it once more
+        tkb.SaveChanges("2025-2026")
+        Assert.Equal("1", Cell("SELECT COUNT(*) FROM BSKT_SuKien WHERE ID_lop_bskt = 13 AND Thu = 4"))
     End Sub
 
     <Fact>
