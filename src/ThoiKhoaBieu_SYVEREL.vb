@@ -534,6 +534,7 @@ Public Class ThoiKhoaBieu_SYVEREL
                 ' After each merge the class's sessions are reloaded and the scan restarts, so
                 ' chains such as 1–4, 5–8, 9–12 collapse into one session.
                 ChuanHoaSuKienLopTinChi(ID_lop_bskt, ID_dot_tuyen)
+                Exit For
             End If
         Next
     End Sub

@@ -379,12 +379,15 @@ Public Class ThoiKhoaBieuTests
 
     <Fact>
     Public Sub MergesWeekContinuousSessionsOfAClass()
-        TestDb.Run("INSERT INTO BSKT_SuKien (ID, ID_lop_bskt, Thu, Tiet, So_tiet, ID_phong, Da_xep_lich, Tu_tuan, Den_tuan) VALUES (6, 12, 1, 5, 3, 2, 1, 45, 48), (7, 12, 1, 5, 3, 2, 1, 49, 50), (8, 12, 1, 5, 2, 2, 1, 51, 51), (9, 11, 0, 0, 3, 1, 1, 45, 46)")
+        TestDb.Run("INSERT INTO BSKT_SuKien (ID, ID_lop_bskt, Thu, Tiet, So_tiet, ID_phong, Da_xep_lich, Tu_tuan, Den_tuan) VALUES (6, 12, 1, 5, 3, 2, 1, 45, 48), (7, 12, 1, 5, 3, 2, 1, 49, 50), (8, 12, 1, 5, 2, 2, 1, 51, 51), (9, 11, 0, 0, 3, 1, 1, 45, 46), " &
+                   "(10, 13, 3, 0, 3, 1, 1, 45, 53), (11, 13, 0, 0, 3, 1, 1, 52, 53), (12, 13, 0, 0, 3, 1, 1, 54, 55)")
         Dim tkb As New ThoiKhoaBieu_SYVEREL(5, True)
         tkb.ChuanHoaSuKienLopTinChi(12, 5)
         Assert.Equal("2:36-50,8:51-51", Col(TestDb.Rows("SELECT ID || ':' || Tu_tuan || '-' || Den_tuan AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 12 ORDER BY ID"), "s"))
         tkb.ChuanHoaSuKienAll("2025-2026")
         Assert.Equal("4:36-46,1:36-44", Col(TestDb.Rows("SELECT ID || ':' || Tu_tuan || '-' || Den_tuan AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 11 ORDER BY Den_tuan DESC"), "s"))
+        ' 44-51, 52-53 and 54-55 chain into session 3; session 10 (45-53, another day) keeps its weeks
+        Assert.Equal("3:44-55,10:45-53", Col(TestDb.Rows("SELECT ID || ':' || Tu_tuan || '-' || Den_tuan AS s FROM BSKT_SuKien WHERE ID_lop_bskt = 13 ORDER BY ID"), "s"))
     End Sub
 
     <Fact>
