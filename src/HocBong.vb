@@ -458,10 +458,11 @@ Public Class HocBong
         dtDiem.Columns.Add("Tong_diem_rl", GetType(Integer))
         dtDiem.Columns.Add("Xep_loai_rl", GetType(String))
 
-        Dim dtThongTu As DataTable = New DanhMuc_Bussines().DanhMuc_Load("SELECT ThongTu_QuyChe FROM Stu_lop WHERE Id_lop IN ('" & Replace(mdsID_lop, "'", "''") & "')")
+        Dim dtThongTu As DataTable = New DanhMuc_Bussines().DanhMuc_Load("SELECT ThongTu_QuyChe FROM Stu_lop WHERE Id_lop IN ('" & Replace(Split(mdsID_lop, ",")(0), "'", "''") & "')")
         Dim ThongTu As String = ""
 
-        ' ThongTu stays empty when no class row or no regulation value comes back.
+        ' ThongTu is the regulation of the list's first class; it stays empty when no class row or
+        ' no regulation value comes back.
         If Not IsDBNull(dtThongTu) Then
             If dtThongTu.Rows.Count > 0 Then
                 If Not IsDBNull(dtThongTu.Rows(0)("ThongTu_QuyChe")) Then
