@@ -207,6 +207,23 @@ Partial Public Class Diem_Bussines
                 So_hoc_trinh_mien_hoc = 0
                 So_mon_mien_hoc = 0
             End If
+            ' lay so tin chi bat buoc, tu chon cua chuong trinh dao tao
+            Dim tbBB As DataTable = ta_kt.Get_SoMon_TinChi_BatBuoc(row.Item("ID_sv").ToString, mID_dv, 0, ID_dan_tot_nghiep)
+            If tbBB.Rows.Count > 0 Then
+                tongSoTC_BatBuoc = tbBB.Rows(0).Item("So_hoc_trinh_bat_buoc")
+                tongSoHocTrinh_BatBuoc = tbBB.Rows(0).Item("So_hoc_trinh_bat_buoc_max")
+                tongSoMon_BatBuoc_Yeu_Cau = tbBB.Rows(0).Item("So_mon_bat_buoc")
+            Else
+                tongSoTC_BatBuoc = 0
+                tongSoHocTrinh_BatBuoc = 0
+                tongSoMon_BatBuoc_Yeu_Cau = 0
+            End If
+            Dim tbTC As DataTable = ta_kt.Get_SoTinChiTuChon_BatBuoc(row.Item("ID_sv").ToString, mID_dv, 0, ID_dan_tot_nghiep)
+            If tbTC.Rows.Count > 0 Then
+                tongSoTC_TuChon = tbTC.Rows(0).Item("So_tin_chi_tu_chon")
+            Else
+                tongSoTC_TuChon = 0
+            End If
             For i As Integer = 0 To dsMonHoc.Count - 1
                 ID_mon = dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).ID_mon
                 If ID_mon = 1664 Then

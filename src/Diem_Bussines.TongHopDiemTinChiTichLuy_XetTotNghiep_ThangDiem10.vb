@@ -273,6 +273,23 @@ Partial Public Class Diem_Bussines
                 So_Tin_Chi_Da_Mien_Hoc = 0
                 So_Tin_Chi_Da_Mien_Hoc_So_mon = 0
             End If
+            'Lấy số tín chỉ, số môn bắt buộc và số tín chỉ tự chọn của chương trình
+            Dim dtTinChiBatBuoc As DataTable = dsSV.Get_SoMon_TinChi_BatBuoc(dr("ID_sv").ToString, mID_dv, 0, ID_nganh)
+            If dtTinChiBatBuoc.Rows.Count > 0 Then
+                _Tin_chi_bat_buoc = CDbl(dtTinChiBatBuoc.Rows(0)("So_hoc_trinh_bat_buoc"))
+                _Tong_So_TC_Thi_lai = CDbl(dtTinChiBatBuoc.Rows(0)("So_hoc_trinh_bat_buoc_max"))
+                _Tong_So_TC_Da_Hoc_Het = CDbl(dtTinChiBatBuoc.Rows(0)("So_mon_bat_buoc"))
+            Else
+                _Tin_chi_bat_buoc = 0
+                _Tong_So_TC_Thi_lai = 0
+                _Tong_So_TC_Da_Hoc_Het = 0
+            End If
+            Dim dtTinChiTuChon As DataTable = dsSV.Get_SoTinChiTuChon_BatBuoc(dr("ID_sv").ToString, mID_dv, 0, ID_nganh)
+            If dtTinChiTuChon.Rows.Count > 0 Then
+                _Tin_chi_tu_chon = CDbl(dtTinChiTuChon.Rows(0)("So_tin_chi_tu_chon"))
+            Else
+                _Tin_chi_tu_chon = 0
+            End If
 
             For i_Mon = 0 To dsMonHoc.Count - 1
                 ID_mon = CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).ID_mon

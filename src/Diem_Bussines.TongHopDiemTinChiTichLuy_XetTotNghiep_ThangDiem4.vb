@@ -195,6 +195,23 @@ Partial Public Class Diem_Bussines
                 So_hoc_trinh_mien_hoc = 0
                 So_mon_mien_hoc = 0
             End If
+            ' The programme's required and elective credit totals, for the credit checks below.
+            Dim dsBB_TC As DataTable = TTTN_DataAccess.Get_SoMon_TinChi_BatBuoc(row("ID_sv").ToString(), mID_dv, 0, ID_dt)
+            If dsBB_TC.Rows.Count > 0 Then
+                So_hoc_trinh_bb_chuong_trinh = CType(dsBB_TC.Rows(0)("So_hoc_trinh_bat_buoc"), Double)
+                So_hoc_trinh_hp_chuong_trinh = CType(dsBB_TC.Rows(0)("So_hoc_trinh_bat_buoc_max"), Double)
+                So_mon_hoc_bb_chuong_trinh = CType(dsBB_TC.Rows(0)("So_mon_bat_buoc"), Double)
+            Else
+                So_hoc_trinh_bb_chuong_trinh = 0
+                So_hoc_trinh_hp_chuong_trinh = 0
+                So_mon_hoc_bb_chuong_trinh = 0
+            End If
+            Dim dsTuChon_TC As DataTable = TTTN_DataAccess.Get_SoTinChiTuChon_BatBuoc(row("ID_sv").ToString(), mID_dv, 0, ID_dt)
+            If dsTuChon_TC.Rows.Count > 0 Then
+                So_hoc_trinh_tc_chuong_trinh = CType(dsTuChon_TC.Rows(0)("So_tin_chi_tu_chon"), Double)
+            Else
+                So_hoc_trinh_tc_chuong_trinh = 0
+            End If
             For j As Integer = 0 To Me.dsMonHoc.Count - 1
                 ID_mon = CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).ID_mon
                 ' A negative index means the student has no result for this course. The course is

@@ -291,6 +291,23 @@ Partial Public Class Diem_Bussines
                 So_hoc_trinh_mien_hoc = 0
                 So_mon_mien_hoc = 0
             End If
+            'Lay so tin chi, so mon bat buoc va so tin chi tu chon cua chuong trinh
+            Dim tbTinChiBatBuoc As DataTable = ck.Get_SoMon_TinChi_BatBuoc(dr("ID_sv").ToString, mID_dv, 0, CT_ID_dt)
+            If tbTinChiBatBuoc.Rows.Count > 0 Then
+                TC_HP_TN = tbTinChiBatBuoc.Rows(0).Item("So_hoc_trinh_bat_buoc")
+                TC_Da_HT_TN = tbTinChiBatBuoc.Rows(0).Item("So_hoc_trinh_bat_buoc_max")
+                TC_Con_theo_CTDT = tbTinChiBatBuoc.Rows(0).Item("So_mon_bat_buoc")
+            Else
+                TC_HP_TN = 0
+                TC_Da_HT_TN = 0
+                TC_Con_theo_CTDT = 0
+            End If
+            Dim tbTinChiTuChon As DataTable = ck.Get_SoTinChiTuChon_BatBuoc(dr("ID_sv").ToString, mID_dv, 0, CT_ID_dt)
+            If tbTinChiTuChon.Rows.Count > 0 Then
+                TC_HP_khac = tbTinChiTuChon.Rows(0).Item("So_tin_chi_tu_chon")
+            Else
+                TC_HP_khac = 0
+            End If
             For idx_mon As Integer = 0 To dsMonHoc.Count - 1
                 id_mon = dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).ID_mon
 

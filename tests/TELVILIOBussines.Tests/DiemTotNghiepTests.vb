@@ -270,10 +270,10 @@ Public Class DiemXetTotNghiepTests
         Assert.Equal("10:3.8:8.6:1:Xuất sắc:5:,11:1:4.38:0::5:GDTC1", Cot(dt, "ID_sv", "TBCHT", "TBCHT10", "ID_xep_loai", "Xep_loai", "So_hoc_trinh", "LyDo_mon_batbuoc"))
         Assert.Equal("TBCHT tích luỹ <2", dt.Rows(1)("LyDo_TBCHT_TL"))
         Assert.Equal(Cot(dt, "ID_sv", "TBCHT", "ID_xep_loai"), Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_New1(), "ID_sv", "TBCHT", "ID_xep_loai"))
-        ' the 10-point review ranks An on the 10-point list and fails Binh on the certificate subject
+        ' the 10-point review ranks An on the 10-point list and fails Binh on the required credits and the certificate subject
         Dim d10 As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing)
         Assert.Equal("10:8.6:6:Giỏi:", Cot(d10, "ID_sv", "TBCHT10", "ID_xep_loai", "Xep_loai", "Ly_do").Split(","c)(0))
-        Assert.Equal("Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 5.0", d10.Rows(1)("Ly_do"))
+        Assert.Equal("Tín chỉ bắt buộc; Tín chỉ HP bắt buộc; Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 5.0", d10.Rows(1)("Ly_do"))
         Assert.Equal("GDTC1 - The chat 1", d10.Rows(1)("LyDo_mon_batbuoc"))
         Dim d4 As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing)
         Assert.Equal("10:3.8:5:,11:1:5:Chưa đạt môn: GDTC1 - The chat 1: TBCMH=3); TBCHT tích luỹ < 2.0", Cot(d4, "ID_sv", "TBCHT", "So_hoc_trinh_tl", "Ly_do"))
@@ -297,6 +297,22 @@ Public Class DiemXetTotNghiepTests
                    "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES (12, 1, 8, 8, 'B+', 3.5, 2, '2024-2025', 0)")
         Assert.Equal("10:3.75:", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), "ID_sv", "TBCHT", "Ly_do").Split(","c)(0))
         Assert.Equal("10:8.5:", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing), "ID_sv", "TBCHT10", "Ly_do").Split(","c)(0))
+        ' a second group asks for 2 more credits, which An lacks
+        TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (14, 'TC3', 'Tu chon 3')",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Tu_chon, Nhom_tu_chon) VALUES (7, 14, 7, 2, 2, 1, 2)",
+                   "INSERT INTO PLAN_ChuongTrinhDaoTaoNhomTuChon (ID_dt, Nhom_tu_chon, So_mon_tu_chon, So_mon_dang_ky, So_tin_chi_tu_chon) VALUES (7, 2, 1, 1, 2)")
+        For Each dt As DataTable In {Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing), Lop().TongHopDiem_XetTotNghiep_TheoPhamViSinhVien("2028", Nothing)}
+            Assert.Equal("10:8:2:False", Cot(dt, "ID_sv", "Tin_chi_bat_buoc", "Tin_chi_tu_chon_thieu", "Dat_tin_chi_tu_chon_bat_buoc").Split(","c)(0))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TheFourPointReviewsCheckTheRequiredCredits()
+        ' Binh fails Ly: 3 of the programme's 5 required credits, in 1 of its 2 required subjects
+        TestDb.Run("UPDATE MARK_DiemThi SET Diem_thi = 3, TBCMH = 3, Diem_chu = 'F', Diem_so = 0 WHERE ID_diem = 4")
+        For Each dt As DataTable In {Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), Lop().TongHopDiem_XetTotNghiep_TheoPhamViSinhVien("2028", Nothing)}
+            Assert.Equal("11:5:3(1)/5(2):False:False", Cot(dt, "ID_sv", "Tin_chi_bat_buoc", "Thong_tin_tin_chi_hoc_phan", "Dat_tin_chi_bat_buoc", "Dat_tin_chi_hoc_phan_bat_buoc").Split(","c)(1))
+        Next
     End Sub
 
     <Fact>
@@ -343,8 +359,8 @@ Public Class DiemXetTotNghiepTests
     <Fact>
     Public Sub ThePartnerReviewUsesTheHundredPointScale()
         Dim dt As DataTable = Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing)
-        ' on that scale An's 8 and 9 fail too; Binh's 3 in the certificate subject counts as not taken
-        Assert.Equal("10:0:Chưa đạt môn: GDTC1 - The chat 1:8; TBCHT tích luỹ < 50", Cot(dt, "ID_sv", "TBCHT", "Ly_do").Split(","c)(0))
+        ' on that scale An's 8 and 9 fail too, short of the required credits; Binh's 3 in the certificate subject counts as not taken
+        Assert.Equal("10:0:Tín chỉ bắt buộc; Tín chỉ HP bắt buộc; Chưa đạt môn: GDTC1 - The chat 1:8; TBCHT tích luỹ < 50", Cot(dt, "ID_sv", "TBCHT", "Ly_do").Split(","c)(0))
         ' a bonus table without a row for Binh
         Dim rl As New DataTable
         rl.Columns.Add("ID_sv") : rl.Columns.Add("Diem_thuong", GetType(Double))

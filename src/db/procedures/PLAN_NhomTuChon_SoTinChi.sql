@@ -1,5 +1,5 @@
-SELECT @ID_sv AS ID_sv, n.Nhom_tu_chon, n.So_tin_chi_tu_chon,
+SELECT @ID_sv AS ID_sv, IFNULL(SUM(So_tin_chi_tu_chon), 0) AS So_tin_chi_tu_chon, IFNULL(SUM(So_hoc_trinh_dat), 0) AS So_hoc_trinh_dat, IFNULL(SUM(So_hoc_trinh_mien_hoc), 0) AS So_hoc_trinh_mien_hoc, IFNULL(SUM(So_mon_mien_hoc), 0) AS So_mon_mien_hoc FROM (SELECT n.Nhom_tu_chon, n.So_tin_chi_tu_chon,
     IFNULL((SELECT SUM(ct.So_hoc_trinh) FROM PLAN_ChuongTrinhDaoTaoChiTiet ct JOIN (SELECT d.ID_sv, d.ID_mon, MAX(t.TBCMH) AS TBCMH, MAX(t.Diem_so) AS Diem_so, MAX(t.Diem_chu) AS Diem_chu FROM MARK_Diem d JOIN MARK_DiemThi t ON t.ID_diem = d.ID_diem WHERE d.ID_sv = @ID_sv GROUP BY d.ID_sv, d.ID_mon) b ON b.ID_mon = ct.ID_mon WHERE ct.ID_dt = n.ID_dt AND ct.Nhom_tu_chon = n.Nhom_tu_chon AND b.TBCMH >= 4), 0) AS So_hoc_trinh_dat,
     IFNULL((SELECT SUM(ct.So_hoc_trinh) FROM PLAN_ChuongTrinhDaoTaoChiTiet ct JOIN Mark_HocPhanMien x ON x.ID_mon = ct.ID_mon AND x.ID_sv = @ID_sv WHERE ct.ID_dt = n.ID_dt AND ct.Nhom_tu_chon = n.Nhom_tu_chon), 0) AS So_hoc_trinh_mien_hoc,
     (SELECT COUNT(*) FROM PLAN_ChuongTrinhDaoTaoChiTiet ct JOIN Mark_HocPhanMien x ON x.ID_mon = ct.ID_mon AND x.ID_sv = @ID_sv WHERE ct.ID_dt = n.ID_dt AND ct.Nhom_tu_chon = n.Nhom_tu_chon) AS So_mon_mien_hoc
-FROM PLAN_ChuongTrinhDaoTaoNhomTuChon n WHERE n.ID_dt = @ID_dt ORDER BY n.Nhom_tu_chon;
+FROM PLAN_ChuongTrinhDaoTaoNhomTuChon n WHERE n.ID_dt = @ID_dt);
