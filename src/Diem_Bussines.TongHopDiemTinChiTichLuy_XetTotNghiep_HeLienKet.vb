@@ -729,20 +729,21 @@ Partial Public Class Diem_Bussines
                 ' VB Or does not short-circuit, so CheckMucKyLuat_HaLoaiTotNghiep runs for every
                 ' student even when the retake share already exceeds PtramTCithilai_hatotnghiep.
                 ' The bands are 60–<70 → 5, 70–<80 → 4, 80–<90 → 3 and 90–100 → 1. Anything else
-                ' gives a blank classification and ID 0.
+                ' gives a blank classification and ID 0. A downgrade gives the band below, and
+                ' 60–<70 stays 5.
                 If tong_so_tin_chi_da_hoc_lan_dau > PtramTCithilai_hatotnghiep Or ta_check.CheckMucKyLuat_HaLoaiTotNghiep(row.Item("ID_sv").ToString, MucXuLy_KyLuat_HaLoaiTotNghiep) Then
                     If TBCDA >= 60 And TBCDA < 70 Then
                         row.Item("Xep_loai") = "Trung bình"
                         row.Item("ID_xep_loai") = 5
                     ElseIf TBCDA >= 70 And TBCDA < 80 Then
+                        row.Item("Xep_loai") = "Trung bình"
+                        row.Item("ID_xep_loai") = 5
+                    ElseIf TBCDA >= 80 And TBCDA < 90 Then
                         row.Item("Xep_loai") = "Khá"
                         row.Item("ID_xep_loai") = 4
-                    ElseIf TBCDA >= 80 And TBCDA < 90 Then
+                    ElseIf TBCDA >= 90 And TBCDA <= 100 Then
                         row.Item("Xep_loai") = "Giỏi"
                         row.Item("ID_xep_loai") = 3
-                    ElseIf TBCDA >= 90 And TBCDA <= 100 Then
-                        row.Item("Xep_loai") = "Xuất sắc"
-                        row.Item("ID_xep_loai") = 1
                     Else
                         row.Item("Xep_loai") = ""
                         row.Item("ID_xep_loai") = 0

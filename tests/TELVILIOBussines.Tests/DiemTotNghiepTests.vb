@@ -376,6 +376,13 @@ Public Class DiemXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub ThePartnerReviewDowngradesADisciplinedStudent()
+        ' An's 90 and 80 average 86 (Giỏi); a disciplinary record takes the band below
+        TestDb.Run("UPDATE MARK_DiemThi SET Diem_thi = Diem_thi * 10, TBCMH = TBCMH * 10 WHERE ID_diem IN (1, 2)", "INSERT INTO STU_KyLuat (ID_sv, Hoc_vu, Muc_xu_ly) VALUES (10, 0, 1)")
+        Assert.Equal("10:86:4:Khá", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing), "ID_sv", "TBCHT10", "ID_xep_loai", "Xep_loai").Split(","c)(0))
+    End Sub
+
+    <Fact>
     Public Sub ThePartnerReviewPassesAThesisMarkedSixty()
         ' Ly as An's thesis, marked 60: only the certificate subject is owed
         TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1, Kien_thuc = 11, He_so_diem = 1 WHERE ID_mon = 6", "UPDATE MARK_DiemThi SET Diem_thi = 60, TBCMH = 60 WHERE ID_diem = 2")
