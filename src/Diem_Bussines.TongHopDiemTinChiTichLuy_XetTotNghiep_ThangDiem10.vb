@@ -24,6 +24,7 @@ Partial Public Class Diem_Bussines
         Dim Trung_binh_lan_dau_Diem_so As Double
         Dim So_hoc_trinh_tl_He_so As Double
         Dim So_hoc_trinh_tl As Double
+        Dim So_hoc_trinh_tl_He_so_dat As Double
         Dim So_hoc_trinh_Trung_binh_lan_dau As Double
         Dim So_Tin_Chi_Da_Mien_Hoc_Trung_binh_lan_dau As Double
         Dim tong_sotin_chi_tu_chon_Da_hoc As Double
@@ -169,6 +170,7 @@ Partial Public Class Diem_Bussines
             So_hoc_trinh_tl_ht = 0
             So_hoc_trinh_tl_He_so = 0
             So_hoc_trinh_tl = 0
+            So_hoc_trinh_tl_He_so_dat = 0
 
             ' Per-student program ID for the data-access checks.
             ID_nganh = CInt(dr("ID_dt"))
@@ -647,6 +649,7 @@ Partial Public Class Diem_Bussines
                                             So_hoc_trinh_Trung_binh_lan_dau += So_hoc_trinh
                                             So_hoc_trinh_tl_He_so += So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).He_so_diem
                                             So_hoc_trinh_tl += So_hoc_trinh
+                                            So_hoc_trinh_tl_He_so_dat += So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).He_so_diem
                                             tong_sotin_chi_tu_chon_Da_hoc += So_hoc_trinh
                                             str_Ly_Do_TBC_Chuyen_nganh = str_Ly_Do_TBC_Chuyen_nganh & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).Ten_mon & "-" & So_hoc_trinh_tl_He_so.ToString & vbCrLf
                                         Else
@@ -654,6 +657,7 @@ Partial Public Class Diem_Bussines
                                             TBCHT10_Diemc_Max += TBCHT_Diemc_Max_KhongTinhTBCHT * So_hoc_trinh
                                             So_hoc_trinh_tl_He_so += So_hoc_trinh
                                             So_hoc_trinh_tl += So_hoc_trinh
+                                            So_hoc_trinh_tl_He_so_dat += So_hoc_trinh
                                             tong_sotin_chi_tu_chon_Da_hoc += So_hoc_trinh
                                             str_Ly_Do_TBC_Chuyen_nganh = str_Ly_Do_TBC_Chuyen_nganh & CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).Ten_mon & "-" & So_hoc_trinh_tl_He_so.ToString & vbCrLf
                                         End If
@@ -784,6 +788,7 @@ Partial Public Class Diem_Bussines
                                         Trung_binh_lan_dau_Diem_so += TBC_he_10 * So_hoc_trinh
                                         So_hoc_trinh_tl_He_so += So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).He_so_diem
                                         So_hoc_trinh_tl += So_hoc_trinh
+                                        So_hoc_trinh_tl_He_so_dat += So_hoc_trinh * CType(dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i_Mon), TELVILIOMonHoc).He_so_diem
                                         So_hoc_trinh_Trung_binh_lan_dau += So_hoc_trinh
                                         So_Tin_Chi_Da_Mien_Hoc_Trung_binh_lan_dau += So_hoc_trinh
                                         _Thong_tin_tin_chi_hoc_phan_So_mon += 1
@@ -792,6 +797,7 @@ Partial Public Class Diem_Bussines
                                         TBCHT10_Diemc_Max += Diem_so_Diem_max * So_hoc_trinh
                                         So_hoc_trinh_tl_He_so += So_hoc_trinh
                                         So_hoc_trinh_tl += So_hoc_trinh
+                                        So_hoc_trinh_tl_He_so_dat += So_hoc_trinh
                                         So_Tin_Chi_Da_Mien_Hoc_Trung_binh_lan_dau += So_hoc_trinh
                                         _Thong_tin_tin_chi_hoc_phan_So_mon += 1
                                     End If
@@ -1040,12 +1046,12 @@ Partial Public Class Diem_Bussines
                 End If
 
                 If So_hoc_trinh_tl > 0 Then
-                    ' TBCHT divides by So_hoc_trinh_tl, the passed non-exempt credits without
-                    ' weighting. TBCHT10 divides by So_hoc_trinh_tl_He_so, which also holds failed
+                    ' TBCHT divides by So_hoc_trinh_tl_He_so_dat, the passed non-exempt credits
+                    ' with thesis credits multiplied by He_so_diem, as in its sum. TBCHT10 divides by So_hoc_trinh_tl_He_so, which also holds failed
                     ' credits and thesis credits multiplied by He_so_diem. The +0.000001 lifts
                     ' floating-point sums such as 6.2449999999 so that they round to 6.25 at two
                     ' places. Both averages stay 0 when nothing was passed.
-                    TBCHT_Diemc_Max_TruySuat = Math.Round(TBCHT_Diemc_Max / So_hoc_trinh_tl + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
+                    TBCHT_Diemc_Max_TruySuat = Math.Round(TBCHT_Diemc_Max / So_hoc_trinh_tl_He_so_dat + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
                     TBCHT10_Diemc_Max_TruocLamtron = Math.Round(TBCHT10_Diemc_Max / So_hoc_trinh_tl_He_so + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
                 End If
                 ' Bonus points are added to TBCHT only, after rounding, and only when positive.

@@ -13,7 +13,7 @@ Partial Public Class Diem_Bussines
         Dim Diem_chu As String
         Dim idx_diem_max_td As Integer, ID_mon As Integer
         Dim sum_diem_he_4 As Double, sum_diem_he_10 As Double, sum_hoc_trinh_TBC As Double, Diem_rl As Double, Diem_Max As Double, isTBC As Double
-        Dim sum_nhan_he_so_he_4 As Double, sum_nhan_he_so_he_10 As Double, sum_tich_luy As Double, sum_hoc_trinh_TN As Double, SoHocTrinh_BB_TC As Double, So_hoc_trinh_tc_da_hoc As Double
+        Dim sum_nhan_he_so_he_4 As Double, sum_nhan_he_so_he_10 As Double, sum_tich_luy As Double, sum_tich_luy_he_so As Double, sum_hoc_trinh_TN As Double, SoHocTrinh_BB_TC As Double, So_hoc_trinh_tc_da_hoc As Double
         Dim SoMon_BB_TC As Integer = 0
         ' Copy leaves mdtDanhSachSinhVien unchanged; the added columns and computed values exist
         ' only in the returned table.
@@ -124,7 +124,7 @@ Partial Public Class Diem_Bussines
             LyDo = ""
             LyDo_Mon_BatBuoc = ""
             Ly_do_monTotNghiep = ""
-            sum_nhan_he_so_he_4 = 0 : sum_hoc_trinh_TN = 0 : sum_diem_he_4 = 0 : sum_diem_he_10 = 0 : sum_hoc_trinh_TBC = 0 : sum_nhan_he_so_he_10 = 0 : sum_tich_luy = 0 : isTBC = 0
+            sum_nhan_he_so_he_4 = 0 : sum_hoc_trinh_TN = 0 : sum_diem_he_4 = 0 : sum_diem_he_10 = 0 : sum_hoc_trinh_TBC = 0 : sum_nhan_he_so_he_10 = 0 : sum_tich_luy = 0 : sum_tich_luy_he_so = 0 : isTBC = 0
             ' From here on, the student's own program id is used for all data access calls.
             ID_dt = row("ID_dt")
             Dim isTBC_sothuong As Double = 0
@@ -551,10 +551,11 @@ Partial Public Class Diem_Bussines
                                         Else
 
                                             ' Graduation courses carry He_so_diem in the
-                                            ' numerators and in the 10-point denominator, but
-                                            ' sum_tich_luy, the 4-point denominator, takes plain
-                                            ' credits. Example: 3 credits with He_so_diem 2 and
-                                            ' Diem_Max 3.5 add 21 to sum_diem_he_4 but only 3 to
+                                            ' numerators and in both denominators
+                                            ' (sum_tich_luy_he_so for the 4-point one), but
+                                            ' sum_tich_luy takes plain credits. Example: 3 credits
+                                            ' with He_so_diem 2 and Diem_Max 3.5 add 21 to
+                                            ' sum_diem_he_4, 6 to sum_tich_luy_he_so and 3 to
                                             ' sum_tich_luy.
                                             If Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j).Mon_tot_nghiep Then
                                                 sum_diem_he_4 += Diem_Max * So_hoc_trinh * CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).He_so_diem
@@ -563,12 +564,14 @@ Partial Public Class Diem_Bussines
                                                 sum_hoc_trinh_TN += So_hoc_trinh
                                                 sum_nhan_he_so_he_10 += So_hoc_trinh * CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).He_so_diem
                                                 sum_tich_luy += So_hoc_trinh
+                                                sum_tich_luy_he_so += So_hoc_trinh * CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).He_so_diem
                                                 So_hoc_trinh_tc_da_hoc += So_hoc_trinh
                                             Else
                                                 sum_diem_he_4 += Diem_Max * So_hoc_trinh
                                                 sum_diem_he_10 += TBCMH_sothuong_max_TongHop_ThanhPhanThi * So_hoc_trinh
                                                 sum_nhan_he_so_he_10 += So_hoc_trinh
                                                 sum_tich_luy += So_hoc_trinh
+                                                sum_tich_luy_he_so += So_hoc_trinh
                                                 So_hoc_trinh_tc_da_hoc += So_hoc_trinh
                                             End If
                                         End If
@@ -696,6 +699,7 @@ Partial Public Class Diem_Bussines
                                             sum_nhan_he_so_he_4 += Diem_Max * So_hoc_trinh
                                             sum_nhan_he_so_he_10 += So_hoc_trinh * CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).He_so_diem
                                             sum_tich_luy += So_hoc_trinh
+                                            sum_tich_luy_he_so += So_hoc_trinh * CType(Me.dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(j), TELVILIOMonHoc).He_so_diem
                                             sum_hoc_trinh_TN += So_hoc_trinh
                                             SoHocTrinh_BB_TC += So_hoc_trinh
                                             SoMon_BB_TC += 1
@@ -704,6 +708,7 @@ Partial Public Class Diem_Bussines
                                             sum_diem_he_10 += TBCMH_sothuong_max_TongHop_ThanhPhanThi * So_hoc_trinh
                                             sum_nhan_he_so_he_10 += So_hoc_trinh
                                             sum_tich_luy += So_hoc_trinh
+                                            sum_tich_luy_he_so += So_hoc_trinh
                                             SoHocTrinh_BB_TC += So_hoc_trinh
                                             SoMon_BB_TC += 1
                                         End If
@@ -953,12 +958,12 @@ Partial Public Class Diem_Bussines
                 End If
 
                 ' Example: passes of 3 credits at 3.0 / 8.0 and 2 credits at 2.0 / 6.0 give
-                ' sum_diem_he_4 = 13 and sum_tich_luy = 5, so TBCHT = 2.6. They also give
+                ' sum_diem_he_4 = 13 and sum_tich_luy_he_so = 5, so TBCHT = 2.6. They also give
                 ' sum_diem_he_10 = 36 and sum_nhan_he_so_he_10 = 5, so TBCHT10 = 7.2. After this
                 ' line, sum_diem_he_10 holds the average rather than the sum. The 0.000001 offset
                 ' serves the same purpose as for course scores.
                 If sum_tich_luy > 0 Then
-                    isTBC = Math.Round((sum_diem_he_4 / sum_tich_luy) + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
+                    isTBC = Math.Round((sum_diem_he_4 / sum_tich_luy_he_so) + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
                     sum_diem_he_10 = Math.Round((sum_diem_he_10 / sum_nhan_he_so_he_10) + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
                 End If
                 ' The bonus is added to the rounded 4-point average only; TBCHT10 is unchanged.

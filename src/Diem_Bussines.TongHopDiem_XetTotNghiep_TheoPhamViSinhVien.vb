@@ -25,7 +25,7 @@ Partial Public Class Diem_Bussines
         Dim dtXet As New DataTable, dr As DataRow
         Dim Diem_chu As String, idx As Integer, id_mon As Integer
         Dim TSTG_Diem4, TSTG_Diem10, TSHT, Diem_thuong, So_hoc_trinh As Double
-        Dim TSGT_Diem4, TSGT_Diem10, TSHT_TN, TSMS_Diem4, TSMS_Diem10, TBCHT As Double
+        Dim TSGT_Diem4, TSGT_Diem10, TSHT_TN, TSMS_Diem4, TSMS_Diem10, TSMS_HeSo, TBCHT As Double
         Dim Ghi_chu_lan, c As String
         Dim i As Integer
         Dim idxNhomTuChon As Integer = 0
@@ -189,6 +189,7 @@ Partial Public Class Diem_Bussines
             TSHT = 0
             TSMS_Diem4 = 0
             TSMS_Diem10 = 0
+            TSMS_HeSo = 0
             TBCHT = 0
 
             CT_ID_dt = CInt(dr("ID_dt"))
@@ -696,21 +697,24 @@ Partial Public Class Diem_Bussines
                                             So_mon_mien_hoc += 1
                                         Else
                                             If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).Mon_tot_nghiep Then
-                                                ' For graduation courses, the point sums and
-                                                ' TSMS_Diem4 are weighted by He_so_diem. TSMS_Diem10
-                                                ' and TSHT_TN take plain credits.
+                                                ' For graduation courses, the point sums,
+                                                ' TSMS_Diem4 and TSMS_HeSo are weighted by
+                                                ' He_so_diem. TSMS_Diem10 and TSHT_TN take plain
+                                                ' credits.
                                                 TSTG_Diem4 += DiemCDthang10 * So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
                                                 TSTG_Diem10 += diemCD * So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
                                                 TSGT_Diem10 += DiemCDthang10 * So_hoc_trinh
                                                 TSHT_TN += So_hoc_trinh
                                                 TSMS_Diem4 += So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
                                                 TSMS_Diem10 += So_hoc_trinh
+                                                TSMS_HeSo += So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
                                                 TC_HP_khac_HoanThanh += So_hoc_trinh
                                             Else
                                                 TSTG_Diem4 += DiemCDthang10 * So_hoc_trinh
                                                 TSTG_Diem10 += diemCD * So_hoc_trinh
                                                 TSMS_Diem4 += So_hoc_trinh
                                                 TSMS_Diem10 += So_hoc_trinh
+                                                TSMS_HeSo += So_hoc_trinh
                                                 TC_HP_khac_HoanThanh += So_hoc_trinh
                                             End If
                                         End If
@@ -855,6 +859,7 @@ Partial Public Class Diem_Bussines
                                             TSGT_Diem10 += DiemCDthang10 * So_hoc_trinh
                                             TSMS_Diem4 += So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
                                             TSMS_Diem10 += So_hoc_trinh
+                                            TSMS_HeSo += So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(idx_mon).He_so_diem
                                             TSHT_TN += So_hoc_trinh
                                             TC_HP_BB_HoanThanh += So_hoc_trinh
                                             ' idxNhomTuChon counts passed, non-exempt required
@@ -867,6 +872,7 @@ Partial Public Class Diem_Bussines
                                             TSTG_Diem10 += diemCD * So_hoc_trinh
                                             TSMS_Diem4 += So_hoc_trinh
                                             TSMS_Diem10 += So_hoc_trinh
+                                            TSMS_HeSo += So_hoc_trinh
                                             TC_HP_BB_HoanThanh += So_hoc_trinh
                                             idxNhomTuChon += 1
                                         End If
@@ -1151,11 +1157,12 @@ Partial Public Class Diem_Bussines
 
                 If TSMS_Diem10 > 0 Then
                     ' Example: passed courses of 3 credits at DiemCDthang10 3.0 and 2 credits at
-                    ' 2.0 give TSTG_Diem4 = 13, TSMS_Diem10 = 5, TBCHT = 2.6. The 10-scale figure
+                    ' 2.0 give TSTG_Diem4 = 13, TSMS_HeSo = 5, TBCHT = 2.6; a graduation course
+                    ' weighs its credits times He_so_diem on both sides. The 10-scale figure
                     ' divides by TSMS_Diem4, which also holds failed credits. Passes of 3 credits
                     ' at 7.5 and 2 at 6.0 plus a failed 2 credits at 3.5 give 41.5 / 7 = 5.93.
                     ' When TSMS_Diem10 is 0, TBCHT stays 0 and TBCHT10 receives the unrounded sum.
-                    TBCHT = Round(TSTG_Diem4 / TSMS_Diem10 + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
+                    TBCHT = Round(TSTG_Diem4 / TSMS_HeSo + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
                     TSTG_Diem10 = Round(TSTG_Diem10 / TSMS_Diem4 + 0.000001, LamTron_Diem_TongHop, MidpointRounding.AwayFromZero)
                 End If
 

@@ -326,6 +326,15 @@ Public Class DiemXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub TheReviewsWeighAGraduationCourseOnBothSidesOfTheAverage()
+        ' Ly as a graduation course of weight 2: An's (4*3 + 3.5*2*2) / (3 + 2*2) = 3.71, not 26 / 5 = 5.2
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1, He_so_diem = 2 WHERE ID_mon = 6")
+        For Each dt As DataTable In {Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing), Lop().TongHopDiem_XetTotNghiep_TheoPhamViSinhVien("2028", Nothing)}
+            Assert.Equal("10:3.71", Cot(dt, "ID_sv", "TBCHT").Split(","c)(0))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub TheClassReviewRunsForAProgrammeWithoutItsListRow()
         ' programme 7 missing from the programme list: no credit requirement to report, the averages as usual
         TestDb.Run("DELETE FROM PLAN_ChuongTrinhDaoTao WHERE ID_dt = 7")
