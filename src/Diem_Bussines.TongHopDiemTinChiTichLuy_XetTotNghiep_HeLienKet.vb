@@ -85,9 +85,9 @@ Partial Public Class Diem_Bussines
         If tbdDanhSach.Rows.Count > 0 Then
             ID_dan_tot_nghiep = tbdDanhSach.Rows(0).Item("ID_dt")
         End If
-        ' The programme is loaded once, from the first student's ID_dt, or from ID 0 when the list
-        ' is empty. Every student is then compared with that one minimum credit count, while the
-        ' data-access checks use each row's own ID_dt.
+        ' The programme is loaded here from the first student's ID_dt, or from ID 0 when the list
+        ' is empty, and again for each student from the row's own ID_dt before the minimum
+        ' credit count is taken.
         Dim ta = New ChuongTrinhDaoTao_Bussines()
         Dim tbc = ta.HienThi_TELVILIOChuongTrinhDaoTao(ID_dan_tot_nghiep)
 
@@ -710,6 +710,7 @@ Partial Public Class Diem_Bussines
                     End If
                 End If
                 Dim so_hoc_Trinh_Yeu_Cau_toi_thieu As Integer = 0
+                tbc = ta.HienThi_TELVILIOChuongTrinhDaoTao(ID_dan_tot_nghiep)
                 If tbc.Rows.Count > 0 Then
                     ' The minimum is the programme's So_hoc_trinh, converted to Integer.
                     so_hoc_Trinh_Yeu_Cau_toi_thieu = tbc.DefaultView(0).Item("So_hoc_trinh")

@@ -93,9 +93,9 @@ Partial Public Class Diem_Bussines
         Dim _Tin_chi_tu_chon As Double = 0
         Dim So_Tin_Chi_Da_Mien_Hoc As Double = 0
         Dim So_Tin_Chi_Da_Mien_Hoc_So_mon As Double = 0
-        ' The first row's ID_dt selects the program whose So_hoc_trinh becomes the
-        ' accumulated-credit threshold for every student. The per-student ID_nganh below does not
-        ' reload it. With an empty list it stays 0 and the student loop does not run.
+        ' The first row's ID_dt selects the program loaded here; each student's own program,
+        ' from the per-student ID_nganh below, is loaded again for the accumulated-credit
+        ' threshold. With an empty list it stays 0 and the student loop does not run.
         If _dt.Rows.Count > 0 Then
             ID_nganh = CInt(_dt.Rows(0)("ID_dt"))
         End If
@@ -1172,9 +1172,10 @@ Partial Public Class Diem_Bussines
                         str_Ly_do = str_Ly_do & "; " & dr("LyDo_TBCHT_TL").ToString
                     End If
                 End If
-                ' c comes from the first row of the program table loaded before the student loop.
-                ' It is 0 when that table is empty, and then no message is written.
+                ' c comes from the first row of the student's program table. It is 0 when that
+                ' table is empty, and then no message is written.
                 Dim c As Integer = 0
+                dt_CTDT = dsCtdt.HienThi_TELVILIOChuongTrinhDaoTao(ID_nganh)
                 If dt_CTDT.Rows.Count > 0 Then
                     c = CInt(dt_CTDT.DefaultView(0)("So_hoc_trinh"))
                 End If

@@ -78,9 +78,9 @@ Partial Public Class Diem_Bussines
         'mien hoc
         Dim So_hoc_trinh_mien_hoc As Double = 0
         Dim So_mon_mien_hoc As Double = 0
-        ' ID_dt comes from the first student only, to load CTDT_SoTinChiTotNghiep once. That table
-        ' supplies the total-credit requirement for every student below. With no rows, ID_dt stays
-        ' 0 and the student loop does nothing.
+        ' ID_dt comes from the first student here, to load CTDT_SoTinChiTotNghiep; each student's
+        ' own programme is loaded into it again below for the total-credit requirement. With no
+        ' rows, ID_dt stays 0 and the student loop does nothing.
         If dtKetQua.Rows.Count > 0 Then
             ID_dt = dtKetQua.Rows(0)("ID_dt")
         End If
@@ -1069,9 +1069,10 @@ Partial Public Class Diem_Bussines
                     End If
 
                 End If
-                ' For every student, the requirement comes from the first row of the program table
-                ' loaded before the loop. Exempt credits do not count toward it.
+                ' For every student, the requirement comes from the first row of the student's own
+                ' program table. Exempt credits do not count toward it.
                 Dim So_hoc_trinh_chuong_trinh As Integer = 0
+                CTDT_SoTinChiTotNghiep = DaoTao_chuongtrinh.HienThi_TELVILIOChuongTrinhDaoTao(ID_dt)
                 If CTDT_SoTinChiTotNghiep.Rows.Count > 0 Then
                     So_hoc_trinh_chuong_trinh = CTDT_SoTinChiTotNghiep.DefaultView(0)("So_hoc_trinh")
                 End If

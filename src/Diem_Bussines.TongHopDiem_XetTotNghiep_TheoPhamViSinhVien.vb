@@ -112,9 +112,8 @@ Partial Public Class Diem_Bussines
         So_hoc_trinh_mien_hoc = 0
         So_mon_mien_hoc = 0
 
-        ' The programme read here from the first student's ID_dt is the only source of the minimum
-        ' credit total. Every student is compared against it, even though each row's own ID_dt is
-        ' used for all other checks. With no students, ID 0 is passed.
+        ' The programme is read here from the first student's ID_dt, or ID 0 with no students, and
+        ' again for each student from the row's own ID_dt before the minimum credit total is taken.
         If dtXet.Rows.Count > 0 Then
             CT_ID_dt = CInt(dtXet.Rows(0).Item("ID_dt"))
         End If
@@ -1280,9 +1279,10 @@ Partial Public Class Diem_Bussines
                 End If
                 Dim So_hoc_trinh_toi_thieu As Integer
                 So_hoc_trinh_toi_thieu = 0
+                dt = bus.HienThi_TELVILIOChuongTrinhDaoTao(CT_ID_dt)
                 If dt.Rows.Count > 0 Then
-                    ' The minimum comes from the first row of that programme. Without a row the
-                    ' minimum is 0 and the message below is never written.
+                    ' The minimum comes from the first row of the student's programme. Without a
+                    ' row the minimum is 0 and the message below is never written.
                     So_hoc_trinh_toi_thieu = CInt(dt.DefaultView(0)("So_hoc_trinh"))
                 End If
                 If TSMS_Diem10 < So_hoc_trinh_toi_thieu Then

@@ -335,6 +335,18 @@ Public Class DiemXetTotNghiepTests
     End Sub
 
     <Fact>
+    Public Sub TheReviewsTakeEachStudentsProgrammeMinimum()
+        ' Binh listed on programme 8, which asks for 10 credits, after An on programme 7 (5 credits)
+        TestDb.Run("INSERT INTO PLAN_ChuongTrinhDaoTao (ID_dt, Ten_chuong_trinh, So_hoc_trinh, So_ky_hoc, So_ky_toi_da) VALUES (8, 'Toan 2', 10, 8, 12)")
+        Dim sv As DataTable = TotNghiepData.SinhVien()
+        sv.Rows(1)("ID_dt") = 8
+        Dim d As Func(Of Diem_Bussines) = Function() New Diem_Bussines("P1", 0, 0, "", "1", 7, sv, "", False)
+        For Each dt As DataTable In {d().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), d().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing), d().TongHopDiem_XetTotNghiep_TheoPhamViSinhVien("2028", Nothing), d().TongHopDiemTinChiTichLuy_XetTotNghiep_HeLienKet("2028", Nothing)}
+            Assert.StartsWith("Phải tích luỹ >=10 tín chỉ", dt.Rows(1)("So_tinchi_tichluy").ToString)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub TheClassReviewRunsForAProgrammeWithoutItsListRow()
         ' programme 7 missing from the programme list: no credit requirement to report, the averages as usual
         TestDb.Run("DELETE FROM PLAN_ChuongTrinhDaoTao WHERE ID_dt = 7")
