@@ -120,9 +120,8 @@ Partial Public Class Diem_Bussines
         bus = New ChuongTrinhDaoTao_Bussines
         dt = bus.HienThi_TELVILIOChuongTrinhDaoTao(CT_ID_dt)
 
-        ' These group markers are set to 0 once per run. The counters below are cleared for every
-        ' student, but these are not. A group marked while scanning one student therefore stays
-        ' marked for every later student.
+        ' These group markers, like the counters below, are cleared again for every student, so a
+        ' group marked while scanning one student is not carried to the next.
         idxMonBatBuoc1 = 0
         idxMonBatBuoc2 = 0
         idxMonBatBuoc3 = 0
@@ -213,6 +212,17 @@ Partial Public Class Diem_Bussines
             Hoc_thieu_tu_chon_ky_hieu = ""
             Lydo_MH_BB_chua_dat = ""
             Lydo_TC_HP_BB = ""
+
+            idxMonBatBuoc1 = 0
+            idxMonBatBuoc2 = 0
+            idxMonBatBuoc3 = 0
+            idxMonBatBuoc4 = 0
+            idxMonBatBuoc5 = 0
+            idxMonBatBuoc6 = 0
+            idxMonBatBuoc7 = 0
+            idxMonBatBuoc8 = 0
+            idxMonBatBuoc9 = 0
+            idxMonBatBuoc10 = 0
 
             idxDaDatMonBatBuoc1 = 0
             idxDaDatMonBatBuoc2 = 0

@@ -297,6 +297,8 @@ Public Class DiemXetTotNghiepTests
                    "INSERT INTO MARK_DiemThi (ID_diem, Lan_thi, Diem_thi, TBCMH, Diem_chu, Diem_so, Hoc_ky_thi, Nam_hoc_thi, Ky_phu_thi) VALUES (12, 1, 8, 8, 'B+', 3.5, 2, '2024-2025', 0)")
         Assert.Equal("10:3.75:", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem4("2028", Nothing), "ID_sv", "TBCHT", "Ly_do").Split(","c)(0))
         Assert.Equal("10:8.5:", Cot(Lop().TongHopDiemTinChiTichLuy_XetTotNghiep_ThangDiem10("2028", Nothing), "ID_sv", "TBCHT10", "Ly_do").Split(","c)(0))
+        ' Binh, listed after An, has no mark in the group: An's group is not carried over to him
+        Assert.Equal("GDTC1 - The chat 1", Lop().TongHopDiem_XetTotNghiep_TheoPhamViSinhVien("2028", Nothing).Rows(1)("LyDo_mon_batbuoc"))
         ' a second group asks for 2 more credits, which An lacks
         TestDb.Run("INSERT INTO MARK_MonHoc (ID_mon, Ky_hieu, Ten_mon) VALUES (14, 'TC3', 'Tu chon 3')",
                    "INSERT INTO PLAN_ChuongTrinhDaoTaoChiTiet (ID_dt, ID_mon, STT_mon, Ky_thu, So_hoc_trinh, Tu_chon, Nhom_tu_chon) VALUES (7, 14, 7, 2, 2, 1, 2)",
