@@ -264,13 +264,15 @@ Partial Public Class Diem_Bussines
                         End If
                     End If
                 End If
-                ' Range branch: only the start term is passed to the grade lookups, and there is
-                ' no Hoc_ky_xet check. Every subject with a grade record therefore enters.
+                ' Range branch: a subject is taken only when the term its best grade is judged in
+                ' (Hoc_ky_xet, Nam_hoc_xet) lies from (Hoc_ky, Nam_Hoc) to (Hoc_ky_den, Nam_Hoc_den),
+                ' and that best grade is read.
                 If Hoc_ky > 0 And Nam_Hoc <> "" And Hoc_ky_den <> 0 And Nam_Hoc_den <> "" Then
                     y_diem_dia_phuong = arrDiem.Item(idx_mh)
-                    If Not (y_diem_dia_phuong.Tinh_tich_luy = False And dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Nhom_tu_chon > 100) Then
-                        dc10 = y_diem_dia_phuong.dsDiemThi.Diem_so_max(Hoc_ky, Nam_Hoc, False)
-                        tp10 = y_diem_dia_phuong.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(pp, qq, ss, Hoc_ky, Nam_Hoc, False, "")
+                    Dim Ky_xet As Integer = y_diem_dia_phuong.dsDiemThi.Hoc_ky_xet(0, ""), Nam_xet As String = y_diem_dia_phuong.dsDiemThi.Nam_hoc_xet(0, "")
+                    If Not (y_diem_dia_phuong.Tinh_tich_luy = False And dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Nhom_tu_chon > 100) And (Nam_xet > Nam_Hoc Or (Nam_xet = Nam_Hoc And Ky_xet >= Hoc_ky)) And (Nam_xet < Nam_Hoc_den Or (Nam_xet = Nam_Hoc_den And Ky_xet <= Hoc_ky_den)) Then
+                        dc10 = y_diem_dia_phuong.dsDiemThi.Diem_so_max(0, "", False)
+                        tp10 = y_diem_dia_phuong.dsDiemThi.TBCMH_max_TongHop_ThanhPhanThi(pp, qq, ss, 0, "", False, "")
                         If dc10 >= 0 And tp10 >= 0 Then
                             so_ht_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                         End If
@@ -307,10 +309,10 @@ Partial Public Class Diem_Bussines
                         If y_diem_dia_phuong.Hoc_lai_NienChe(So_lan_thi_lai) = True Then
                             so_mon_hoc_lai += 1
                         End If
-                        If y_diem_dia_phuong.Thi_lai_SauLan1_Thang10(Hoc_ky, Nam_Hoc, 2, 0) = True Then
+                        If y_diem_dia_phuong.Thi_lai_SauLan1_Thang10(0, "", 2, 0) = True Then
                             so_mon_thi_lai += 1
                         End If
-                        If y_diem_dia_phuong.dsDiemThi.TBCMH_max(0, "", False) = -1 Or y_diem_dia_phuong.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_Hoc) = "X" Or y_diem_dia_phuong.dsDiemThi.Diem_chu_max(Hoc_ky, Nam_Hoc) = "I" Then
+                        If y_diem_dia_phuong.dsDiemThi.TBCMH_max(0, "", False) = -1 Or y_diem_dia_phuong.dsDiemThi.Diem_chu_max(0, "") = "X" Or y_diem_dia_phuong.dsDiemThi.Diem_chu_max(0, "") = "I" Then
                             so_mon_cho_diem += 1
                         End If
                     End If

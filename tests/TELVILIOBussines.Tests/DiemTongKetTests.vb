@@ -181,6 +181,14 @@ Public Class DiemTongKetTests
     End Sub
 
     <Fact>
+    Public Sub OneStudentsRangeSummaryTakesTheTermsFromItsStartToItsEnd()
+        Dim c = {"TBC_tich_luy", "TBCHT10", "So_hoc_trinh_tich_luy", "Xep_hang_hoc_luc"}
+        ' terms 1 to 2 hold all three subjects, as the year does; term 1 to 1 only TOAN and LY
+        Assert.Equal("2.78|7.13|9|Kha", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 2, NH).Rows(0), c))
+        Assert.Equal("3.4|8.04|5|Gioi", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 1, NH).Rows(0), c))
+    End Sub
+
+    <Fact>
     Public Sub YearByYearTermTableOfOneStudent()
         TestDb.Run("INSERT INTO STU_DanhSach (ID_sv, ID_lop) VALUES (10, 1)")
         Dim r = New Diem_Bussines("DV", "10", 5).BangTongKetTheoKy_Thang4("10", 5).Rows(0)
