@@ -227,7 +227,7 @@ Partial Public Class Diem_Bussines
                             End If
                             If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = False Then
                                 If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Mon_tot_nghiep = True Then
-                                    If dc10 >= 0 Then
+                                    If dc10 >= 0 And tp10 >= 0 Then
                                         dc100 += (dc10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem)
                                         tp100 += (tp10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem)
                                         So_hoc_trinh_da_tinh_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
@@ -281,7 +281,7 @@ Partial Public Class Diem_Bussines
                         End If
                         If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = False Then
                             If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Mon_tot_nghiep = True Then
-                                If dc10 >= 0 Then
+                                If dc10 >= 0 And tp10 >= 0 Then
                                     dc100 += (dc10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem)
                                     tp100 += (tp10 * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh * dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).He_so_diem)
                                     So_hoc_trinh_da_tinh_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh

@@ -187,6 +187,13 @@ Public Class DiemTongKetTests
         Assert.Equal("2.78|7.13|9|Kha", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 2, NH).Rows(0), c))
         Assert.Equal("3.4|8.04|5|Gioi", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 1, NH).Rows(0), c))
     End Sub
+    <Fact>
+    Public Sub OneStudentsTermAndRangeSummariesLeaveOutAGraduationCourseWithoutAnAverage()
+        ' TOAN, a graduation course noted I, keeps its 4-point B (3) but has no average (-1): only LY (9.0, A = 4) counts
+        TestDb.Run("UPDATE PLAN_ChuongTrinhDaoTaoChiTiet SET Mon_tot_nghiep = 1 WHERE ID_mon = 100", "UPDATE MARK_DiemThi SET TBCMH = -1, Ghi_chu = 'I' WHERE ID_diem = 1")
+        Assert.Equal("9|4", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 0, "").Rows(0), "TBCHT10", "TBCHT4"))
+        Assert.Equal("9|4", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 1, NH).Rows(0), "TBCHT10", "TBCHT4"))
+    End Sub
 
     <Fact>
     Public Sub YearByYearTermTableOfOneStudent()
