@@ -169,7 +169,7 @@ Partial Public Class Diem_Bussines
                             If dc10 >= 0 Then
                                 so_ht_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                             End If
-                            If dc10 >= 1 Then
+                            If dc10 >= 2 And tp10 >= 5 And pp = "" And qq = "" And ss = "" Then
                                 so_ht_hoc_ky += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                             End If
                             If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = False Then
@@ -222,7 +222,7 @@ Partial Public Class Diem_Bussines
                             If dc10 >= 0 And tp10 >= 0 Then
                                 so_ht_tich_luy += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                             End If
-                            If dc10 >= 2 And tp10 >= 5 And qq = "" And ss = "" Then
+                            If dc10 >= 2 And tp10 >= 5 And pp = "" And qq = "" And ss = "" Then
                                 so_ht_hoc_ky += dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).So_hoc_trinh
                             End If
                             If dsMonHoc.TELVILIOChuongTrinhDaoTaoChiTiet(i).Khong_tinh_TBCHT = False Then

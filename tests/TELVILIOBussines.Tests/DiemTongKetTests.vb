@@ -194,6 +194,15 @@ Public Class DiemTongKetTests
         Assert.Equal("9|4", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 0, "").Rows(0), "TBCHT10", "TBCHT4"))
         Assert.Equal("9|4", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 1, NH).Rows(0), "TBCHT10", "TBCHT4"))
     End Sub
+    <Fact>
+    Public Sub OneStudentsYearAndTermSummariesCountOnlyPassedCredits()
+        ' SV11's year: TOAN (C) passed, LY (D = 1) not: 3 credits, as in term 1
+        Assert.Equal("3", New Diem_Bussines("DV", "11", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("11", 0, NH, 0, "").Rows(0)("So_hoc_trinh_tich_luy_ht").ToString)
+        ' SV10's TOAN written part is below its pass mark: term 1 keeps only LY's 2 credits
+        TestDb.Run("INSERT INTO MARK_ThanhPhanThi (ID_thanh_phan_thi, STT, Ky_hieu, Ten_thanh_phan, Ty_le, Nhom, Ty_le_nhom, Diem_toi_da, DiemDatTu, ThiLai_KeThuaDiemDat) VALUES (1, 1, 'VIET', 'Viet', 100, 1, 100, 10, 5, 0)",
+                   "INSERT INTO MARK_DiemThanhPhanThi (ID_diem_thi, ID_thanh_phan_thi, Lan_thi, Diem) VALUES (1, 1, 1, 4)")
+        Assert.Equal("2", New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 0, "").Rows(0)("So_hoc_trinh_tich_luy_ht").ToString)
+    End Sub
 
     <Fact>
     Public Sub YearByYearTermTableOfOneStudent()
