@@ -42,6 +42,8 @@ Partial Public Class Diem_Bussines
             Diem_thi_lai = objDiem.dsDiemThi.Diem_thi_lan(Hoc_ky, Nam_hoc, 2, 0)
         Else
             Diem_thi = objDiem.dsDiemThi.Diem_thi_max(0, "") 'Tính cho cả 2 lần
+            ' The best exam mark stands for both sittings, so it alone fills the exam weight.
+            Diem_thi_lai = Diem_thi
         End If
         '3. Tính điểm trung bình chung môn học
         If TongTP >= 0 And Diem_thi >= 0 And Diem_thi_lai >= 0 And Ty_le_TP >= _So_thanh_phan_chon Then

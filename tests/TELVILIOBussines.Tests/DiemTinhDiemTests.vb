@@ -230,6 +230,16 @@ Public Class DiemTinhDiemTests
     End Sub
 
     <Fact>
+    Public Sub SavingBothSittingsAsOneTakesTheBestExamForANotedSitting()
+        ' Chi's sitting noted NC, saved for both sittings (0): coursework (100 + 80 + 90) plus the best exam 7 * 70, / 100 = 7.6
+        Dim bs = Lop()
+        Dim chi As TELVILIODiem = bs(bs.Tim_idx("12", 5))
+        chi.dsDiemThi(chi.dsDiemThi.idx_diem_thi(1, NH, 0, 0)).Ghi_chu = "NC"
+        bs.LuuDiemThi(0, 1, NH, DanhSach().DefaultView, 0, False, False)
+        Assert.Equal("3 7.6 B", Lan(102, 0))
+    End Sub
+
+    <Fact>
     Public Sub FirstAttemptSheetMarksBarredAndResitStudents()
         ThamSo("Diem_chuyen_can_dat", "4", "Diem_chuyen_can_phai_thi_lai", "9.5", "Nghi_qua_so_tiet", "20")
         ' Chi missed 12 of the subject's 45 periods: 26.7% is over the 20% limit
