@@ -206,11 +206,11 @@ Partial Public Class Diem_Bussines
                                             If So_diem < 1 Then
                                                 So_mon_dat_diem_D_xuong += 1
                                             End If
-                                        Case "C"
+                                        Case "D+", "C"
                                             If So_diem < 2 Then
                                                 So_mon_dat_diem_D_xuong += 1
                                             End If
-                                        Case "B"
+                                        Case "C+", "B"
                                             If So_diem < 2.5 Then
                                                 So_mon_dat_diem_D_xuong += 1
                                             End If

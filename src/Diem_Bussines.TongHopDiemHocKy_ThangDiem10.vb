@@ -224,9 +224,8 @@ Partial Public Class Diem_Bussines
 
                                     ' Only the listed letters enable this count, which is the
                                     ' number of subjects whose 4-point score falls below the band
-                                    ' for Diem_chu_tu. "D+" and "C+" pass this check but have no
-                                    ' case below, so they count nothing. For "A+" every score up
-                                    ' to 4 counts.
+                                    ' for Diem_chu_tu. "D+" counts as "C" and "C+" as "B". For "A+"
+                                    ' every score up to 4 counts.
                                     If Diem_chu_tu <> "" And (Diem_chu_tu = "D" Or Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Or Diem_chu_tu = "C+" Or _
                                                                Diem_chu_tu = "B" Or Diem_chu_tu = "B+" Or Diem_chu_tu = "A" Or Diem_chu_tu = "A+") Then
                                         Select Case Diem_chu_tu
@@ -234,11 +233,11 @@ Partial Public Class Diem_Bussines
                                                 If Diem_tong_tinh_TBC < 1 Then
                                                     So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem_tong_tinh_TBC < 2 Then
                                                     So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem_tong_tinh_TBC < 2.5 Then
                                                     So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                                 End If

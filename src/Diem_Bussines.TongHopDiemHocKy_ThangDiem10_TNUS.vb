@@ -258,19 +258,18 @@ Partial Public Class Diem_Bussines
                                     End If
                                     ' Counts subjects whose 4-point score falls below the
                                     ' threshold of the chosen letter. "A+" uses <= 4, so every
-                                    ' scored subject counts. "D+" and "C+" pass this test but
-                                    ' match no Case, so nothing is counted for them.
+                                    ' scored subject counts. "D+" counts as "C" and "C+" as "B".
                                     If Diem_chu_tu <> "" And (Diem_chu_tu = "D" Or Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Or Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Or Diem_chu_tu = "B+" Or Diem_chu_tu = "A" Or Diem_chu_tu = "A+") Then
                                         Select Case (Diem_chu_tu)
                                             Case "D"
                                                 If mDiem_so_HP < 1 Then
                                                     so_hocphan_ko_tinh_diem_TBCTL += 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If mDiem_so_HP < 2 Then
                                                     so_hocphan_ko_tinh_diem_TBCTL += 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If mDiem_so_HP < 2.5 Then
                                                     so_hocphan_ko_tinh_diem_TBCTL += 1
                                                 End If

@@ -240,20 +240,19 @@ Partial Public Class Diem_Bussines
                                         Tong_diem_10_tich_luy += Diem_thi * dsMonHoc(j).So_hoc_trinh
                                         Tong_so_tin_chi_tich_luy += dsMonHoc(j).So_hoc_trinh
                                     End If
-                                    ' D+ and C+ pass this guard but match no Case, so they add
-                                    ' nothing. For example, with "B" a course at 2.3 counts, while
-                                    ' one at 2.5 does not.
+                                    ' D+ counts as C and C+ as B. For example, with "B" a course at
+                                    ' 2.3 counts, while one at 2.5 does not.
                                     If Diem_chu_tu <> "" And (Diem_chu_tu = "D" Or Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Or Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Or Diem_chu_tu = "B+" Or Diem_chu_tu = "A" Or Diem_chu_tu = "A+") Then
                                         Select Case Diem_chu_tu
                                             Case "D"
                                                 If Diem_10_max < 1 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem_10_max < 2 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem_10_max < 2.5 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If

@@ -199,17 +199,17 @@ Partial Public Class Diem_Bussines
 
                                 ' Counts courses whose 4-point score falls below the bar for the
                                 ' chosen letter. For example, with "B", a score of 2.0 counts and
-                                ' 2.5 does not. "D+" and "C+" pass this check but have no Case, so
-                                ' they add nothing. For "A+", every score up to 4 counts.
+                                ' 2.5 does not. "D+" counts as "C" and "C+" as "B". For "A+",
+                                ' every score up to 4 counts.
                                 If Diem_chu_tu <> "" And (Diem_chu_tu = "D" Or Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Or Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Or Diem_chu_tu = "B+" Or Diem_chu_tu = "A" Or Diem_chu_tu = "A+") Then
                                     Select Case Diem_chu_tu
                                         Case "D"
                                             If Diem_so_lan_ghi_nhan < 1 Then _
                                             So_mon_dat_diem_D_xuong += 1
-                                        Case "C"
+                                        Case "D+", "C"
                                             If Diem_so_lan_ghi_nhan < 2 Then _
                                             So_mon_dat_diem_D_xuong += 1
-                                        Case "B"
+                                        Case "C+", "B"
                                             If Diem_so_lan_ghi_nhan < 2.5 Then _
                                              So_mon_dat_diem_D_xuong += 1
                                         Case "B+"

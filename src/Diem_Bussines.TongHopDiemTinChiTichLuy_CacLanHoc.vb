@@ -388,11 +388,11 @@ Partial Public Class Diem_Bussines
                                                 If Diem_Max < 1 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem_Max < 2 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem_Max < 2.5 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
@@ -643,11 +643,11 @@ Partial Public Class Diem_Bussines
                                             If Diem_Max < 1 Then
                                                 So_mon_dat_diem_D_xuong += 1
                                             End If
-                                        Case "C"
+                                        Case "D+", "C"
                                             If Diem_Max < 2 Then
                                                 So_mon_dat_diem_D_xuong += 1
                                             End If
-                                        Case "B"
+                                        Case "C+", "B"
                                             If Diem_Max < 2.5 Then
                                                 So_mon_dat_diem_D_xuong += 1
                                             End If

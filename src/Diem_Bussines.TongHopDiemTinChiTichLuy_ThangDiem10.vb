@@ -282,19 +282,19 @@ Partial Public Class Diem_Bussines
                                         ' This counts graded courses whose Diem10 lies under the
                                         ' threshold for Diem_chu_tu: D below 1, C below 2, B below
                                         ' 2.5, B+ below 3, A below 3.5, and A+ at or below 4. "D+"
-                                        ' and "C+" pass this test but have no Case, so the count
-                                        ' stays 0. An empty or other value counts nothing.
+                                        ' counts as "C" and "C+" as "B". An empty or other value
+                                        ' counts nothing.
                                         If Diem_chu_tu <> "" And (Diem_chu_tu = "D" Or Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Or Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Or Diem_chu_tu = "B+" Or Diem_chu_tu = "A" Or Diem_chu_tu = "A+") Then
                                             Select Case (Diem_chu_tu)
                                                 Case "D"
                                                     If Diem10 < 1 Then
                                                         So_mon_dat_diem_D_xuong += 1
                                                     End If
-                                                Case "C"
+                                                Case "D+", "C"
                                                     If Diem10 < 2 Then
                                                         So_mon_dat_diem_D_xuong += 1
                                                     End If
-                                                Case "B"
+                                                Case "C+", "B"
                                                     If Diem10 < 2.5 Then
                                                         So_mon_dat_diem_D_xuong += 1
                                                     End If
@@ -528,11 +528,11 @@ Partial Public Class Diem_Bussines
                                                 If Diem10 < 1 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem10 < 2 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem10 < 2.5 Then
                                                     So_mon_dat_diem_D_xuong += 1
                                                 End If

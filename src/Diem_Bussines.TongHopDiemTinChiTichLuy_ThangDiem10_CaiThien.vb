@@ -489,8 +489,7 @@ Partial Public Class Diem_Bussines
                                     ' the band of the letter given in Diem_chu_tu. The limits are:
                                     ' D below 1, C below 2, B below 2.5, B+ below 3, A below 3.5,
                                     ' A+ up to and including 4. Example: Diem_chu_tu "B" with a
-                                    ' best score of 2.0 adds one. D+ and C+ pass the outer test
-                                    ' but have no Case below, so they add nothing.
+                                    ' best score of 2.0 adds one. D+ counts as C and C+ as B.
                                     If Diem_chu_tu <> "" AndAlso (Diem_chu_tu = "D" OrElse _
                                                                   Diem_chu_tu = "D+" OrElse _
                                                                   Diem_chu_tu = "C" OrElse _
@@ -502,9 +501,9 @@ Partial Public Class Diem_Bussines
                                         Select Case Diem_chu_tu
                                             Case "D"
                                                 If Diem_so_max < 1 Then So_mon_dat_diem_D_xuong += 1
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem_so_max < 2 Then So_mon_dat_diem_D_xuong += 1
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem_so_max < 2.5 Then So_mon_dat_diem_D_xuong += 1
                                             Case "B+"
                                                 If Diem_so_max < 3 Then So_mon_dat_diem_D_xuong += 1
@@ -752,9 +751,9 @@ Partial Public Class Diem_Bussines
                                     Select Case Diem_chu_tu
                                         Case "D"
                                             If Diem_so_max < 1 Then So_mon_dat_diem_D_xuong += 1
-                                        Case "C"
+                                        Case "D+", "C"
                                             If Diem_so_max < 2 Then So_mon_dat_diem_D_xuong += 1
-                                        Case "B"
+                                        Case "C+", "B"
                                             If Diem_so_max < 2.5 Then So_mon_dat_diem_D_xuong += 1
                                         Case "B+"
                                             If Diem_so_max < 3 Then So_mon_dat_diem_D_xuong += 1

@@ -351,9 +351,9 @@ Partial Public Class Diem_Bussines
                                         Select Case Diem_chu_tu
                                             Case "D"
                                                 If dDiem_max_CKTT < 1 Then icount_Diem_D_xuong = icount_Diem_D_xuong + 1
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If dDiem_max_CKTT < 2 Then icount_Diem_D_xuong = icount_Diem_D_xuong + 1
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If dDiem_max_CKTT < 2.5 Then icount_Diem_D_xuong = icount_Diem_D_xuong + 1
                                             Case "B+"
                                                 If dDiem_max_CKTT < 3 Then icount_Diem_D_xuong = icount_Diem_D_xuong + 1
@@ -557,9 +557,9 @@ Partial Public Class Diem_Bussines
                                     Select Case Diem_chu_tu
                                         Case "D"
                                             If dDiem_max_CKTT < 1 Then icount_Diem_D_xuong = icount_Diem_D_xuong + 1
-                                        Case "C"
+                                        Case "D+", "C"
                                             If dDiem_max_CKTT < 2 Then icount_Diem_D_xuong = icount_Diem_D_xuong + 1
-                                        Case "B"
+                                        Case "C+", "B"
                                             If dDiem_max_CKTT < 2.5 Then icount_Diem_D_xuong = icount_Diem_D_xuong + 1
                                         Case "B+"
                                             If dDiem_max_CKTT < 3 Then icount_Diem_D_xuong = icount_Diem_D_xuong + 1

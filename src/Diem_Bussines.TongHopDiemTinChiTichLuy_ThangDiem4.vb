@@ -420,11 +420,11 @@ Partial Public Class Diem_Bussines
                                                 If diem_max < 1 Then
                                                     so_mon_dat_diem_D_xuong = so_mon_dat_diem_D_xuong + 1
                                                 End If
-                                            ElseIf Diem_chu_tu = "C" Then
+                                            ElseIf Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Then
                                                 If diem_max < 2 Then
                                                     so_mon_dat_diem_D_xuong = so_mon_dat_diem_D_xuong + 1
                                                 End If
-                                            ElseIf Diem_chu_tu = "B" Then
+                                            ElseIf Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Then
                                                 If diem_max < 2.5 Then
                                                     so_mon_dat_diem_D_xuong = so_mon_dat_diem_D_xuong + 1
                                                 End If
@@ -757,11 +757,11 @@ Partial Public Class Diem_Bussines
                                             If diem_max < 1 Then
                                                 so_mon_dat_diem_D_xuong = so_mon_dat_diem_D_xuong + 1
                                             End If
-                                        ElseIf Diem_chu_tu = "C" Then
+                                        ElseIf Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Then
                                             If diem_max < 2 Then
                                                 so_mon_dat_diem_D_xuong = so_mon_dat_diem_D_xuong + 1
                                             End If
-                                        ElseIf Diem_chu_tu = "B" Then
+                                        ElseIf Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Then
                                             If diem_max < 2.5 Then
                                                 so_mon_dat_diem_D_xuong = so_mon_dat_diem_D_xuong + 1
                                             End If

@@ -457,17 +457,16 @@ Partial Public Class Diem_Bussines
                                     End If
                                     ' This counts subjects whose best 4-point score falls below
                                     ' the threshold for Diem_chu_tu: D below 1, C below 2, B below
-                                    ' 2.5, B+ below 3, A below 3.5 and A+ up to 4. D+ and C+ pass
-                                    ' the outer check but have no Case, so they never add to the
-                                    ' count.
+                                    ' 2.5, B+ below 3, A below 3.5 and A+ up to 4. D+ counts as C
+                                    ' and C+ as B.
                                     If (TBCMH_max >= 0 And Diem_so_max >= 0) Then
                                         If Diem_chu_tu <> "" And (Diem_chu_tu = "D" Or Diem_chu_tu = "D+" Or Diem_chu_tu = "C" Or Diem_chu_tu = "C+" Or Diem_chu_tu = "B" Or Diem_chu_tu = "B+" Or Diem_chu_tu = "A" Or Diem_chu_tu = "A+") Then
                                             Select Case Diem_chu_tu
                                                 Case "D"
                                                     If Diem_so_max < 1 Then So_mon_D_xuong += 1
-                                                Case "C"
+                                                Case "D+", "C"
                                                     If Diem_so_max < 2 Then So_mon_D_xuong += 1
-                                                Case "B"
+                                                Case "C+", "B"
                                                     If Diem_so_max < 2.5 Then So_mon_D_xuong += 1
                                                 Case "B+"
                                                     If Diem_so_max < 3 Then So_mon_D_xuong += 1
@@ -703,9 +702,9 @@ Partial Public Class Diem_Bussines
                                         Select Case Diem_chu_tu
                                             Case "D"
                                                 If Diem_so_max < 1 Then So_mon_D_xuong += 1
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem_so_max < 2 Then So_mon_D_xuong += 1
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem_so_max < 2.5 Then So_mon_D_xuong += 1
                                             Case "B+"
                                                 If Diem_so_max < 3 Then So_mon_D_xuong += 1

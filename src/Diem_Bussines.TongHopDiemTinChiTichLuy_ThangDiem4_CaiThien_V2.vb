@@ -517,18 +517,17 @@ Partial Public Class Diem_Bussines
                                         ' Counts subjects whose 4-point score is under the chosen
                                         ' letter's threshold: D below 1, C below 2, B below 2.5,
                                         ' B+ below 3, A below 3.5. A+ counts every score up to 4.
-                                        ' D+ and C+ pass the check above but have no Case, so they
-                                        ' count nothing.
+                                        ' D+ counts as C and C+ as B.
                                         Select Case Diem_chu_tu
                                             Case "D"
                                                 If Diem_so < 1 Then
                                                     So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If Diem_so < 2 Then
                                                     So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If Diem_so < 2.5 Then
                                                     So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                                 End If
@@ -899,11 +898,11 @@ Partial Public Class Diem_Bussines
                                             If Diem_so < 1 Then
                                                 So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                             End If
-                                        Case "C"
+                                        Case "D+", "C"
                                             If Diem_so < 2 Then
                                                 So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                             End If
-                                        Case "B"
+                                        Case "C+", "B"
                                             If Diem_so < 2.5 Then
                                                 So_mon_dat_diem_D_xuong = So_mon_dat_diem_D_xuong + 1
                                             End If

@@ -494,11 +494,11 @@ Partial Public Class Diem_Bussines
                                     If Diem_so_max_TongHop < 1 Then
                                         So_mon_dat_diem_D_xuong += 1
                                     End If
-                                Case "C"
+                                Case "D+", "C"
                                     If Diem_so_max_TongHop < 2 Then
                                         So_mon_dat_diem_D_xuong += 1
                                     End If
-                                Case "B"
+                                Case "C+", "B"
                                     If Diem_so_max_TongHop < 2.5 Then
                                         So_mon_dat_diem_D_xuong += 1
                                     End If

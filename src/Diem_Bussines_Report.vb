@@ -330,11 +330,11 @@ Partial Public Class Diem_Bussines
                                                     If DiemMax < 1 Then
                                                         Diem_chu_tu_sv += 1
                                                     End If
-                                                Case "C"
+                                                Case "D+", "C"
                                                     If DiemMax < 2 Then
                                                         Diem_chu_tu_sv += 1
                                                     End If
-                                                Case "B"
+                                                Case "C+", "B"
                                                     If DiemMax < 2.5 Then
                                                         Diem_chu_tu_sv += 1
                                                     End If
@@ -542,11 +542,11 @@ Partial Public Class Diem_Bussines
                                                 If DiemMax < 1 Then
                                                     Diem_chu_tu_sv += 1
                                                 End If
-                                            Case "C"
+                                            Case "D+", "C"
                                                 If DiemMax < 2 Then
                                                     Diem_chu_tu_sv += 1
                                                 End If
-                                            Case "B"
+                                            Case "C+", "B"
                                                 If DiemMax < 2.5 Then
                                                     Diem_chu_tu_sv += 1
                                                 End If

@@ -203,6 +203,22 @@ Public Class DiemTongKetTests
                    "INSERT INTO MARK_DiemThanhPhanThi (ID_diem_thi, ID_thanh_phan_thi, Lan_thi, Diem) VALUES (1, 1, 1, 4)")
         Assert.Equal("2", New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 0, "").Rows(0)("So_hoc_trinh_tich_luy_ht").ToString)
     End Sub
+    <Fact>
+    Public Sub BelowLetterCountTakesDPlusAsCAndCPlusAsB()
+        Dim p As New Diem_Bussines("DV", 0, 0, "", "1", "5", SinhVien(10, 11))
+        Dim dem = Function(dt As DataTable) V(dt, "10", "So_mon_dat_diem_D_xuong") & "," & V(dt, "11", "So_mon_dat_diem_D_xuong")
+        For Each l In {"D+", "C+"}
+            ' best marks: below 2 only SV11's LY (1); below 2.5 SV10's HOA (2) and SV11's TOAN (2) too
+            Assert.Equal(String.Join(" ", Enumerable.Repeat(If(l = "D+", "0,1", "1,2"), 9)), String.Join(" ", {Ky(0).TongHopDiemTinChiTichLuy_CacLanHoc_ThangDiem10(1, True, Diem_chu_tu:=l), p.TongHopDiem_ToanKhoa_ChuanHoa(1, True, Diem_chu_tu:=l),
+                Ky(0).TongHopDiemTinChiTichLuy_ThangDiem10(1, True, Diem_chu_tu:=l), Ky(0).TongHopDiemTinChiTichLuy_ThangDiem10_OLD(1, True, Diem_chu_tu:=l), Ky(0).TongHopDiemTinChiTichLuy_ThangDiem10_CaiThien(1, True, Diem_chu_tu:=l),
+                Ky(0).TongHopDiemTinChiTichLuy_ThangDiem4_CaiThien(1, True, Diem_chu_tu:=l), Ky(0).TongHopDiemTinChiTichLuy_ThangDiem4_CaiThien_V2(False, 1, True, Diem_chu_tu:=l), Ky(0).TongHopDiemTinChiTichLuy_ThangDiem4(1, True, Diem_chu_tu:=l),
+                Ky(0).TongHopDiemTinChiTichLuy_CacLanHoc(1, True, Diem_chu_tu:=l)}.Select(dem)))
+            ' first attempts: SV11's TOAN (0) and LY (1) in term 1; over the year SV10's HOA (2) is below C+
+            Assert.Equal("0,2 0,2 0,2 0,2 " & If(l = "D+", "0,2", "1,2"), String.Join(" ", {Ky(1).TongHopDiemHocKy_ThangDiem10(0, 1, 2, True, False, 1, NH, Diem_chu_tu:=l), Ky(1).TongHopDiemHocKy_ThangDiem10_TNUS(0, 1, 2, True, False, 1, NH, Diem_chu_tu:=l),
+                Ky(1).TongHopDiemHocKy_ThangDiem4_IXNOREX(0, 1, 1, True, False, 1, NH, Diem_chu_tu:=l), Ky(1).TongHopDiemHocKy_NEW11_NienChe_TienDo(0, 1, 2, True, False, 1, NH, Diem_chu_tu:=l),
+                Ky(0).TongHopDiemNamHoc_ThangDiem10(0, NH, 1, 2, True, False, Diem_chu_tu:=l)}.Select(dem)))
+        Next
+    End Sub
 
     <Fact>
     Public Sub YearByYearTermTableOfOneStudent()
