@@ -187,6 +187,7 @@ Public Class DiemTongKetTests
         Assert.Equal("2.78|7.13|9|Kha", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 2, NH).Rows(0), c))
         Assert.Equal("3.4|8.04|5|Gioi", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 1, NH).Rows(0), c))
     End Sub
+
     <Fact>
     Public Sub OneStudentsTermAndRangeSummariesLeaveOutAGraduationCourseWithoutAnAverage()
         ' TOAN, a graduation course noted I, keeps its 4-point B (3) but has no average (-1): only LY (9.0, A = 4) counts
@@ -194,6 +195,7 @@ Public Class DiemTongKetTests
         Assert.Equal("9|4", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 0, "").Rows(0), "TBCHT10", "TBCHT4"))
         Assert.Equal("9|4", Hang(New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 1, NH).Rows(0), "TBCHT10", "TBCHT4"))
     End Sub
+
     <Fact>
     Public Sub OneStudentsYearAndTermSummariesCountOnlyPassedCredits()
         ' SV11's year: TOAN (C) passed, LY (D = 1) not: 3 credits, as in term 1
@@ -203,6 +205,7 @@ Public Class DiemTongKetTests
                    "INSERT INTO MARK_DiemThanhPhanThi (ID_diem_thi, ID_thanh_phan_thi, Lan_thi, Diem) VALUES (1, 1, 1, 4)")
         Assert.Equal("2", New Diem_Bussines("DV", "10", 5).BangTongKetDiemSinhVien_TheoKyNamToanKhoaTamThoi_ThangDiem10("10", 1, NH, 0, "").Rows(0)("So_hoc_trinh_tich_luy_ht").ToString)
     End Sub
+
     <Fact>
     Public Sub BelowLetterCountTakesDPlusAsCAndCPlusAsB()
         Dim p As New Diem_Bussines("DV", 0, 0, "", "1", "5", SinhVien(10, 11))
