@@ -260,7 +260,7 @@ Public Class ThoiKhoaBieu_SYVEREL
                 Else
                     ' The clone copies only the listed columns with the new So_tin_chi. Columns
                     ' not listed take their table defaults.
-                    Dim tmpSQLs As String = "insert into BSKT_montinchi_tc "
+                    Dim tmpSQLs As String = "insert into BSKT_montinchi_tc(Ky_dang_ky,Ky_hieu_lop_tc,ID_mon,So_tin_chi,He_so,So_tien,Ly_thuyet,Thuc_hanh,Bai_tap,Bai_tap_lon,Locked,Elearning,Ngay_dang_ky) "
                     tmpSQLs &= "select Ky_dang_ky,Ky_hieu_lop_tc,ID_mon," & new_So_TC & ",He_so,So_tien,Ly_thuyet,Thuc_hanh,Bai_tap,Bai_tap_lon,Locked,Elearning,Ngay_dang_ky from BSKT_montinchi_tc where ID_mon_bskt=" & _ID_mon_bskt
                     Connect.Execute(tmpSQLs)
 

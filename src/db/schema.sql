@@ -576,7 +576,7 @@ CREATE TABLE PLAN_PhongHoc (ID_phong INT PRIMARY KEY, So_phong NVARCHAR(50), Suc
 CREATE TABLE BSKT_Mon (
     ID_mon_bskt INTEGER PRIMARY KEY, ID_dot_tuyen INT, ID_mon INT, Ky_hieu_lop NVARCHAR(50), So_tin_chi FLOAT, Ly_thuyet INT, Thuc_hanh INT,
     Bai_tap INT, Bai_tap_lon INT, He_so FLOAT, So_tien INT, Kien_thuc INT, Locked BIT, Phan_tram_CC FLOAT, Phan_tram_KT FLOAT, Phan_tram_TP FLOAT,
-    Ghi_chu NVARCHAR(200), ID_co_so_dao_tao INT
+    Ghi_chu NVARCHAR(200), ID_co_so_dao_tao INT, Elearning BIT, Ngay_dang_ky DATETIME
 );
 -- One class row: the timetable's given SQL names it PLAN_LopTinChi_TC, BSKT_Lop and BSKT_LopTinChi_TC.
 CREATE TABLE PLAN_LopTinChi_TC (
@@ -596,7 +596,11 @@ END;
 -- The course rows of the registration term (Ky_dang_ky is the intake) and their scopes, as the timetable's given SQL names them.
 CREATE VIEW BSKT_MonTinChi_TC AS
 SELECT ID_mon_bskt, ID_dot_tuyen AS Ky_dang_ky, Ky_hieu_lop AS Ky_hieu_lop_tc, ID_mon, So_tin_chi, He_so, So_tien, Ly_thuyet, Thuc_hanh, Bai_tap, Bai_tap_lon,
-    Locked, Ghi_chu, IFNULL(ID_co_so_dao_tao, 0) AS ID_co_so_dao_tao FROM BSKT_Mon;
+    Locked, Ghi_chu, IFNULL(ID_co_so_dao_tao, 0) AS ID_co_so_dao_tao, Elearning, Ngay_dang_ky FROM BSKT_Mon;
+CREATE TRIGGER BSKT_MonTinChi_TC_Insert INSTEAD OF INSERT ON BSKT_MonTinChi_TC BEGIN
+    INSERT INTO BSKT_Mon (ID_dot_tuyen, Ky_hieu_lop, ID_mon, So_tin_chi, He_so, So_tien, Ly_thuyet, Thuc_hanh, Bai_tap, Bai_tap_lon, Locked, Elearning, Ngay_dang_ky, Ghi_chu, ID_co_so_dao_tao)
+    VALUES (NEW.Ky_dang_ky, NEW.Ky_hieu_lop_tc, NEW.ID_mon, NEW.So_tin_chi, NEW.He_so, NEW.So_tien, NEW.Ly_thuyet, NEW.Thuc_hanh, NEW.Bai_tap, NEW.Bai_tap_lon, NEW.Locked, NEW.Elearning, NEW.Ngay_dang_ky, NEW.Ghi_chu, NEW.ID_co_so_dao_tao);
+END;
 CREATE TABLE BSKT_DanhSachLop (
     ID_lop_bskt INT, ID_thi_sinh INT, Duyet BIT, Rut_huy BIT, Huy_dang_ky BIT, Nganh2 BIT, Ly_do NVARCHAR(200),
     Diem_CC FLOAT, Diem_KT FLOAT, Diem_Thi FLOAT, Diem FLOAT

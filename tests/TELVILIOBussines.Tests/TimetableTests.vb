@@ -417,14 +417,15 @@ Public Class ThoiKhoaBieuTests
 
     <Fact>
     Public Sub NormalisesTheTermsCourseRowsAndScopes()
-        TestDb.Run("INSERT INTO NCS_NganhXa_NganhGan VALUES (1, 1000, 3000, 2)", "INSERT INTO NCS_NganhXa_NganhGan_HocPhan VALUES (1, 50, 30, 15, 4)",
+        TestDb.Run("INSERT INTO NCS_NganhXa_NganhGan VALUES (1, 1000, 3000, 2)", "INSERT INTO NCS_NganhXa_NganhGan_HocPhan VALUES (1, 50, 30, 15, 4), (1, 51, 30, 0, 3)",
                    "INSERT INTO BSKT_Mon (ID_mon_bskt, ID_dot_tuyen, ID_mon, So_tin_chi) VALUES (3, 5, 50, 4)",
-                   "UPDATE PLAN_LopTinChi_TC SET ID_lops = '1000' WHERE ID_lop_bskt = 11", "UPDATE PLAN_LopTinChi_TC SET ID_lops = '70,71' WHERE ID_lop_bskt = 12",
+                   "UPDATE PLAN_LopTinChi_TC SET ID_lops = '1000' WHERE ID_lop_bskt IN (11, 13)", "UPDATE PLAN_LopTinChi_TC SET ID_lops = '70,71' WHERE ID_lop_bskt = 12",
                    "INSERT INTO STU_Lop (ID_lop, Ten_lop, ID_he, ID_khoa, Khoa_hoc) VALUES (70, 'CH25A', 2, 10, 25), (71, 'CH25B', 2, 10, 25)")
         Dim tkb As New ThoiKhoaBieu_SYVEREL(5, 2025, 2025, 36, 51)
         tkb.ChuanHoaMonTinChi()
-        ' the class loaders read the class rows that the given SQL changed
-        Assert.Equal("3,1,2", String.Join(",", New LopBSKT_SYVEREL(5).GetListLopTinChi().Select(Function(l) l.ID_mon_bskt)))
+        ' the class loaders read the class rows that the given SQL changed; class 13 has no 3-credit row, so it gets a copy of its own
+        Assert.Equal("3,1,4", String.Join(",", New LopBSKT_SYVEREL(5).GetListLopTinChi().Select(Function(l) l.ID_mon_bskt)))
+        Assert.Equal("5|51|GT|3", Cell("SELECT ID_dot_tuyen || '|' || ID_mon || '|' || Ky_hieu_lop || '|' || CAST(So_tin_chi AS INT) FROM BSKT_Mon WHERE ID_mon_bskt = 4"))
         ' the course row gets the scope shared by the member classes
         tkb.CapNhatPhamViDangKy(12, Nothing)
         Dim pv As DataTable = New TELVILIO.DataAccess.MonBSKT_DataAccess().HienThi_PhamViDangKyTheoMonTinChi(1)
