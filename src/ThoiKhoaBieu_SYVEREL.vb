@@ -1000,16 +1000,16 @@ Public Class ThoiKhoaBieu_SYVEREL
             Dim Thu_max As Integer = Thu_ket_thuc
 
             For i As Integer = 0 To check_Thu.Count - 1
-                If i = 0 Then
+                If i = 0 And check_Thu(i) > thu_i Then
                     Thu_max = check_Thu(i)
                     Exit For
                 Else
-                    If i = check_Thu.Count - 1 Then
+                    If i = check_Thu.Count - 1 And check_Thu(i) <= thu_i Then
                         Thu_min = check_Thu(i)
                         Exit For
                     Else
-                        If check_Thu(i) >= thu_i Then
-                            If i < check_Thu.Count - 2 Then
+                        If check_Thu(i) <= thu_i Then
+                            If i < check_Thu.Count - 1 Then
                                 If check_Thu(i + 1) > thu_i Then
                                     Thu_min = check_Thu(i)
                                     Thu_max = check_Thu(i + 1)
@@ -1035,16 +1035,16 @@ Public Class ThoiKhoaBieu_SYVEREL
                 Dim Thu_max As Integer = Thu_ket_thuc
 
                 For k As Integer = 0 To check_Thu.Count - 1
-                    If k = 0 Then
+                    If k = 0 And check_Thu(k) > thu_i Then
                         Thu_max = check_Thu(k)
                         Exit For
                     Else
-                        If k = check_Thu.Count - 1 Then
+                        If k = check_Thu.Count - 1 And check_Thu(k) <= thu_i Then
                             Thu_min = check_Thu(k)
                             Exit For
                         Else
-                            If check_Thu(k) >= thu_i Then
-                                If k < check_Thu.Count - 2 Then
+                            If check_Thu(k) <= thu_i Then
+                                If k < check_Thu.Count - 1 Then
                                     If check_Thu(k + 1) > thu_i Then
                                         Thu_min = check_Thu(k)
                                         Thu_max = check_Thu(k + 1)
@@ -1060,13 +1060,14 @@ Public Class ThoiKhoaBieu_SYVEREL
                 If So_thu_cach = mBuoi_Danh_Cach - i Then
                     So_thu_cach = Thu_max - thu_i
                     If So_thu_cach = mBuoi_Danh_Cach - i Then
-                        So_thu_cach = thu_i - Thu_min
-                        If So_thu_cach = mBuoi_Danh_Cach + i Then
-                            So_thu_cach = Thu_max - thu_i
-                            If So_thu_cach = mBuoi_Danh_Cach + i Then
-                                Return thu_i
-                            End If
-                        End If
+                        Return thu_i
+                    End If
+                End If
+                So_thu_cach = thu_i - Thu_min
+                If So_thu_cach = mBuoi_Danh_Cach + i Then
+                    So_thu_cach = Thu_max - thu_i
+                    If So_thu_cach = mBuoi_Danh_Cach + i Then
+                        Return thu_i
                     End If
                 End If
             Next

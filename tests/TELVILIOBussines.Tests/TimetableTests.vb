@@ -271,6 +271,10 @@ Public Class ThoiKhoaBieuTests
         Assert.Equal(1, tkb.AddThu(5, 3))
         Assert.Equal(6, tkb.AddThu(5, 2))
         Assert.Equal(3, tkb.AddThu(1, 2))
+        ' the next day lies at the spacing from the booked days before and after it, else at a spacing one nearer on both sides
+        Dim booked As Func(Of Integer(), List(Of Su_kienModel)) = Function(days) days.Select(Function(d) New Su_kienModel With {.Thu = d}).ToList()
+        Assert.Equal(4, tkb.GetThuDanCach(3, booked({0, 2})))
+        Assert.Equal(1, tkb.GetThuDanCach(4, booked({0, 2, 4})))
     End Sub
 
     <Fact>
