@@ -1316,10 +1316,10 @@ Public Class ThoiKhoaBieu_SYVEREL
             If dv.Count > 0 Then
                 Dim Ca_hoc As Integer = dv(0)("Ca_hoc")
                 ' A training unit with Ca_hoc 0 may only start in the morning, at period 4 or
-                ' earlier.
+                ' earlier, 1 in the afternoon (5 to 9) and 2 in the evening (10 to 14).
                 If Ca_hoc = 0 And tiet > 4 Then Return False
-                If Ca_hoc = 1 And tiet <= 4 And tiet > 9 Then Return False
-                If Ca_hoc = 2 And tiet <= 9 And tiet > 14 Then Return False
+                If Ca_hoc = 1 And (tiet <= 4 Or tiet > 9) Then Return False
+                If Ca_hoc = 2 And (tiet <= 9 Or tiet > 14) Then Return False
             End If
         Next
         Return True
