@@ -2249,14 +2249,15 @@ Nexti:
     End Function
 
     ''' <summary>
-    ''' Returns 7 days × 4 blocks as candidate slots, ordered by so_lop_hoc descending. The LINQ
+    ''' Returns 7 days × 4 blocks as candidate slots, ordered by so_lop_hoc descending: the number
+    ''' of the subject's classes placed in that day and three-period block in the week. The LINQ
     ''' sort is stable, so equal counts keep their day and block order.
     ''' </summary>
     Public Function BuoiHocPhuHop(ByVal ID_mon As Integer, ByVal Tuan_thu As Integer) As List(Of Buoi_hoc)
         Dim result As New List(Of Buoi_hoc)
         For thu_i As Integer = Thu_bat_dau To Thu_ket_thuc
             For kh_i As Integer = 0 To 3
-                Dim listBuoiHoc As List(Of Integer) = (From x As Su_kienModel In mlistSuKien Where x.ID_mon = ID_mon And x.Tu_tuan <= Tuan_thu And x.Den_tuan >= Tuan_thu And x.Thu >= 0 And x.Tiet >= 0 Select x.ID_lop_bskt).Distinct.ToList
+                Dim listBuoiHoc As List(Of Integer) = (From x As Su_kienModel In mlistSuKien Where x.ID_mon = ID_mon And x.Tu_tuan <= Tuan_thu And x.Den_tuan >= Tuan_thu And x.Thu >= 0 And x.Tiet >= 0 And x.Thu = thu_i And x.Tiet <= (kh_i + 1) * 3 - 1 And x.Tiet + x.So_tiet - 1 >= kh_i * 3 Select x.ID_lop_bskt).Distinct.ToList
                 result.Add(New Buoi_hoc(thu_i, kh_i, 0, listBuoiHoc.Count))
 
             Next

@@ -267,7 +267,9 @@ Public Class ThoiKhoaBieuTests
         Assert.Equal("2|5|1|P101|True", sk4.Thu & "|" & sk4.Tiet & "|" & sk4.ID_phong & "|" & sk4.So_phong & "|" & sk4.isXep)
         Dim buoi As List(Of Buoi_hoc) = tkb.BuoiHocPhuHop(50, 40)
         Assert.Equal(28, buoi.Count)
-        Assert.True(buoi.All(Function(b) b.so_lop_hoc = 2))
+        ' each day and three-period block counts the subject's classes placed in it; those come first
+        Assert.Equal("0.0,1.1,1.2,2.1,2.2", String.Join(",", buoi.Take(5).Select(Function(b) b.thu & "." & b.tiet)))
+        Assert.True(buoi.Take(5).All(Function(b) b.so_lop_hoc = 1) And buoi.Skip(5).All(Function(b) b.so_lop_hoc = 0))
         Assert.Equal(1, tkb.AddThu(5, 3))
         Assert.Equal(6, tkb.AddThu(5, 2))
         Assert.Equal(3, tkb.AddThu(1, 2))
